@@ -1,0 +1,196 @@
+''' <summary>
+''' Vertical counterpart of BSProgressBar. Blocks fill from the bottom up, and only changed blocks
+''' are repainted, with lastsegments as the count on screen.
+''' </summary>
+Public Class BSVertProgressBar
+
+#Region " Class Variable Declarations "
+
+	Private _minimum, _maximum, _value As System.Single
+	Private lastsegments As Int32 = 0
+
+	' Visible flag
+	Private _visible As Boolean = True
+	Private _widthbackup, _heightbackup As Int32
+
+#End Region
+
+#Region " Hidden variable declarations "
+	' Variables used for calculation in sub drawblocks which are relocated 
+	' to class level to avoid re-declaration of each variable 
+	' as drawblocks is itirated and is therefore an improvement in performance
+	Private noofsegments, segmentwidth, segmentheight As Int32
+	Private g As Graphics
+#End Region
+
+#Region " Class Properties "
+	' visible property
+	Public Property Visible() As Boolean
+		Get
+			Return _visible
+		End Get
+		Set(ByVal value As Boolean)
+			' Hide progressbar
+			If value = False Then
+				' The backup is taken only on a real change, so a repeated hide keeps the saved
+				' size.
+				If value <> _visible Then
+					_visible = value
+					_widthbackup = Me.Width
+					_heightbackup = Me.Height
+				End If
+				Me.Width = 0
+				Me.Height = 0
+			Else
+				If value <> _visible Then
+					_visible = value
+					Me.Width = _widthbackup
+					Me.Height = _heightbackup
+					lastsegments = value - 1
+					calc_noofsegments()
+					Me.Refresh()
+				End If
+			End If
+		End Set
+	End Property
+
+	' Minimum property
+	Public Property minimum() As Single
+		Get
+			Return _minimum
+		End Get
+		Set(ByVal Value As Single)
+			_minimum = Value
+		End Set
+	End Property
+
+	' Maximum Property
+	Public Property maximum() As Single
+		Get
+			Return _maximum
+		End Get
+		Set(ByVal Value As Single)
+			_maximum = Value
+		End Set
+	End Property
+
+	' Value Property
+	Public Property value() As Single
+		Get
+			Return _value
+		End Get
+		Set(ByVal Value As Single)
+			If Value > _maximum Then
+				' use the maximum if above
+				Value = _maximum
+			ElseIf Value < _minimum Then
+				' use the Value if below minimum
+				Value = _minimum
+			End If
+
+			_value = Value
+			calc_noofsegments()
+
+			If noofsegments <> lastsegments And _visible = True Then
+				' only redraw if something has changed
+				If noofsegments = 0 Then
+					' draw the empty progress bar
+					' Redraw the simple instead of drawing all the blocks
+					' There seem to be a flicker problem when drawing the whole statusbar
+					If Me.Visible Then
+						' Clears only the area inside the border instead of redrawing the whole
+						' bar.
+						g.FillRectangle(New SolidBrush(Me.BackColor), 2, 2, Me.Width - 4, Me.Height - 4)
+					End If
+				Else
+					' draw the blocks
+					drawblocks(g)
+					' reset the last segments count
+					lastsegments = noofsegments
+				End If
+			ElseIf noofsegments = 0 And lastsegments = 0 Then
+				'this allows the value to be set to zero while the screen is being processed
+				_value = _maximum
+				' Count the full bar into lastsegments and draw zero blocks, so every block
+				' position is cleared.
+				calc_noofsegments()
+				lastsegments = noofsegments
+				noofsegments = 0
+				drawblocks(g)
+			End If
+		End Set
+	End Property
+#End Region
+
+#Region " Class Sub Declarations "
+	''' <summary>
+	''' Full repaint: clear, draw the border, then draw all blocks.
+	''' </summary>
+	Private Sub BSProgressVertBar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+		' Call to draw the outline of the progressbar
+		' has been replaced by the Value property procedure - only redraw if something has changed
+
+		' make sure the progress bar is on
+		If _visible Then
+			e.Graphics.Clear(Me.BackColor)
+			' Draw outline of progress bar only, the rest is done by drawblocks method
+			e.Graphics.DrawRectangle(New Pen(Me.ForeColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+			drawblocks(e.Graphics)
+		End If
+	End Sub
+
+	Private Sub drawblocks(ByVal g As Graphics)
+		' Details: Draws the blocks based on the noofsegments variable
+		Dim segcount As Int32
+		' Draw filled segments
+		For segcount = 0 To noofsegments - 1
+			' Blocks stack upward from the bottom edge. With height 641 and segmentheight 51,
+			' block 0 starts at y = 641 - 52 - 2 = 587.
+			g.FillRectangle(New SolidBrush(Me.ForeColor), 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
+		Next
+		' Draw empty segments
+		For segcount = segcount To lastsegments
+			g.FillRectangle(New SolidBrush(Me.BackColor), 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
+		Next
+		' Draw the top end lines on the progress bar in the same colour as the back
+		g.DrawLine(New Pen(Me.BackColor, 1), 2, 2, Me.Width - 4, 2)
+		' Draw the outline of the progress bar
+		g.DrawRectangle(New Pen(Me.ForeColor, 1), 1, 1, Me.Width - 3, Me.Height - 3)
+		' The inner border is drawn in the fore colour at 1, and the outer pixel ring in the back
+		' colour.
+		g.DrawRectangle(New Pen(Me.BackColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+		' No need to dispose of the graphics objects
+	End Sub
+
+	Private Sub BSProgressVertBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+		segmentwidth = Me.Width - 6
+		' Blocks are the width less 3 pixels on each side, and their height is 0.75 of that. A
+		' width of 74 gives blocks 68 wide and 51 high.
+		segmentheight = (Me.Width - 6) * 0.75
+	End Sub
+
+	Private Sub calc_noofsegments()
+		' Check for minimum value to avoid DivByZero
+		If _minimum - _maximum <> 0 Then
+			' With height 641 and segmentheight 51, 638 / 52 = 12.27, plus 0.5 gives 12.77. The
+			' full range therefore rounds to 13 blocks.
+			noofsegments = (((_value - _minimum) / (_maximum - _minimum) * (((Me.Height - 3) / (segmentheight + 1)) + 0.5)))
+		Else
+			noofsegments = 0
+		End If
+	End Sub
+
+
+#End Region
+
+#Region " Class Constructors "
+	Public Sub New()
+		MyBase.New()
+		InitializeComponent()
+		' The stored Graphics lets the value setter draw outside Paint.
+		g = Me.CreateGraphics
+		' No need to dispose of the graphics object
+	End Sub
+#End Region
+
+End Class
