@@ -220,6 +220,13 @@ Partial Public Class frmMeasurementDisplay
         ' Add any initialization after the InitializeComponent() call.
     End Sub
 
+    Private Sub frmMeasurementDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        polsensor.pol.start()   'measurement thread
+        globals.measurementdisplayactive = True
+        setsoftkeybackcolour()
+        formReturning(True)
+    End Sub
+
     Private Sub frmMeasurementDisplay_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         ' Clearing this flag tells the rest of the program that this screen is no longer showing.
         globals.measurementdisplayactive = False

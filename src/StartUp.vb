@@ -1,0 +1,15 @@
+'========================================================================
+'Start of the program: the instrument's power-up order
+'========================================================================
+Module StartUp
+    Sub Main()
+        Declare_RFM340_DLL.Initialise()      'works out the board type before any other call
+        Declare_RFM340_DLL.Hardware_Open()   'must be called once before using other functions
+        polsensor.AssignComPort()            'frmPowerUpLoading opens the sensor port
+        frmPowerUpLoading.ShowDialog()       'loads config (and its language), instrument, calibration, methods, users
+        globals.init7segbitmaps()
+        frmSplashScreen.ShowDialog()         'sensor on and validated
+        frmMeasurementDisplay.ShowDialog()   'home screen until switched off (hold A, confirm)
+        Declare_RFM340_DLL.Hardware_Close()
+    End Sub
+End Module

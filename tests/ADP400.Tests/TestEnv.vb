@@ -1,0 +1,26 @@
+' Test helpers: the app folder and its databases, laid from src/Databases/*.sql as the `run` script does.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module TestEnv
+    Public Const AppFolder As String = "/SDMemory/ADP400"
+
+    Public Function RepoRoot() As String
+        Dim dir As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until IO.File.Exists(IO.Path.Combine(dir.FullName, "src", "ADP400.vbproj"))
+            dir = dir.Parent
+        Loop
+        Return dir.FullName
+    End Function
+
+    ' Lays every database afresh (or only the one named) and makes the app folder the working directory.
+    Public Sub LayDatabases(Optional ByVal only As String = "")
+        SQL.DB_Open(False)
+        Dim psi As New ProcessStartInfo("bash", """" & IO.Path.Combine(RepoRoot(), "run") & """ reset " & only)
+        psi.UseShellExecute = False
+        Using p As Process = Process.Start(psi)
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception("laying the databases failed")
+        End Using
+        Environment.CurrentDirectory = AppFolder
+    End Sub
+End Module
