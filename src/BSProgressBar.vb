@@ -217,7 +217,7 @@ Public Class BSProgressBar
 			If temp > outline.Width Then
 				width = segmentwidth - (temp - outline.Width)
 			End If
-			g.FillRectangle(forebrush, (outline.X + 2 + i * (segmentwidth + 1)), outline.Y + 2, width, segmentheight)
+			g.FillRectangle(forebrush, CInt(outline.X + 2 + i * (segmentwidth + 1)), outline.Y + 2, width, segmentheight)
 			i = i + 1
 		End While
 

@@ -65,7 +65,7 @@ Public Class MenuDataSavedOptionsExport
 
         ' Items flagged unavailable ignore select and left/right, but the quit check below still
         ' runs for them.
-        If (menus.item(menus.curpos).flags And menuitemflags.unavailable) = 0 Then
+        If (menus.item(menus.curpos).flags And classmenu.menuitemflags.unavailable) = 0 Then
             If (menus.action And classmenu.menuaction.selected) <> 0 Then
                 Select Case menus.item(menus.curpos).name
                     Case lang.names(369)
@@ -204,12 +204,12 @@ Public Class MenuDataSavedOptionsExport
                     picboxSoftD_MouseUp(sender, Nothing)
                 Case Keys.Left
                     ' Left and Right only act on items flagged onoff.
-                    If (menus.item(menus.curpos).flags And menuitemflags.onoff) Then
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.onoff) Then
                         menus.action = classmenu.menuaction.left
                         menuactions()
                     End If
                 Case Keys.Right
-                    If (menus.item(menus.curpos).flags And menuitemflags.onoff) Then
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.onoff) Then
                         menus.action = classmenu.menuaction.right
                         menuactions()
                     End If

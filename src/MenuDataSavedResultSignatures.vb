@@ -1,5 +1,4 @@
 Imports System.Data.SqlServerCe
-Imports O2S.Components.PDF4NET
 Imports O2S.Components.PDF4NET.Graphics
 Imports O2S.Components.PDF4NET.Graphics.Fonts
 Imports O2S.Components.PDF4NET.PDFFile

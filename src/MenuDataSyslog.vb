@@ -86,14 +86,14 @@ Public Class MenuDataSyslog
         Dim w As Integer = 0
 
         For ipic = 0 To listviewItems.Columns.Count - 1
-            w = w + listviewItems.Columns(ipic).Width
+            w = w + listviewItems.Columns(CInt(ipic)).Width
         Next ipic
         ' The last column takes the width left over. With the western widths, 60+65+60+80 = 265,
         ' so it is 480-265-2 = 213. With the Chinese and Japanese widths, 75+80+80+80 = 315, so it
         ' is 163.
         listviewItems.Columns.Add(lang.names(201), Me.listviewItems.Width - w - 2, HorizontalAlignment.Left) 'comment
         For ipic = 0 To listviewItems.Columns.Count - 1
-            listviewItems.Columns(ipic).Text = listviewItems.Columns(ipic).Text.Replace(":", "")
+            listviewItems.Columns(CInt(ipic)).Text = listviewItems.Columns(CInt(ipic)).Text.Replace(":", "")
         Next ipic
 
         ' Fills the first page, so maxnoofitemsshown must already be set.
@@ -143,8 +143,8 @@ Public Class MenuDataSyslog
                 ' is needed.
                 If itopwhere > 0 Then
                     'stop maxnoofitemsshow grid form reaching top of visible items select.
-                    listviewItems.Items(itopwhere - 1).Selected = True
-                    listviewItems.Items(itopwhere).Selected = False
+                    listviewItems.Items(CInt(itopwhere - 1)).Selected = True
+                    listviewItems.Items(CInt(itopwhere)).Selected = False
                     icursor = icursor - 1
                 ElseIf itopwhere = 0 Then
                     ' The top row is selected but records exist above it. The page is therefore
@@ -231,8 +231,8 @@ Public Class MenuDataSyslog
 
                 'check for bottom value listviewItems.Items.Count - 1 : this is more efficent then checking for equality
                 If ibottomwhere < (listviewItems.Items.Count - 1) And ibottomwhere >= 0 Then
-                    listviewItems.Items(ibottomwhere).Selected = False
-                    listviewItems.Items(ibottomwhere + 1).Selected = True ' will cause a listviewItems_SelectedIndexChanged event to occur
+                    listviewItems.Items(CInt(ibottomwhere)).Selected = False
+                    listviewItems.Items(CInt(ibottomwhere + 1)).Selected = True ' will cause a listviewItems_SelectedIndexChanged event to occur
                     icursor = icursor + 1
                 ElseIf ibottomwhere = (listviewItems.Items.Count - 1) Then
                     'if bottom of page then add item to legend

@@ -71,14 +71,17 @@ Public Class MenuServiceTools
                         MenuServiceToolsPeltiercheck.ShowDialog()
                     Case 2
                         ' peltier cycle test
-                        Dim arrresult(0) As String
+                        Dim arrresult(1) As String
                         arrresult(0) = "Peltier Cycle Test"
+                        arrresult(1) = "Peltier Performance Test"
                         Dim arrresab As Integer = 0
 
                         alist.autolistfromarray(arrresab, "Peltier Performance", arrresult, False)
                         If alist.action = classalist.actionresult.selected Then
                             If arrresab = 0 Then
                                 MenuServiceToolsPeltiercycle.ShowDialog()
+                            ElseIf arrresab = 1 Then
+                                MenuServiceToolsPeltierPerformance.ShowDialog()
                             End If
                         End If
 

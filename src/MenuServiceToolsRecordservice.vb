@@ -1,6 +1,5 @@
 Imports ADP400.colourandconnect
 
-Imports O2S.Components.PDF4NET
 Imports O2S.Components.PDF4NET.PDFGraphics
 Imports O2S.Components.PDF4NET.Geometry
 Imports O2S.Components.PDF4NET.Graphics.Fonts

@@ -159,7 +159,7 @@ Public Class MenuSetupMethodItemAdvanced
                     Case lang.names(27) ' resolution'
                         togglesetting(methodtoedit.resol, 0, instrument.maxresol, menus.action)
                     Case lang.names(175) ' MF
-                        togglesetting(methodtoedit.multi, -100, 100, menus.action, 0.5)
+                        togglesetting(methodtoedit.multi, -100, 100, menus.action, 0.5F)
                         methodtoedit.multi = Math.Round(methodtoedit.multi, 2)
                     Case lang.names(176) ' range
                         togglesetting(methodtoedit.range, 0, 6, menus.action)

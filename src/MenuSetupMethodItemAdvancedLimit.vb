@@ -88,7 +88,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
 
         If (menus.Action And classmenu.menuaction.dma) <> 0 Then
 
-        ElseIf (menus.Action And classmenu.menuaction.quit) <> 0 Or menus.quittomeasurementdisplay() <> 0 Then
+        ElseIf (menus.Action And classmenu.menuaction.quit) <> 0 Or menus.quittomeasurementdisplay <> 0 Then
             ' Forcing quit here makes the restore-and-redraw block below skip, including when the
             ' exit came from quittomeasurementdisplay.
             menus.Action = classmenu.menuaction.quit

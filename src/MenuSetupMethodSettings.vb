@@ -32,7 +32,7 @@ Public Class MenuSetupMethodSettings
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
     globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
-    Me.BackColor = globals.backgroundcolour()
+    Me.BackColor = globals.backgroundcolour
 
     ' Taken before setuptext and before any key can be handled, so the snapshot holds the values
     ' the menu opened with.

@@ -81,6 +81,91 @@ Public Class MenuSetupSystemTime
     End Sub
 
 
+    Public Sub menuactions()
+        Dim offsethours As Double
+
+        ' Both timers stay off while an item is handled so that a modal dialog opened below cannot
+        ' be interrupted by a header redraw or by the idle exit calling back into this method.
+        timerUpdateHeader.Enabled = False
+        timerIdleExit.Enabled = False
+
+        If (menus.item(menus.curpos).flags And 4) = 0 Then
+            If menus.action And classmenu.menuaction.selected Then
+                Select Case menus.item(menus.curpos).name
+                    Case lang.names(36) 'date format'
+                        alist.autolist(config.datetime.format, menus.item(menus.curpos).name, 27, 2)
+                    Case lang.names(37) 'summertime'
+                        alist.autolist(config.datetime.summertime, menus.item(menus.curpos).name, 2, 2)
+                    Case lang.names(410) 'time server, empty for none'
+                        alphain.title = menus.title
+                        alphain.caption = menus.item(menus.curpos).name & ":"
+                        alphain.text = config.datetime.timeserver
+                        alphain.allowcase = False
+                        alphain.allownull = True
+                        alphain.maxtextlen = 50
+                        alphain.note = ""
+                        alphain.showdialog()
+                        alphain.allownull = False
+                        If alphain.action = classalphain.alphainaction.enter Then
+                            config.datetime.timeserver = alphain.text.Trim
+                            synctimeserver()
+                        End If
+                    Case lang.names(38) 'set the clock by hand, only without a time server'
+                        datetimein.setinstrumenttimedate()
+                    Case lang.names(411) 'local time offset from the time server'
+                        offsethours = config.datetime.localtimeoffset.TotalHours
+                        If numin.showdialoglimitedrange(menus.title, menus.item(menus.curpos).name, offsethours, 32, "", classnumin.states.negative, classnumin.states.decimalpoint, -12, 14, False) = DialogResult.OK Then
+                            ' Offsets are kept to whole minutes.
+                            config.datetime.localtimeoffset = TimeSpan.FromMinutes(Math.Round(offsethours * 60))
+                            synctimeserver()
+                        End If
+                End Select
+                menus.action = classmenu.menuaction.none
+            ElseIf menus.action And (classmenu.menuaction.left Or classmenu.menuaction.right) Then
+                If menus.item(menus.curpos).name = lang.names(36) Then
+                    menus.togglesetting(config.datetime.format, 0, 1, menus.action)
+                End If
+                menus.action = classmenu.menuaction.none
+            End If
+        End If
+
+        If (menus.action And classmenu.menuaction.quit) Or menus.quittomeasurementdisplay Then
+            menus.action = classmenu.menuaction.quit
+            ' A summertime change moves the clock by the hour it stands for.
+            If config.datetime.summertime <> last_summertime Then
+                If config.datetime.summertime = 1 Then
+                    config.datetime.setclockfromdate(Now.AddHours(1))
+                Else
+                    config.datetime.setclockfromdate(Now.AddHours(-1))
+                End If
+            End If
+            If config.datetime.different(backupdatetime) Then
+                config.datetime.save()
+                syslog.add(classsyslog.types.settings, "Time and date settings changed.")
+            End If
+            DialogResult = Windows.Forms.DialogResult.Cancel
+        Else
+            ' setuptext runs again because item 3 changes with the time server.
+            setuptext()
+            screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
+            menus.drawmenu(g)
+            timerUpdateHeader.Enabled = True
+            menus.kickIdleExit(timerIdleExit)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Sets the clock from the time server at once, while the wait picture shows.
+    ''' </summary>
+    Private Sub synctimeserver()
+        If config.datetime.timeserver <> "" Then
+            picPleasewait.Visible = True
+            picPleasewait.Refresh()
+            config.datetime.syncroniseclocktonetwork(classconfig.classdatetime.enumsyncclockmode.sync_auto, Nothing)
+            picPleasewait.Visible = False
+        End If
+    End Sub
+
     'handling the keypress event (easy to get string representation)
     Private Sub menu_KeyPress(ByVal sender As Object, _
     ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress

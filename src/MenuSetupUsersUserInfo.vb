@@ -225,9 +225,9 @@ Public Class MenuSetupUsersUserInfo
 
             ' Network authorisation users get no PIN row. Later rows move up because vertical only
             ' advances when a row is drawn.
-            If users.selectiontype <> globals.classusers.selectiontypes.networkauthorisation Then
+            If users.selectiontype <> classusers.selectiontypes.networkauthorisation Then
                 ' only draw the pin row if not a network user...
-                If globals.users.protectionlevel = globals.classusers.protectionlevels.cfr Then
+                If globals.users.protectionlevel = classusers.protectionlevels.cfr Then
                     globals.drawVersionData(g, vertical, globals.lang.names(397) & ":", "* " & globals.lang.names(400) & " *", "")
                 Else
                     If globals.users.member(userindex).pin = "" Then
@@ -256,7 +256,7 @@ Public Class MenuSetupUsersUserInfo
             globals.drawVersionData(g, vertical, globals.lang.names(392) & ":", users.member(userindex).dob.ToString(globals.config.datetime.currentdateformat & " HH:mm:ss"), "")
             vertical = vertical + verticaladditive
 
-            If globals.users.selectiontype <> globals.classusers.selectiontypes.networkauthorisation Then
+            If globals.users.selectiontype <> classusers.selectiontypes.networkauthorisation Then
                 globals.drawVersionData(g, vertical, globals.lang.names(394) & ":", users.member(userindex).lastpinchange.ToString(globals.config.datetime.currentdateformat & " HH:mm:ss"), "")
                 vertical = vertical + verticaladditive
 

@@ -3,13 +3,79 @@ Public Class classmenu
     ''' Each value is a single bit, so actions are tested with And, as togglesetting and
     ''' incrementsetting do.
     ''' </summary>
-    Public Enum menuaction As Byte
+    Public Enum menuaction As Integer
         none = 0
         quit = 1
         selected = 2
         left = 4
         right = 8
         dma = 16
+        timeout = 32
+        forcetimeout = 64
+        dateselect = 128
+        timeselect = 256
+        numinentry = 512
+        listselect = 1024
+        ' Names the forms test but no key handler sets: the keys set left, right or quit for them.
+        hotquit = quit
+        keycansel = quit
+        levelup = quit
+        down = left
+        dec = left
+        decrease = left
+        decrement = left
+        minus = left
+        autodown = left
+        up = right
+        inc = right
+        increase = right
+        increment = right
+        plus = right
+        autoup = right
+    End Enum
+
+    ' Item flag bits (structuremenuitem.flags), as drawn by showmenu: 1 has a value, 2 left/right
+    ' change it, 4 greyed (select and left/right ignored).
+    Public Const MENUFLAG_BOOLEAN As Integer = 2
+    Public Const MENUFLAG_GREYED As Integer = 4
+    Public Enum menuflags As Integer
+        novalue = 4
+        left = 2
+        canchange = 2
+        editable = 2
+        pdl = 2
+        [readonly] = 2
+        disabled = 4
+        greyed = 4
+        inactive = 4
+    End Enum
+    Public Enum menuitemflags As Integer
+        hasvalue = 1
+        iflShow = 1
+        callableswitchable = 2
+        iflActionable = 2
+        numeric = 2
+        onoff = 2
+        roleft = 2
+        roright = 2
+        disabled = 4
+        notnavigable = 4
+        unavailable = 4
+    End Enum
+    Public Enum menuitemflag As Integer
+        autoinc = 2
+        active = 4
+    End Enum
+    Public Enum flagtype As Integer
+        toggleable = 2
+    End Enum
+    Public Enum flagvalues As Integer
+        showmultiple = 2
+        submenu = 4
+    End Enum
+    Public Enum menufl As Integer
+        left_right_edit = 2
+        noenter = 4
     End Enum
 
 

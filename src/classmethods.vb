@@ -48,6 +48,9 @@ Public Class classmethods
             sec = 1
             equal = 2
         End Enum
+        Public Enum secondarymodes As Byte
+            none = secomodes.none
+        End Enum
 
         Public Sub New()
             name = "-"
@@ -374,6 +377,10 @@ Public Class classmethods
             Public value As Single
             Public noof As Byte
 
+            Public Enum stabilitymodes As Byte
+                time = STABDELAY
+                average = STABSMART
+            End Enum
             Public Const STABNONE As Byte = 0
             Public Const STABDELAY As Byte = 1
             Public Const STABSMART As Byte = 2
@@ -429,6 +436,7 @@ Public Class classmethods
                 temp = 1
                 od = 2
                 notset = 99
+                parameteroff = notset
             End Enum
 
         End Class

@@ -35,12 +35,16 @@ Public Class classmsgpopup
     Public Const ICON_USB As Byte = 11
     Public Const ICON_USBDISCONNECT As Byte = 12
     Public Const ICON_USBCONNECT As Byte = 13
+    'result of the right-hand soft key
+    Public Enum action_button_results
+        right = 8
+    End Enum
 
     ''' <summary>
     ''' Shows the pop-up modally and returns result once the form closes. Soft-key captions are
     ''' passed as one comma-separated string, for example "Yes,No" for two keys.
     ''' </summary>
-    Public Function showdialog(ByVal title As String, ByVal message As String, ByVal softkeys As String, ByVal icon As Byte, Optional ByVal waitforkeyrelease As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, Optional ByVal exitonftdiempty As Boolean = False, Optional ByVal exitonftdisingle As Boolean = False, Optional ByVal exitonusbmemorystickconnected As Boolean = False, Optional ByVal exitonusbmemorystickdisconnected As Boolean = False) As Integer
+    Public Function showdialog(ByVal title As String, ByVal message As String, ByVal softkeys As String, Optional ByVal icon As Byte = ICON_INFO, Optional ByVal waitforkeyrelease As Boolean = False, Optional ByVal exitonrfid As Boolean = False, Optional ByVal exitontick As Boolean = False, Optional ByVal exitonftdiempty As Boolean = False, Optional ByVal exitonftdisingle As Boolean = False, Optional ByVal exitonusbmemorystickconnected As Boolean = False, Optional ByVal exitonusbmemorystickdisconnected As Boolean = False) As Integer
         Me.title = title
         Me.message = message
         Me.icon = icon

@@ -45,7 +45,7 @@ Partial Module colourandconnect
             checklist = New String() {"Display checked", "Cables checked", "Instrument clean", "Base secured", "Model labelling", "RFID checked", "USB checked", "Service reset", "Backed up", "Fans tested", "Temp control"}
             yesno = New String() {"no", "yes"}
 
-            Call RFM340_DLL.KeyBuild(lintTCPIPkey, lintNVCacheKey, lintWRENABLEcachekey)
+            Call Declare_RFM340_DLL.KeyBuild(lintTCPIPkey, lintNVCacheKey, lintWRENABLEcachekey)
 
             If instrument.usepeltier = 0 Then
                 ' Keeps indices 0 to 8, which drops "Fans tested" and "Temp control". This also

@@ -1,4 +1,4 @@
-Imports ADP400.structures
+Imports ADP400.classmethods.classmethod
 Imports ADP400.enumerations
 Imports ADP400.modmath
 Imports ADP400.modsupport

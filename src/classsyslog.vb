@@ -16,6 +16,53 @@ Public Class classsyslog
         LOGENTRY_INFO = 5
         LOGENTRY_SECURITY = 6
         LOGENTRY_FILESAVED = 7
+        ' Further names used by callers, each on the type index of its meaning (the filter is a
+        ' bit mask over these 8 indexes).
+        calibration = LOGENTRY_CALIB
+        zero = LOGENTRY_CALIB
+        spancomplete = LOGENTRY_CALIB
+        action = LOGENTRY_CONFIG
+        application = LOGENTRY_CONFIG
+        CONF = LOGENTRY_CONFIG
+        config = LOGENTRY_CONFIG
+        configchange = LOGENTRY_CONFIG
+        events = LOGENTRY_CONFIG
+        log = LOGENTRY_CONFIG
+        parameters = LOGENTRY_CONFIG
+        settingchange = LOGENTRY_CONFIG
+        settings = LOGENTRY_CONFIG
+        success = LOGENTRY_CONFIG
+        system = LOGENTRY_CONFIG
+        configerror = LOGENTRY_ERROR
+        err = LOGENTRY_ERROR
+        general = LOGENTRY_INFO
+        custom = LOGENTRY_INFO
+        exportedlogcleared = LOGENTRY_INFO
+        info = LOGENTRY_INFO
+        information = LOGENTRY_INFO
+        message = LOGENTRY_INFO
+        resultsave = LOGENTRY_INFO
+        sysevent = LOGENTRY_INFO
+        warning = LOGENTRY_INFO
+        manualchange = LOGENTRY_SECURITY
+        newuser = LOGENTRY_SECURITY
+        protectionlevel = LOGENTRY_SECURITY
+        security = LOGENTRY_SECURITY
+        settingschange = LOGENTRY_SECURITY
+        user = LOGENTRY_SECURITY
+        userchange = LOGENTRY_SECURITY
+        usersetup = LOGENTRY_SECURITY
+        usersoption = LOGENTRY_SECURITY
+        usertype = LOGENTRY_SECURITY
+        datarecordcreate = LOGENTRY_FILESAVED
+        datatransfer = LOGENTRY_FILESAVED
+        export = LOGENTRY_FILESAVED
+        exporteddata = LOGENTRY_FILESAVED
+        moduluppdatering = LOGENTRY_FILESAVED
+        pdf = LOGENTRY_FILESAVED
+        pdf_report_created = LOGENTRY_FILESAVED
+        reportcreated = LOGENTRY_FILESAVED
+        systemevent = LOGENTRY_FILESAVED
     End Enum
 
     Public Class classsyslogitem

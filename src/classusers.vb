@@ -47,8 +47,22 @@ Public Class classusers
         DATA = 32
         SETUP = 64
         MAINTENANCE = 128
+        ' The main menu opens Setup on either: rights are stored as one byte, and Setup serves users
+        ' with SETUP and users with EDITMETHOD only.
+        LOCKOUT = SETUP
+        ADCREADOUT = EDITMETHOD
         ALL = enumrights.READ Or enumrights.CHANGEMETHOD Or enumrights.EDITMETHOD Or _
              enumrights.ZERO Or enumrights.SPAN Or enumrights.DATA Or enumrights.SETUP Or enumrights.MAINTENANCE
+    End Enum
+    Public Enum rightsandvalues As Byte
+        read = enumrights.READ
+        methodselect = enumrights.CHANGEMETHOD
+        methodedit = enumrights.EDITMETHOD
+        zero = enumrights.ZERO
+        span = enumrights.SPAN
+        datavault = enumrights.DATA
+        setup = enumrights.SETUP
+        maintenance = enumrights.MAINTENANCE
     End Enum
     Public Enum enumapprovals As Byte
         NONE = 0
@@ -96,7 +110,7 @@ Public Class classusers
             Return result
         End Function
         Public Function save(Optional ByVal keepdbopen As Boolean = False) As Boolean
-            DB_Open(True)
+            DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
             Edit_Table("usertypes", output(True), "i='" + i.ToString + "'")
             If keepdbopen = False Then DB_Open(False, "", "")
             Return True
@@ -216,7 +230,7 @@ Public Class classusers
             Return result
         End Function
         Public Function save(Optional ByVal keepdbopen As Boolean = False) As Boolean
-            DB_Open(True)
+            DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
             Edit_Table("users", output(True), "i='" + i.ToString + "'")
             If keepdbopen = False Then DB_Open(False, "", "")
             If active = 1 Then
@@ -607,7 +621,7 @@ Public Class classusers
         Return loginsucceed
     End Function
     Public Function add(ByRef newmember As classmember) As Boolean
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         newmember.i = Max("users", "i", "") + 1
         newmember.dob = Now()
         newmember.lastpinchange = Now()
@@ -634,7 +648,7 @@ Public Class classusers
         End If
         If users.member(searchresult).rights And enumrights.DATA Then NTLMDeleteUser(users.member(searchresult).name)
         users.member.Remove(users.member(searchresult))
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         Remove_From_Table("users", "i", id.ToString)
         DB_Open(False, "", "")
         userauthenticator.clearsinglecached(username)
@@ -642,14 +656,14 @@ Public Class classusers
     End Function
     Public Function removeall() As Boolean
         users.member.Clear()
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         Delete_All("users")
         DB_Open(False, "", "")
         userauthenticator.clearallcached()
         Return True
     End Function
     Public Function addtype(ByRef newtype As classusertype) As Boolean
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         newtype.i = Max("usertypes", "i", "") + 1
         Add_To_Table("usertypes", "i,name,active,rights,approval", newtype.output(False))
         DB_Open(False, "", "")
@@ -666,7 +680,7 @@ Public Class classusers
         If result = False Then
             id = users.usertype(userindex).i
             users.usertype.Remove(users.usertype(userindex))
-            DB_Open(True)
+            DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
             Remove_From_Table("usertypes", "i", id.ToString)
             DB_Open(False, "", "")
             Return True
@@ -676,7 +690,7 @@ Public Class classusers
     End Function
     Public Function removeallusertypes() As Boolean
         users.usertype.Clear()
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         Delete_All("usertypes")
         DB_Open(False, "", "")
         Return True
@@ -690,7 +704,7 @@ Public Class classusers
         Dim result As Integer
         Dim ptr As Integer
         Dim tempstring(20, 505) As String
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         users.usertype.Clear()
         users.member.Clear()
         result = Get_Table("usertypes", tempstring, width, length, "i", "*", "")
@@ -795,7 +809,7 @@ Public Class classusers
     End Function
     Public Function savesettingtodatabase() As Boolean
         Dim result As Boolean
-        DB_Open(True)
+        DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
         result = Set_Text_Generic("value", "config", "lookup='users_protectionlevel'", Convert.ToByte(users.protectionlevel).ToString)
         result = Set_Text_Generic("value", "config", "lookup='users_selectiontype'", Convert.ToByte(users.selectiontype).ToString)
         result = Set_Text_Generic("value", "config", "lookup='users_pinlength'", users.pinlength.ToString)
@@ -1002,7 +1016,7 @@ Public Class classusers
     Public Function edit(ByRef newmember As classusers.classmember, ByVal memberindex As Integer) As Boolean
         'if users are the same then exit with no action
         If newmember.different(member(memberindex)) Then
-            DB_Open(True)
+            DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "<db-password>")
             Edit_Table("users", newmember.output(True), "i=" + member(memberindex).i.ToString)
             DB_Open(False, "", "")
             newmember.copycontents(member(memberindex))
@@ -1355,7 +1369,7 @@ Public Class classusers
         Dim typeindex As Integer
         Dim buttonnames(users.usertype.Count - 3) As String
         typeindex = 2  'default option only
-        For count = 2 To usertype.Count - 1
+        For count As Integer = 2 To usertype.Count - 1
             buttonnames(count - 2) = usertype(count).name
             If Not defaultoption Then
                 If usertype(count).name = user.usertype Then typeindex = count - 2 'find pointer
@@ -1519,6 +1533,14 @@ Public Class classusers
         med
         high
         cfr
+        ' Names the callers compare with: from enhanced (= administrator) on the CFR review runs
+        ' and PINs are hidden; below operator the zero key is on A and users can be deleted.
+        enhanced = high
+        administrator = high
+        [operator] = cfr
+        operator_ = cfr
+        ' Also read as the index of the user type that must keep one active member: administrator.
+        networkauthorisation = 2
     End Enum
     Public Enum selectiontypes As Byte
         pinonly
@@ -1526,6 +1548,7 @@ Public Class classusers
         userpassword
         usercomplexpassword
         networkauthorisation
+        pinauth = networkauthorisation
     End Enum
 #End Region
 End Class

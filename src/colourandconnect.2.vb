@@ -643,7 +643,7 @@ Partial Module colourandconnect
 		Public Function createpasswordcache() As Boolean
 			Dim _success As Boolean = True
 			If Not File.Exists("\SDMemory\ADP400\Databases\nuapc.sdf") Then
-				_success = DB_Create("\SDMemory\ADP400\Databases\nuapc.sdf", "DB_ACCESS_CODE_PLACEHOLDER")
+				_success = sqlcommon.DB_Create("\SDMemory\ADP400\Databases\nuapc.sdf", "DB_ACCESS_CODE_PLACEHOLDER")
 				If _success Then _success = SQL.DB_Open(True, "\SDMemory\ADP400\Databases\nuapc.sdf", "DB_ACCESS_CODE_PLACEHOLDER")
 				If _success Then _success = SQL.Create_Table("information", "lookup nvarchar(100) , value nvarchar(100), primary key (lookup)")
 				If _success Then _success = SQL.Create_Table("passwordcache", "username nvarchar(100) , password nvarchar(100), created datetime, updated datetime, primary key (username)")

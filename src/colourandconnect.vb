@@ -616,7 +616,7 @@ Partial Module colourandconnect
             subdirs = top.GetDirectories
 
             For Each usbdiskssdirinfo In subdirs
-                If (((usbdiskssdirinfo.FullName Like "\USBDisk*")) Or
+                If (((usbdiskssdirinfo.FullName Like "?USBDisk*")) Or
                     ((usbdiskssdirinfo.FullName Like "\USBStick*")) Or
                     ((usbdiskssdirinfo.FullName Like "\Hard Disk*"))) Then
                     'folder exists
@@ -647,7 +647,7 @@ Partial Module colourandconnect
             subdirs = top.GetDirectories
 
             For Each usbdiskssdirinfo In subdirs
-                If (((usbdiskssdirinfo.FullName Like "\USBDisk*")) Or
+                If (((usbdiskssdirinfo.FullName Like "?USBDisk*")) Or
                     ((usbdiskssdirinfo.FullName Like "\USBStick*")) Or
                     ((usbdiskssdirinfo.FullName Like "\Hard Disk*"))) Then
                     'folder exists

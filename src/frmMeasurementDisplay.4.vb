@@ -172,7 +172,7 @@ Partial Public Class frmMeasurementDisplay
                         syslog.add(classsyslog.types.resultsave, "Saved result cleared.")
                     ElseIf bufbyte = 21 Then 'nak Or log dump
                         teccontrol.pause = True
-                        rec = syslog.count(Nothing, False)
+                        rec = syslog.count(CType(Nothing, classconfig.classlogoptions.classfilteroptions), False)
                         serialinterface_writeline(port, rec.ToString)
                         bufbyte = 49
                         c = 0

@@ -588,7 +588,7 @@ Partial Public Class frmMeasurementDisplay
             Else
                 sb.AppendFormat(lang.dialogs(296), _
                                 methods.selectedmethod.stability.value.ToString("0.0"), _
-                                tec.timerInStabTol.Elapsed.TotalSeconds.ToString("0"), _
+                                tec.teccontrol.timerInStabTol.Elapsed.TotalSeconds.ToString("0"), _
                                 methods.items(methods.selected).stability.noof.ToString).ToString()
                 physical = sb.ToString
             End If

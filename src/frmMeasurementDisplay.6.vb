@@ -278,7 +278,7 @@ Partial Public Class frmMeasurementDisplay
                 PosnResults.Y = 121      'row 1
                 gb.DrawString(lang.names(91), stdfontbold, myBrush, 30, PosnResults.Y)
                 If result.saved >= enumsaved.readingtaken Then
-                    azbasis = result.temp.Item(0).ToString("0.0")
+                    azbasis = result.temp(0).ToString("0.0")
                 Else
                     azbasis = "-.-"
                 End If

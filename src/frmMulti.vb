@@ -29,7 +29,7 @@ Public Class frmMulti
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
         'the background colour
-        Me.BackColor = globals.backgroundcolour()
+        Me.BackColor = globals.backgroundcolour
 
         'and set up languaging
         setuptext(True)

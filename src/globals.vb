@@ -1,4 +1,3 @@
-Imports O2S.Components.PDF4NET
 Imports O2S.Components.PDF4NET.Compact
 Imports O2S.Components.PDF4NET.Compact.Fonts
 Imports System.Runtime.InteropServices
@@ -498,6 +497,128 @@ Module globals
         right
     End Enum
 
+    'config.record.mode
+    Public Enum enumrecordmode
+        immediate = 1
+        auto = 2
+        both = 3
+        statistics = 4
+        multi = 5
+    End Enum
+    Public Enum enumrecordingmode
+        off = 0
+        onewhendisplayed = enumrecordmode.auto
+    End Enum
+    Public Enum enumDataModes
+        crmsingle = enumrecordingmode.off
+        datalogger5min = enumrecordingmode.onewhendisplayed
+    End Enum
+    'config.record.printer
+    Public Enum enumOutputDevices As Byte
+        none = 0
+        pdffile = 3
+    End Enum
+    Public Enum enumprinttype As Byte
+        none = enumOutputDevices.none
+        pdf = enumOutputDevices.pdffile
+    End Enum
+    'config.record.limsdest, limsformat
+    Public Enum enumexportdest
+        usbserial = 0
+        tcpip = 1
+        usbdisk = 2
+    End Enum
+    Public Enum enumfileformat
+        csv = 1
+        xml = 2
+    End Enum
+    Public Enum enumglpbatchmode
+        off = globals.OFF
+    End Enum
+    'config.disp.configuration is user 0 or factory 1: this bench instrument is never handheld
+    Public Enum enumdispconfig
+        handheld = 2
+    End Enum
+    'method stability.mode
+    Public Enum enumstabilities As Byte
+        manual = classmethods.classmethod.classstability.STABNONE
+    End Enum
+    Public Enum enummethodstabmode As Byte
+        standard = classmethods.classmethod.classstability.STABNONE
+    End Enum
+    'polsensor.autozero
+    Public Enum enumAutoZeroPol
+        apply = 2
+    End Enum
+    Public Enum enumyesno
+        no = 0
+    End Enum
+    'lang.keyrefs() indexes, as the other screens use them: 1 quit (soft key A), 8 enter (menu
+    'soft key D), 16 OK, 22 next page
+    Public Enum enumFunctionKey
+        right = 1
+        enter = 8
+    End Enum
+    Public Enum enumKeyRefs
+        KeyMore = 22
+        KeyOK = 16
+    End Enum
+    Public Enum keys_
+        cancel = 1
+    End Enum
+    Public Enum dialogpics
+        UNSAVED_MEASUREMENTS = 16
+    End Enum
+    'msgpopup.showdialog icon and result (soft keys A to D give 1, 2, 4, 8)
+    Public Enum enumMsgStyles As Byte
+        information = classmsgpopup.ICON_INFO
+    End Enum
+    Public Enum msgpopupresults
+        yesbutton = 4
+        yesandnotagainbutton = 8
+    End Enum
+    Public Enum actions
+        soft4 = 8
+    End Enum
+    Public Enum enumMenuUIActions
+        NothingFocused = classmenu.menuaction.none
+    End Enum
+    'menu item flags
+    Public Enum Menuentryflag1
+        stdentry = 0
+        button = MENU_FLAGS_QUICKSEL
+        grayout = MENU_FLAGS_DISABLED
+    End Enum
+    Public Enum MenuSetupMethodItembindices
+        usemethods = 0
+        hidenom = 1
+        selectmeth = 2
+        printmethodlist = 3
+    End Enum
+    'method scaleequation
+    Public Class settings
+        Public Enum PolSensors
+            sr = optics.SCALEI_SR
+            con = optics.SCALEI_CON
+            pu = optics.SCALEI_PU
+            pi = optics.SCALEI_PI
+            pc = optics.SCALEI_PC
+            srm = optics.SCALEI_SRM
+        End Enum
+    End Class
+    'config.temp.mode
+    Public Class classsystemsettings
+        Public Class classtemp
+            Public Enum modes As Byte
+                external = 0
+                controlledtemp = 1
+            End Enum
+        End Class
+    End Class
+    Public Const sysLOG_CONFIG As classsyslog.types = classsyslog.types.LOGENTRY_CONFIG
+    'numin start/end state 5: whole numbers, soft key B blank
+    Public Const VK_5 As classnumin.states = classnumin.states.blank
+
     Public Sub drawbutton(ByVal loctext As String, ByRef g As Graphics, ByVal locpicturebox As PictureBox, ByVal locfont As Font, ByVal locpen As Pen, ByVal locbrush As Brush, Optional ByVal buttontype As enumButtonTypes = enumButtonTypes.middleleft)
         Dim tSize As SizeF
         tSize = g.MeasureString(loctext, locfont)
@@ -944,10 +1065,10 @@ Module globals
 
         ' The box is centred on the screen with 8 px of border around the text. An icon widens it
         ' by the icon width plus 5.
-        g.FillRectangle(stdinvbrush, screenwidth / 2 - t.Width / 2 - borderwidth, screenheight / 2 - t.Height / 2 - borderwidth, t.Width + (borderwidth * 2), t.Height + (borderwidth * 2))
-        g.DrawRectangle(New Pen(Color.Black), screenwidth / 2 - t.Width / 2 - borderwidth, screenheight / 2 - t.Height / 2 - borderwidth, t.Width + (borderwidth * 2), t.Height + (borderwidth * 2))
+        g.FillRectangle(stdinvbrush, CInt(screenwidth / 2 - t.Width / 2 - borderwidth), CInt(screenheight / 2 - t.Height / 2 - borderwidth), CInt(t.Width + (borderwidth * 2)), CInt(t.Height + (borderwidth * 2)))
+        g.DrawRectangle(New Pen(Color.Black), CInt(screenwidth / 2 - t.Width / 2 - borderwidth), CInt(screenheight / 2 - t.Height / 2 - borderwidth), CInt(t.Width + (borderwidth * 2)), CInt(t.Height + (borderwidth * 2)))
         If icon <> "" Then
-            g.DrawImage(My.Resources.bm_smallpling, screenwidth / 2 - t.Width / 2, screenheight / 2 - t.Height / 2 + 4)
+            g.DrawImage(My.Resources.bm_smallpling, CInt(screenwidth / 2 - t.Width / 2), CInt(screenheight / 2 - t.Height / 2 + 4))
         End If
         g.DrawString(text, f, stdbrushblack, screenwidth / 2 - t.Width / 2 + iconwidth, screenheight / 2 - t.Height / 2)
     End Sub
@@ -3288,7 +3409,7 @@ Module globals
     ''' Builds a font through LogFont. The height works out to about 1.62 × size, so size 15 gives
     ''' Fix(24.37) = 24.
     ''' </summary>
-    Public Function CreateFont(ByVal family As String, ByVal size As Integer, ByVal weight As LogFontWeight, ByVal quality As LogFontQuality, ByVal italic As Boolean) As Font
+    Public Function CreateFont(ByVal family As String, ByVal size As Integer, ByVal weight As LogFontWeight, ByVal quality As LogFontQuality, Optional ByVal italic As Boolean = False) As Font
         Dim lf As LogFont
         lf = New LogFont
         ' Take the Win32 font height as a function of the desired point 

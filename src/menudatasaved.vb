@@ -105,7 +105,7 @@ Public Class MenuDataSaved
         headertext = headertext.Substring(0, headertext.Length - 1)
         windowsavailablewidth = 0
         For i = 0 To (listviewItems.Columns.Count - 1)
-            windowsavailablewidth += listviewItems.Columns(i).Width
+            windowsavailablewidth += listviewItems.Columns(CInt(i)).Width
         Next
         ' The last column takes the remaining width less 2. At a list width of 480, the western
         ' widths sum to 392, leaving 480 - 392 - 2 = 86; the Chinese and Japanese set sums to 455,
@@ -115,7 +115,7 @@ Public Class MenuDataSaved
 
         For i = 0 To (listviewItems.Columns.Count - 1)
             ' Column captions are shown without colons.
-            listviewItems.Columns(i).Text = listviewItems.Columns(i).Text.Replace(":", "")
+            listviewItems.Columns(CInt(i)).Text = listviewItems.Columns(CInt(i)).Text.Replace(":", "")
         Next
 
         populatelist()
@@ -170,8 +170,8 @@ Public Class MenuDataSaved
                 ' selected.
                 currentid = selecteditem()
                 If currentid > 0 Then
-                    listviewItems.Items(currentid - 1).Selected = True
-                    listviewItems.Items(currentid).Selected = False
+                    listviewItems.Items(CInt(currentid - 1)).Selected = True
+                    listviewItems.Items(CInt(currentid)).Selected = False
                     icursor -= 1
                 ElseIf currentid = 0 Then
                     'selected item not displayed in current list
@@ -210,7 +210,7 @@ Public Class MenuDataSaved
                     'no items found
                     If listviewItems.Items.Count > 0 Then
                         icursor = 0
-                        listviewItems.Items(icursor).Selected = True
+                        listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
                     End If
                 End If
@@ -240,8 +240,8 @@ Public Class MenuDataSaved
             If _noofitems > 0 Then
                 currentid = selecteditem()
                 If currentid < (listviewItems.Items.Count - 1) And currentid >= 0 Then
-                    listviewItems.Items(currentid).Selected = False
-                    listviewItems.Items(currentid + 1).Selected = True
+                    listviewItems.Items(CInt(currentid)).Selected = False
+                    listviewItems.Items(CInt(currentid + 1)).Selected = True
                     icursor += 1
                 ElseIf currentid = (listviewItems.Items.Count - 1) Then
                     'selected item not displayed in current list
@@ -282,7 +282,7 @@ Public Class MenuDataSaved
                     'no items found/selected
                     If listviewItems.Items.Count > 0 Then
                         icursor = listviewItems.Items.Count - 1
-                        listviewItems.Items(icursor).Selected = True
+                        listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
                     End If
                 End If

@@ -1,4 +1,4 @@
-Imports ADP400.functions.utils
+Imports ADP400.classmenu
 Public Class MenuMaintenance
     Dim presetmenuindex As Integer = 57
 

@@ -511,6 +511,10 @@ Module polsensor
 
     End Sub
 
+    'pol.polbufstatus: not empty once the buffer has filled
+    Public Enum polbufstatusitems As Byte
+        notempty = classPol.polbufstatuses.stable
+    End Enum
     Public Class classPol
         Public Enum statuses As Byte
             notready = 0
@@ -524,7 +528,19 @@ Module polsensor
             notset = 0
             blocked = 1
             unstable = 2
+            populating = unstable
             stable = 3
+        End Enum
+        'consts() index of a scale
+        Public Enum enumconst
+            ymax = 1
+        End Enum
+        'method scaleequation
+        Public Enum enumscaleequation
+            scaleequation2 = 2
+            scaleequation104 = 104
+            scaleequation109 = 109
+            scaleequation110 = 110
         End Enum
 
         Public polbuf As Integer

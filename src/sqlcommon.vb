@@ -1,9 +1,9 @@
 Imports System.IO
 Imports System.Data.SqlServerCe
 
-Public Module sqlcommon
+Public NotInheritable Class sqlcommon
 
-    Public Function DB_Create(ByVal filename As String, ByVal password As String) As Boolean
+    Public Shared Function DB_Create(ByVal filename As String, ByVal password As String) As Boolean
         Dim sql_conn_string As String
         Dim engine As SqlCeEngine
         Dim ret As Boolean = True
@@ -19,7 +19,7 @@ Public Module sqlcommon
         Return (ret)
     End Function
 
-    Public Function DB_Open(ByRef sql_connection As SqlCeConnection, ByVal TrueFalse As Boolean, Optional ByVal filename As String = "", Optional ByVal password As String = "") As Boolean
+    Public Shared Function DB_Open(ByRef sql_connection As SqlCeConnection, ByVal TrueFalse As Boolean, Optional ByVal filename As String = "", Optional ByVal password As String = "") As Boolean
         Dim sql_conn_string As String
         If TrueFalse = False Then
             If (sql_connection.State = ConnectionState.Open) Then
@@ -45,7 +45,7 @@ Public Module sqlcommon
     End Function
 
 
-    Public Function Get_Text_Generic(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef result As String) As Integer
+    Public Shared Function Get_Text_Generic(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef result As String) As Integer
         Dim reader As System.Data.Common.DbDataReader
         Dim ret As Integer
         Dim column_count As Integer = 1
@@ -79,7 +79,7 @@ Public Module sqlcommon
         Return (ret)
     End Function
 
-    Public Function Set_Text_Generic(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef value As String) As Integer
+    Public Shared Function Set_Text_Generic(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef value As String) As Integer
         Dim result As Boolean
         sql_command.CommandText = "UPDATE " & table & " SET " & columnlist & "=" & value & " WHERE " & searchcondition
         sql_command.Connection = sql_connection
@@ -91,7 +91,7 @@ Public Module sqlcommon
         Return (result)
     End Function
 
-    Public Function Count(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal columnname As String, Optional ByVal where As String = "") As Long
+    Public Shared Function Count(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal columnname As String, Optional ByVal where As String = "") As Long
         Dim result As Long
         Dim reader As SqlCeDataReader
         If where <> "" Then where = " WHERE " & where
@@ -109,7 +109,7 @@ Public Module sqlcommon
         Return (result)
     End Function
 
-    Public Function Delete(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal where As String) As Boolean
+    Public Shared Function Delete(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal where As String) As Boolean
         Dim result As Boolean
         sql_command.CommandText = "DELETE FROM " & tablename & " WHERE " & where
         sql_command.Connection = sql_connection
@@ -121,7 +121,7 @@ Public Module sqlcommon
         Return (result)
     End Function
 
-    Public Function Add_To_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal columnnames As String, ByVal values As String) As Boolean
+    Public Shared Function Add_To_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal columnnames As String, ByVal values As String) As Boolean
         Dim result As Boolean
         sql_command.CommandText = "INSERT INTO " & tablename & " (" & columnnames & ") VALUES (" & values & ")"
         sql_command.Connection = sql_connection
@@ -133,7 +133,7 @@ Public Module sqlcommon
         Return (result)
     End Function
 
-    Public Function Edit_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal setdata As String, ByVal wheredata As String) As Boolean
+    Public Shared Function Edit_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByVal setdata As String, ByVal wheredata As String) As Boolean
         Dim result As Boolean
         sql_command.CommandText = "UPDATE " & tablename & " SET " & setdata & " WHERE " & wheredata
         sql_command.Connection = sql_connection
@@ -145,7 +145,7 @@ Public Module sqlcommon
         Return (result)
     End Function
 
-    Public Function Get_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByRef array(,) As String, ByRef cols As Integer, ByRef rows As Integer, Optional ByVal orderby As String = "", Optional ByVal colorder As String = "*", Optional ByVal where As String = "") As Boolean
+    Public Shared Function Get_Table(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal tablename As String, ByRef array(,) As String, ByRef cols As Integer, ByRef rows As Integer, Optional ByVal orderby As String = "", Optional ByVal colorder As String = "*", Optional ByVal where As String = "") As Boolean
         Dim col As Integer
         Dim row As Integer
         Dim Reader As System.Data.Common.DbDataReader = Nothing
@@ -185,4 +185,4 @@ Public Module sqlcommon
     End Function
 
 
-End Module
+End Class

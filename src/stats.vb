@@ -168,7 +168,7 @@ Friend Module stats
         End Sub
 
 
-        Public Sub recordkey(ByVal keycode As System.Windows.Forms.Keys, ByVal held As statskeyheld)
+        Public Sub recordkey(ByVal keycode As System.Windows.Forms.Keys, Optional ByVal held As statskeyheld = statskeyheld.notheld)
             'record number keys as well as arrows
 
             If ((globals.config.service.statsmode And 2) <> 0) Then
@@ -197,7 +197,7 @@ Friend Module stats
             End If
         End Sub
 
-        Public Sub recordkeypress(ByVal key As Windows.Forms.KeyPressEventArgs, ByVal held As statskeyheld)
+        Public Sub recordkeypress(ByVal key As Windows.Forms.KeyPressEventArgs, Optional ByVal held As statskeyheld = statskeyheld.notheld)
             If ((globals.config.service.statsmode And 2) <> 0) Then
                 Dim keys As statskeys
                 Dim ky As Char = key.KeyChar

@@ -3,6 +3,10 @@ Option Explicit On
 Imports Microsoft.WindowsCE.Forms
 Imports System.Data.SqlServerCe
 Public Structure structlang
+    'keyrefs() indexes
+    Public Enum langitem
+        oklower = 16
+    End Enum
     Public Const lang_en = 0
     Public Const lang_fr = 1
     Public Const lang_es = 2

@@ -24,3 +24,25 @@ Public Module TestEnv
         Environment.CurrentDirectory = AppFolder
     End Sub
 End Module
+
+' The serial device simulator (stubs/DeviceSim) on the app folder's COM links, stopped on Dispose.
+Public Class DeviceSim
+    Implements IDisposable
+    Public ReadOnly Proc As Process
+
+    Public Sub New()
+        Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(RepoRoot(), "stubs/DeviceSim/bin/Debug/net48/DeviceSim.exe") & """ " & AppFolder)
+        psi.UseShellExecute = False
+        psi.RedirectStandardInput = True
+        Proc = Process.Start(psi)
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do Until IO.File.Exists(AppFolder & "/COM3") Or sw.ElapsedMilliseconds > 10000
+            Threading.Thread.Sleep(100)
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Proc.HasExited Then Proc.Kill()
+        Proc.WaitForExit()
+    End Sub
+End Class

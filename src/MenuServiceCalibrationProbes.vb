@@ -1,0 +1,272 @@
+Public Class MenuServiceCalibrationProbes
+    'bitmaps'
+    Private headerbitmap As New Bitmap(480, headerheight)
+    'stats'
+    Private stats As New ADP400.stats.classStatsForm(Me.ToString())
+    ''' <summary>
+    ''' This graphics object is used for menu redraws outside Paint, after navigation and after each
+    ''' action.
+    ''' </summary>
+    Private g As Graphics = Me.CreateGraphics()
+    Private WithEvents timerIdleExit As New Timer
+    Private changed As Boolean
+    ''' <summary>
+    ''' Set by the caller before each show: True only shows the probes (diagnostics), False also
+    ''' lets the scale factor of each probe be set (service calibration).
+    ''' </summary>
+    Public disablesettings As Boolean
+    Public buttonheld As Boolean
+
+#Region "Menu Housekeeping"
+    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
+        Me.BackColor = backgroundcolour
+        changed = False
+        setuptext(True)
+        screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    ''' <summary>
+    ''' Each probe shows its temperature now and its scale factor (20000 leaves the probe
+    ''' unchanged). The values are refreshed with the header every second.
+    ''' </summary>
+    Sub menuupdate()
+        For i As Integer = 0 To 3
+            menus.item(i).value = tec.teccontrol.tempdegc(i).ToString("0.00") & "°C (" & tec.tempconsts.scalefactor(i).ToString & ")"
+        Next
+    End Sub
+
+    Sub menuactions()
+        ' Both timers stay off while an item is handled so that a modal dialog opened below cannot
+        ' be interrupted by a header redraw or by the idle exit calling back into this method.
+        timerUpdateHeader.Enabled = False
+        timerIdleExit.Enabled = False
+
+        If (menus.item(menus.curpos).flags And 4) = 0 Then
+            If (menus.action And classmenu.menuaction.selected) Then
+                Select Case menus.curpos
+                    Case 0 To 3
+                        ' The scale factor trims the probe resistance from 0.95 (0) to 1.05
+                        ' (40000) times.
+                        If Not disablesettings Then
+                            If numin.showdialoglimitedrange(menus.title, menus.item(menus.curpos).name, tec.tempconsts.scalefactor(menus.curpos), 0, "", classnumin.states.blank, classnumin.states.blank, 0, 40000, False) = DialogResult.OK Then
+                                changed = True
+                            End If
+                        End If
+                    Case 4
+                        MenuServiceCalibrationProbesGraph.ShowDialog()
+                End Select
+                menus.action = classmenu.menuaction.none
+            ElseIf (menus.action And (classmenu.menuaction.left Or classmenu.menuaction.right)) Then
+                menus.action = classmenu.menuaction.none
+            End If
+        End If
+
+        'process menu actions'
+        If (menus.action And classmenu.menuaction.quit) Or menus.quittomeasurementdisplay Then
+            menus.action = classmenu.menuaction.quit
+            If changed Then
+                tec.tempconsts.save()
+                syslog.add(classsyslog.types.settings, "Temperature probe scale factors changed.")
+            End If
+            MyBase.DialogResult = Windows.Forms.DialogResult.Cancel
+        End If
+
+        'update display'
+        If menus.action <> classmenu.menuaction.quit Then
+            setuptext()
+            screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
+            menus.drawmenu(g)
+            timerUpdateHeader.Enabled = True
+            menus.kickIdleExit(timerIdleExit)
+        End If
+    End Sub
+
+    Sub setuptext(Optional ByVal init As Boolean = False)
+        If init Then menus.clear(True)
+
+        menus.title = "Temperature Probes"
+        menus.item(0).setup("Prism", 1, "")
+        menus.item(1).setup("Ambient", 1, "")
+        menus.item(2).setup("Spare 1", 1, "")
+        menus.item(3).setup("Spare 2", 1, "")
+        menus.item(4).setup("Graph", 0, "")
+        menus.count = 5
+        labTitle.Font = stdfont
+        labTitle.Text = menus.title
+        menuupdate()
+    End Sub
+
+    ''' <summary>
+    ''' The key is passed to the menu, which may set an action. menuactions runs only when one is
+    ''' pending.
+    ''' </summary>
+    Private Sub menu_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+        stats.recordkeypress(e, ADP400.stats.statskeyheld.notheld)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_KeyPress(sender, e)
+        If menus.action Then menuactions()
+    End Sub
+
+    ''' <summary>
+    ''' Key-down only highlights the matching soft key. The action runs on key-up through the
+    ''' MouseUp and Click handlers. Nothing is passed as the mouse arguments because those handlers
+    ''' never read them.
+    ''' </summary>
+    Private Sub menu_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+        menus.kickIdleExit(timerIdleExit)
+        Select Case e.KeyCode
+            Case Keys.F1, Keys.Escape : picboxSoftA_MouseDown(sender, Nothing)
+            Case Keys.F2, Keys.Up : picboxSoftB_MouseDown(sender, Nothing)
+            Case Keys.F3, Keys.Down : picboxSoftC_MouseDown(sender, Nothing)
+            Case Keys.F4, Keys.Enter : picboxSoftD_MouseDown(sender, Nothing)
+        End Select
+    End Sub
+
+    Private Sub menu_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+        ' While buttonheld is set, the next key-up is swallowed and the flag is cleared, so
+        ' releasing a held key does not also trigger a normal press.
+        If buttonheld = False Then
+            stats.recordkey(e.KeyCode, ADP400.stats.statskeyheld.notheld)
+            Select Case e.KeyCode
+                Case Keys.F1, Keys.Escape : picboxSoftA_MouseUp(sender, Nothing)
+                Case Keys.F2, Keys.Up : picboxSoftB_MouseUp(sender, Nothing)
+                Case Keys.F3, Keys.Down : picboxSoftC_MouseUp(sender, Nothing)
+                Case Keys.F4, Keys.Enter : picboxSoftD_MouseUp(sender, Nothing)
+                Case Keys.Left
+                    ' Left and right only act on items carrying the matching flag.
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.roleft) Then
+                        menus.action = classmenu.menuaction.left
+                        menuactions()
+                    End If
+                Case Keys.Right
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.roright) Then
+                        menus.action = classmenu.menuaction.right
+                        menuactions()
+                    End If
+            End Select
+        Else
+            buttonheld = False
+        End If
+    End Sub
+
+    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+        ' A full repaint clears the form and then draws both the frame and the menu, because the
+        ' menu is also drawn directly through g.
+        e.Graphics.Clear(Me.BackColor)
+        drawmenuframe(e.Graphics, True)
+        menus.drawmenu(e.Graphics)
+    End Sub
+
+    Private Sub menu_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        ' Key statistics gathered on this screen are saved when the form closes.
+        stats.save()
+    End Sub
+#End Region
+
+#Region "Menu Buttons"
+    ''' <summary>
+    ''' Soft key A always quits, whichever item is selected.
+    ''' </summary>
+    Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.action = classmenu.menuaction.quit
+        menuactions()
+    End Sub
+
+    Private Sub picboxSoftB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_Up()
+        menus.drawmenu(g)
+    End Sub
+
+    Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_Down()
+        menus.drawmenu(g)
+    End Sub
+
+    Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.action = classmenu.menuaction.selected
+        menuactions()
+    End Sub
+
+    Friend Sub picboxSoftA_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftA.BackColor = COLOUR_BUTTON_A_DOWN
+    End Sub
+
+    Friend Sub picboxSoftA_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseUp
+        picboxSoftA.BackColor = COLOUR_BUTTON_A_UP
+        picboxSoftA_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftA_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftA.Paint
+        drawbutton(lang.keyrefs(1), e.Graphics, picboxSoftA, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftB_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftB.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftB.BackColor = COLOUR_BUTTON_B_DOWN
+    End Sub
+
+    Private Sub picboxSoftB_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftB.MouseUp
+        picboxSoftB.BackColor = COLOUR_BUTTON_B_UP
+        picboxSoftB_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftB_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftB.Paint
+        drawbutton(lang.keyrefs(6), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftC_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftC.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftC.BackColor = COLOUR_BUTTON_C_DOWN
+    End Sub
+
+    Private Sub picboxSoftC_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftC.MouseUp
+        picboxSoftC.BackColor = COLOUR_BUTTON_C_UP
+        picboxSoftC_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftC_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftC.Paint
+        drawbutton(lang.keyrefs(7), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftD_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftD.BackColor = COLOUR_BUTTON_D_DOWN
+    End Sub
+
+    Private Sub picboxSoftD_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseUp
+        picboxSoftD.BackColor = COLOUR_BUTTON_D_UP
+        picboxSoftD_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
+        drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' This runs every second, as set in the designer, and redraws the header image and the
+    ''' probe values.
+    ''' </summary>
+    Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
+        drawHeader(headerbitmap, labTitle.Text, False, False)
+        picboxHeaderInfo.Image = headerbitmap
+        menuupdate()
+        menus.drawmenu(g)
+    End Sub
+
+    ''' <summary>
+    ''' The idle exit is routed through menuactions so it follows the same quit path as a key press.
+    ''' </summary>
+    Private Sub timerIdleExit_Tick(sender As Object, e As EventArgs) Handles timerIdleExit.Tick
+        menus.actionIdleExit()
+        menuactions()
+    End Sub
+ 
+End Class

@@ -1,0 +1,291 @@
+Public Class MenuSetupRecordingTrace
+    'bitmaps'
+    Private headerbitmap As New Bitmap(480, headerheight)
+    'stats'
+    Private stats As New ADP400.stats.classStatsForm(Me.ToString())
+    ''' <summary>
+    ''' This graphics object is used for menu redraws outside Paint, after navigation and after each
+    ''' action.
+    ''' </summary>
+    Private g As Graphics = Me.CreateGraphics()
+    Private WithEvents timerIdleExit As New Timer
+    ''' <summary>
+    ''' First lang.values entries of the batch modes (5 entries, glp.batch 0 to 4: off, number
+    ''' keeping the last, next number, text, date and counter) and of the operator modes (4
+    ''' entries, glp.loguser 0 to 3: off, number, name, logged-in user), in the order getBatchData
+    ''' and getOperatorData test them.
+    ''' </summary>
+    Private Const VALUESBATCH As Integer = 187
+    Private Const VALUESOPERATOR As Integer = 192
+    Private backupglp As New classconfig.classglp
+    Public buttonheld As Boolean
+
+#Region "Menu Housekeeping"
+    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
+        Me.BackColor = backgroundcolour
+        ' This copy is compared at exit to decide whether to save and log.
+        config.glp.copycontents(backupglp)
+        setuptext(True)
+        screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
+        timerUpdateHeader.Enabled = True
+        menus.setupIdleExit(timerIdleExit, 0)
+    End Sub
+
+    Sub menuupdate()
+        menus.item(0).value = lang.values(VALUESBATCH + config.glp.batch)
+        menus.item(1).value = lang.values(VALUESOPERATOR + config.glp.loguser)
+        menus.item(2).value = config.glp.instrlocation
+    End Sub
+
+    Sub menuactions()
+        ' Both timers stay off while an item is handled so that a modal dialog opened below cannot
+        ' be interrupted by a header redraw or by the idle exit calling back into this method.
+        timerUpdateHeader.Enabled = False
+        timerIdleExit.Enabled = False
+
+        If (menus.item(menus.curpos).flags And classmenu.menuitemflags.disabled) = 0 Then
+            If (menus.action And classmenu.menuaction.selected) Then
+                Select Case menus.curpos
+                    Case 0 'batch / sample id'
+                        alist.autolist(config.glp.batch, menus.item(0).name, VALUESBATCH, 5)
+                        ' With the id asked for, its caption is offered next. The caption keeps
+                        ' its closing colon, which the screens and reports trim where they need.
+                        If alist.action = classalist.actionresult.selected And config.glp.batch <> 0 Then
+                            alphain.title = menus.title
+                            alphain.caption = config.glp.sampleidcaption
+                            alphain.text = trimendofstring(config.glp.sampleidcaption, 1)
+                            alphain.allowcase = True
+                            alphain.maxtextlen = 20
+                            alphain.note = ""
+                            alphain.showdialog()
+                            If alphain.action = classalphain.alphainaction.enter Then
+                                config.glp.sampleidcaption = alphain.text & ":"
+                            End If
+                        End If
+                    Case 1 'operator'
+                        alist.autolist(config.glp.loguser, menus.item(1).name, VALUESOPERATOR, 4)
+                    Case 2 'location'
+                        alphain.title = menus.title
+                        alphain.caption = menus.item(2).name & ":"
+                        alphain.text = config.glp.instrlocation
+                        alphain.allowcase = True
+                        alphain.maxtextlen = 24
+                        alphain.note = ""
+                        alphain.showdialog()
+                        If alphain.action = classalphain.alphainaction.enter Then
+                            config.glp.instrlocation = alphain.text
+                        End If
+                End Select
+                menus.action = classmenu.menuaction.none
+            ElseIf (menus.action And (classmenu.menuaction.left Or classmenu.menuaction.right)) Then
+                menus.action = classmenu.menuaction.none
+            End If
+        End If
+
+        'process menu actions'
+        If (menus.action And classmenu.menuaction.quit) Or menus.quittomeasurementdisplay Then
+            menus.action = classmenu.menuaction.quit
+            ' Settings are saved and logged only when they differ from the copy taken at load.
+            If config.glp.different(backupglp) Then
+                config.glp.save()
+                syslog.add(classsyslog.types.settings, "Traceability settings changed.")
+            End If
+            MyBase.DialogResult = Windows.Forms.DialogResult.Cancel
+        End If
+
+        'update display'
+        If menus.action <> classmenu.menuaction.quit Then
+            setuptext()
+            screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
+            menus.drawmenu(g)
+            timerUpdateHeader.Enabled = True
+            menus.kickIdleExit(timerIdleExit)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' init clears the menu first, so it is only passed on load. The first item is named by the
+    ''' user-defined id caption, so items are handled by position.
+    ''' </summary>
+    Sub setuptext(Optional ByVal init As Boolean = False)
+        If init Then menus.clear(True)
+
+        menus.title = lang.names(34)
+        menus.item(0).setup(trimendofstring(config.glp.sampleidcaption, 1), 1, "")
+        menus.item(1).setup(trimendofstring(lang.names(71), 1), 1, "")
+        menus.item(2).setup(lang.names(389), 1, "")
+        menus.count = 3
+        labTitle.Font = stdfont
+        labTitle.Text = menus.title
+        menuupdate()
+    End Sub
+
+    ''' <summary>
+    ''' The key is passed to the menu, which may set an action. menuactions runs only when one is
+    ''' pending.
+    ''' </summary>
+    Private Sub menu_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+        stats.recordkeypress(e, ADP400.stats.statskeyheld.notheld)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_KeyPress(sender, e)
+        If menus.action Then menuactions()
+    End Sub
+
+    ''' <summary>
+    ''' Key-down only highlights the matching soft key. The action runs on key-up through the
+    ''' MouseUp and Click handlers. Nothing is passed as the mouse arguments because those handlers
+    ''' never read them.
+    ''' </summary>
+    Private Sub menu_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+        menus.kickIdleExit(timerIdleExit)
+        Select Case e.KeyCode
+            Case Keys.F1, Keys.Escape : picboxSoftA_MouseDown(sender, Nothing)
+            Case Keys.F2, Keys.Up : picboxSoftB_MouseDown(sender, Nothing)
+            Case Keys.F3, Keys.Down : picboxSoftC_MouseDown(sender, Nothing)
+            Case Keys.F4, Keys.Enter : picboxSoftD_MouseDown(sender, Nothing)
+        End Select
+    End Sub
+
+    Private Sub menu_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+        ' While buttonheld is set, the next key-up is swallowed and the flag is cleared, so
+        ' releasing a held key does not also trigger a normal press.
+        If buttonheld = False Then
+            stats.recordkey(e.KeyCode, ADP400.stats.statskeyheld.notheld)
+            Select Case e.KeyCode
+                Case Keys.F1, Keys.Escape : picboxSoftA_MouseUp(sender, Nothing)
+                Case Keys.F2, Keys.Up : picboxSoftB_MouseUp(sender, Nothing)
+                Case Keys.F3, Keys.Down : picboxSoftC_MouseUp(sender, Nothing)
+                Case Keys.F4, Keys.Enter : picboxSoftD_MouseUp(sender, Nothing)
+                Case Keys.Left
+                    ' Left and right only act on items carrying the matching flag.
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.roleft) Then
+                        menus.action = classmenu.menuaction.left
+                        menuactions()
+                    End If
+                Case Keys.Right
+                    If (menus.item(menus.curpos).flags And classmenu.menuitemflags.roright) Then
+                        menus.action = classmenu.menuaction.right
+                        menuactions()
+                    End If
+            End Select
+        Else
+            buttonheld = False
+        End If
+    End Sub
+
+    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+        ' A full repaint clears the form and then draws both the frame and the menu, because the
+        ' menu is also drawn directly through g.
+        e.Graphics.Clear(Me.BackColor)
+        drawmenuframe(e.Graphics, True)
+        menus.drawmenu(e.Graphics)
+    End Sub
+
+    Private Sub menu_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        ' Key statistics gathered on this screen are saved when the form closes.
+        stats.save()
+    End Sub
+#End Region
+
+#Region "Menu Buttons"
+    ''' <summary>
+    ''' Soft key A always quits, whichever item is selected.
+    ''' </summary>
+    Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.action = classmenu.menuaction.quit
+        menuactions()
+    End Sub
+
+    Private Sub picboxSoftB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_Up()
+        menus.drawmenu(g)
+    End Sub
+
+    Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.kickIdleExit(timerIdleExit)
+        menus.Menu_Down()
+        menus.drawmenu(g)
+    End Sub
+
+    Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        menus.action = classmenu.menuaction.selected
+        menuactions()
+    End Sub
+
+    Friend Sub picboxSoftA_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftA.BackColor = COLOUR_BUTTON_A_DOWN
+    End Sub
+
+    Friend Sub picboxSoftA_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseUp
+        picboxSoftA.BackColor = COLOUR_BUTTON_A_UP
+        picboxSoftA_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftA_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftA.Paint
+        drawbutton(lang.keyrefs(1), e.Graphics, picboxSoftA, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftB_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftB.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftB.BackColor = COLOUR_BUTTON_B_DOWN
+    End Sub
+
+    Private Sub picboxSoftB_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftB.MouseUp
+        picboxSoftB.BackColor = COLOUR_BUTTON_B_UP
+        picboxSoftB_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftB_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftB.Paint
+        drawbutton(lang.keyrefs(6), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftC_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftC.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftC.BackColor = COLOUR_BUTTON_C_DOWN
+    End Sub
+
+    Private Sub picboxSoftC_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftC.MouseUp
+        picboxSoftC.BackColor = COLOUR_BUTTON_C_UP
+        picboxSoftC_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftC_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftC.Paint
+        drawbutton(lang.keyrefs(7), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+    Private Sub picboxSoftD_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseDown
+        menus.kickIdleExit(timerIdleExit)
+        picboxSoftD.BackColor = COLOUR_BUTTON_D_DOWN
+    End Sub
+
+    Private Sub picboxSoftD_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseUp
+        picboxSoftD.BackColor = COLOUR_BUTTON_D_UP
+        picboxSoftD_Click(sender, e)
+    End Sub
+
+    Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
+        drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' This runs every second, as set in the designer, and redraws the header image.
+    ''' </summary>
+    Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
+        drawHeader(headerbitmap, labTitle.Text, False, False)
+        picboxHeaderInfo.Image = headerbitmap
+    End Sub
+
+    ''' <summary>
+    ''' The idle exit is routed through menuactions so it follows the same quit path as a key press.
+    ''' </summary>
+    Private Sub timerIdleExit_Tick(sender As Object, e As EventArgs) Handles timerIdleExit.Tick
+        menus.actionIdleExit()
+        menuactions()
+    End Sub
+ 
+End Class

@@ -1,0 +1,133 @@
+' Tests of the instrument configuration (classconfig, CONFIG.SDF) and of the number entry range
+' check (classnumin), through the program's own code.
+Imports System.Reflection
+
+Public Class ConfigTests
+
+    Public Sub New()
+        LayDatabases("CONFIG.SDF")
+    End Sub
+
+    <Fact>
+    Public Sub SavedSettingIsThereAfterReload()
+        config.record.multiinterval = 45
+        config.syslogopts.filter.user = "bob"
+        config.record.save()
+        config.syslogopts.save()
+        config.record.multiinterval = 10
+        config.syslogopts.filter.user = ""
+        config.loadfromdatabase()
+        Assert.Equal(45, config.record.multiinterval)
+        Assert.Equal("bob", config.syslogopts.filter.user)
+    End Sub
+
+    <Fact>
+    Public Sub MissingRowLoadsTheDefaultAndIsWritten()
+        config.temp.ticktol = 0.4!
+        config.loadfromdatabase()
+        Assert.Equal(0.2!, config.temp.ticktol)
+        Dim ticktol As Single = 0
+        SQL.DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "")
+        Assert.True(config.Load_Config_Item("temp_ticktol", ticktol, "9"))
+        SQL.DB_Open(False)
+        Assert.Equal(0.2!, ticktol)
+    End Sub
+
+    <Fact>
+    Public Sub LoadConfigItemReadsTheStoredTypedValue()
+        Dim ip As Net.IPAddress = Nothing
+        Dim pinlength As Byte = 0
+        SQL.DB_Open(True, "\SDMemory\ADP400\Databases\CONFIG.SDF", "")
+        Assert.True(config.Load_Config_Item("users_netauthserverip", ip, "10.0.0.1"))
+        Assert.True(config.Load_Config_Item("users_pinlength", pinlength, "8"))
+        SQL.DB_Open(False)
+        Assert.Equal("127.0.0.1", ip.ToString)
+        Assert.Equal(CByte(3), pinlength)
+    End Sub
+
+    ' As a screen does: back the group up on entry, change it, restore it on quit.
+    <Fact>
+    Public Sub GroupIsRestoredOnQuit()
+        Dim backup As New classconfig.classlogoptions(config.savedresultsopts.name)
+        config.savedresultsopts.copycontents(backup)
+        config.savedresultsopts.format = classconfig.classlogoptions.formats.pdf
+        config.savedresultsopts.filter.batch = "B12"
+        Assert.True(config.savedresultsopts.different(backup))
+        backup.copycontents(config.savedresultsopts)
+        Assert.False(config.savedresultsopts.different(backup))
+        Assert.Equal(CByte(classconfig.classlogoptions.formats.csv), config.savedresultsopts.format)
+        Assert.Equal("", config.savedresultsopts.filter.batch)
+        Assert.False(config.savedresultsopts.filter.isfiltered)
+    End Sub
+
+    <Fact>
+    Public Sub BackupReminderFollowsTheSchedule()
+        Dim reminder As New Date(2000, 1, 1)
+        config.calc_filterreminder(reminder, New Date(2026, 3, 10), classconfig.classmaint.backupschedules.weekly)
+        Assert.Equal(New Date(2026, 3, 17), reminder)
+        config.calc_filterreminder(reminder, New Date(2026, 1, 31), classconfig.classmaint.backupschedules.none)
+        Assert.Equal(New Date(2026, 3, 17), reminder)
+    End Sub
+
+    ' The entry form is driven from a timer: D (enter) on the entry, OK on the message, then A (quit).
+    <Fact>
+    Public Sub NumberOutsideTheRangeIsRefused()
+        lang.loadlanguage("ENGLISH")
+        Dim entered As Integer = 500
+        Dim popups As Integer = 0, entries As Integer = 0
+        Dim driver As New Timer With {.Interval = 200}
+        AddHandler driver.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        If TypeOf f Is frmOBDAREX_Msgpopup AndAlso f.Visible Then
+                                            popups += 1
+                                            f.DialogResult = DialogResult.OK
+                                            Exit Sub
+                                        End If
+                                    Next
+                                    For Each f As Form In Application.OpenForms
+                                        If TypeOf f Is frmOBDAREX_NumericalEntry AndAlso f.Visible Then
+                                            entries += 1
+                                            Dim key As String = If(entries = 1, "picboxSoftD_Click", "picboxSoftA_Click")
+                                            f.GetType.GetMethod(key, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        driver.Start()
+        Dim result As DialogResult = numin.showdialoglimitedrange("Interval", "Value:", entered, 0, "", classnumin.states.blank, classnumin.states.blank, 0, 365, False)
+        driver.Stop()
+        Assert.Equal(1, popups)
+        Assert.Equal(2, entries)
+        Assert.Equal(classnumin.actionresults.quit, numin.action)
+        Assert.Equal(DialogResult.Cancel, result)
+        Assert.Equal(500, entered)
+    End Sub
+
+    ' chronyd serves the time on 127.0.0.1:123 without touching this machine's clock (-x).
+    <Fact>
+    Public Sub ClockSyncAsksTheTimeServer()
+        Dim conf As String = IO.Path.Combine(IO.Path.GetTempPath(), "adp400-chrony.conf")
+        IO.File.WriteAllText(conf, "bindaddress 127.0.0.1" & vbLf & "port 123" & vbLf & "allow 127.0.0.1" & vbLf &
+                             "local stratum 10" & vbLf & "cmdport 0" & vbLf & "pidfile " & conf & ".pid" & vbLf)
+        Dim chronyd As Process = Process.Start(New ProcessStartInfo("chronyd", "-x -d -u root -f " & conf) With {.UseShellExecute = False, .RedirectStandardError = True})
+        Try
+            config.datetime.timeserver = "127.0.0.1"
+            config.datetime.localtimeoffset = TimeSpan.FromHours(2)
+            config.datetime.summertime = 1
+            Dim networktime As Date = Nothing
+            Dim waited As New Stopwatch
+            waited.Start()
+            Do
+                config.datetime.syncroniseclocktonetwork(classconfig.classdatetime.enumsyncclockmode.sync_auto, networktime)
+                If networktime = Nothing Then Threading.Thread.Sleep(200)
+            Loop While networktime = Nothing And waited.ElapsedMilliseconds < 10000
+            Assert.InRange((networktime - Date.UtcNow.AddHours(3)).TotalSeconds, -5, 5)
+        Finally
+            If Not chronyd.HasExited Then chronyd.Kill()
+            config.datetime.timeserver = ""
+            config.datetime.localtimeoffset = TimeSpan.Zero
+            config.datetime.summertime = 0
+        End Try
+    End Sub
+
+End Class
