@@ -19,7 +19,7 @@ Partial Public Class frmMeasurementDisplay
     'purpose: to decide which screen to draw
     Public Sub drawMeasDisp(ByRef g As Graphics, Optional ByVal _redrawheader As Boolean = True)
         Dim sensor As Integer
-
+        gmeasbuff = Graphics.FromImage(bmmeasbuff) 'the std and stabilising draws dispose it
         If _redrawheader Then redrawheader()
 
         If autozero <> enumAutoZeroPol.apply Then

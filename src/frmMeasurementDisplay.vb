@@ -221,6 +221,7 @@ Partial Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub frmMeasurementDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        gform = Me.CreateGraphics()   'the field's was made before the form had its size
         polsensor.pol.start()   'measurement thread
         globals.measurementdisplayactive = True
         setsoftkeybackcolour()

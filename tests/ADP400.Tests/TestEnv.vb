@@ -34,11 +34,19 @@ Public Class DeviceSim
         Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(RepoRoot(), "stubs/DeviceSim/bin/Debug/net48/DeviceSim.exe") & """ " & AppFolder)
         psi.UseShellExecute = False
         psi.RedirectStandardInput = True
+        psi.RedirectStandardOutput = True
         Proc = Process.Start(psi)
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do Until IO.File.Exists(AppFolder & "/COM3") Or sw.ElapsedMilliseconds > 10000
-            Threading.Thread.Sleep(100)
-        Loop
+        Dim line As String
+        Do
+            line = Proc.StandardOutput.ReadLine()
+        Loop Until line Is Nothing OrElse line = "DeviceSim: ready"
+    End Sub
+
+    ' A command as the README's control lines give it (rotation, tag).
+    Public Sub Send(ByVal line As String)
+        Proc.StandardInput.WriteLine(line)
+        Proc.StandardInput.Flush()
+        Proc.StandardOutput.ReadLine()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
