@@ -505,11 +505,12 @@ Public Class classconfig
         End Function
 
         ''' <summary>
-        ''' Summary shown in the options menu, e.g. "pdf > usb".
+        ''' Summary shown in the options menu: format and destination, in the words of the export
+        ''' options screen (MenuDataSavedOptionsExport), e.g. "pdf > usb".
         ''' </summary>
         Public ReadOnly Property outputstr() As String
             Get
-                Return {"csv", "pdf"}(format) & " > " & {"usb", "ftp"}(destination)
+                Return {lang.values(173), lang.values(118)}(format) & " > " & {lang.values(117), lang.values(175)}(destination)
             End Get
         End Property
 

@@ -771,8 +771,7 @@ Public Class classmenu
                 timerobject.Interval = users.keeploggedin * 1000   'idleexittimeout in seconds (milliseconds in timer object)
                 timerobject.Enabled = True
             Else
-                ' An Interval of 0 marks the timer as not set up, which kickIdleExit checks for.
-                timerobject.Interval = 0
+                ' A disabled timer is not set up, which kickIdleExit checks for.
                 timerobject.Enabled = False
             End If
         End If
@@ -789,9 +788,9 @@ Public Class classmenu
         ' don't do that if we are already on our way to measure
         If (menus.quittomeasurementdisplay = enumquittomeasdisplay.no) Then
             If (users.keeploggedin > 0) Or (users.protectionlevel = classusers.protectionlevels.cfr) Then
-                ' A zero Interval means the timer was never set up or was turned off, so it is set
+                ' A disabled timer was never set up or was turned off, so it is set
                 ' up here before the restart.
-                If (timerobject.Interval = 0) Then Call setupIdleExit(timerobject)
+                If Not timerobject.Enabled Then Call setupIdleExit(timerobject)
                 ' Disabling and re-enabling restarts the countdown from the full interval.
                 timerobject.Enabled = False
                 timerobject.Enabled = True

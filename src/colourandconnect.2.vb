@@ -344,8 +344,8 @@ Partial Module colourandconnect
 		End Function
 
 		Public Function clonefromfolder(ByVal _path As String) As Boolean
-			If File.Exists(_path + "config.sdf") Then
-				File.Copy(_path + "config.sdf", "\SDMemory\ADP400\Databases\config.sdf", True)
+			If File.Exists(_path + "CONFIG.SDF") Then
+				File.Copy(_path + "CONFIG.SDF", "\SDMemory\ADP400\Databases\CONFIG.SDF", True)
 				scales.loadfromdatabase()
 				tcs.loadfromdatabase()
 				methods.loadfromdatabase()
@@ -360,9 +360,9 @@ Partial Module colourandconnect
 
 		Public Function clonefoldercompatible(ByVal _path As String, ByVal sameserialno As Boolean) As Boolean
 			Dim _compatible As Boolean = False
-			If File.Exists(_path + "config.sdf") Then
+			If File.Exists(_path + "CONFIG.SDF") Then
 				If Not Directory.Exists("\SDMemory\ADP400\Temp") Then Directory.CreateDirectory("\SDMemory\ADP400\Temp")
-				File.Copy(_path + "config.sdf", "\SDMemory\ADP400\Temp\config.sdf", True)
+				File.Copy(_path + "CONFIG.SDF", "\SDMemory\ADP400\Temp\config.sdf", True)
 				_compatible = config.checkcompatibility("\SDMemory\ADP400\Temp\config.sdf", "DB_ACCESS_CODE_PLACEHOLDER", False)
 			End If
 			If _compatible Then

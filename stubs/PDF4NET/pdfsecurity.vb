@@ -11,6 +11,7 @@ Namespace O2S.Components.PDF4NET.Security
         Bits128 = 0
     End Enum
 
+    'RC4 with a 128-bit key is the only choice the program makes, so those two settings are not read
     Public Class PDFSecurityManager
         Public Property EncryptionAlgorithm As EncryptionAlgorithm
         Public Property KeySize As EncryptionKeySize

@@ -2,9 +2,12 @@
 ' through Mono.Data.Sqlite. Where SQLite differs, the command does what SQL Server Compact did:
 ' - a reader is read to the end at once (SqlCeDataReader), so one left open never blocks the next command;
 ' - text compares ignore case: a quoted literal or @parameter after =, <>, <, >, <= or >= gets COLLATE NOCASE;
+' - a literal holding a date and time in the culture's general format (Date.ToString) is written as
+'   'yyyy-MM-dd HH:mm:ss', so that it sorts and compares as the dates SQL Server Compact kept;
 ' - INFORMATION_SCHEMA.COLUMNS is answered from the tables' declared columns;
 ' - CREATE and ALTER return 0, and ALTER COLUMN (only ever a wider nvarchar) does nothing, SQLite
 '   keeping any length of text in any column.
+Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
@@ -12,7 +15,7 @@ Namespace System.Data.SqlServerCe
 
     Public Class SqlCeCommand
 
-        Private Shared ReadOnly comparedoperand As New Regex("((?:<>|!=|<=|>=|=|<|>)\s*)?(?:'(?:[^']|'')*'|@\w+)")
+        Private Shared ReadOnly comparedoperand As New Regex("((?:<>|!=|<=|>=|=|<|>)\s*)?('(?:[^']|'')*'|@\w+)")
         Private Shared ReadOnly informationschema As New Regex("\bINFORMATION_SCHEMA\.COLUMNS\b", RegexOptions.IgnoreCase)
         Private Const schemacolumns As String = "(SELECT m.name AS TABLE_NAME, p.name AS COLUMN_NAME, " & _
             "CASE WHEN p.type LIKE '%char(%' THEN CAST(substr(p.type, instr(p.type, '(') + 1) AS INTEGER) END AS CHARACTER_MAXIMUM_LENGTH " & _
@@ -42,7 +45,7 @@ Namespace System.Data.SqlServerCe
         End Function
 
         Private Function sqlitecommand() As SqliteCommand
-            Dim sql As String = comparedoperand.Replace(CommandText, AddressOf nocase)
+            Dim sql As String = comparedoperand.Replace(CommandText, AddressOf translate)
             sql = informationschema.Replace(sql, schemacolumns)
             Dim command As New SqliteCommand(sql, Connection.sqlite)
             For Each parameter As KeyValuePair(Of String, Object) In Parameters.items
@@ -51,9 +54,15 @@ Namespace System.Data.SqlServerCe
             Return command
         End Function
 
-        Private Shared Function nocase(ByVal operand As Match) As String
-            If operand.Groups(1).Success Then Return operand.Value & " COLLATE NOCASE"
-            Return operand.Value
+        Private Shared Function translate(ByVal operand As Match) As String
+            Dim text As String = operand.Groups(2).Value
+            Dim stamp As Date
+            If text.StartsWith("'") AndAlso Date.TryParseExact(text.Substring(1, text.Length - 2), _
+                    CultureInfo.CurrentCulture.DateTimeFormat.GetAllDateTimePatterns("G"c), CultureInfo.CurrentCulture, DateTimeStyles.None, stamp) Then
+                text = "'" & stamp.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
+            End If
+            If operand.Groups(1).Success Then Return operand.Groups(1).Value & text & " COLLATE NOCASE"
+            Return text
         End Function
 
     End Class

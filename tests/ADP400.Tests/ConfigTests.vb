@@ -50,14 +50,27 @@ Public Class ConfigTests
     Public Sub GroupIsRestoredOnQuit()
         Dim backup As New classconfig.classlogoptions(config.savedresultsopts.name)
         config.savedresultsopts.copycontents(backup)
-        config.savedresultsopts.format = classconfig.classlogoptions.formats.pdf
-        config.savedresultsopts.filter.batch = "B12"
+        Dim format As Byte = config.savedresultsopts.format
+        Dim batch As String = config.savedresultsopts.filter.batch
+        config.savedresultsopts.format = If(format = 0, 1, 0)
+        config.savedresultsopts.filter.batch = batch & "B12"
         Assert.True(config.savedresultsopts.different(backup))
         backup.copycontents(config.savedresultsopts)
         Assert.False(config.savedresultsopts.different(backup))
-        Assert.Equal(CByte(classconfig.classlogoptions.formats.csv), config.savedresultsopts.format)
-        Assert.Equal("", config.savedresultsopts.filter.batch)
-        Assert.False(config.savedresultsopts.filter.isfiltered)
+        Assert.Equal(format, config.savedresultsopts.format)
+        Assert.Equal(batch, config.savedresultsopts.filter.batch)
+    End Sub
+
+    ' A backup's config.sdf is taken only when its methods use the limits format this software reads.
+    <Fact>
+    Public Sub BackupConfigWithOtherMethodLimitsIsIncompatible()
+        Dim copy As String = "\SDMemory\ADP400\Temp\config.sdf"
+        IO.File.Copy("\SDMemory\ADP400\Databases\CONFIG.SDF", copy, True)
+        Assert.True(config.checkcompatibility(copy, "", False))
+        SQL.DB_Open(True, copy, "")
+        SQL.SQL_Execute("UPDATE methods SET limits='1;' WHERE i=1")
+        SQL.DB_Open(False)
+        Assert.False(config.checkcompatibility(copy, "", False))
     End Sub
 
     <Fact>
@@ -69,38 +82,56 @@ Public Class ConfigTests
         Assert.Equal(New Date(2026, 3, 17), reminder)
     End Sub
 
-    ' The entry form is driven from a timer: D (enter) on the entry, OK on the message, then A (quit).
-    <Fact>
-    Public Sub NumberOutsideTheRangeIsRefused()
-        lang.loadlanguage("ENGLISH")
-        Dim entered As Integer = 500
-        Dim popups As Integer = 0, entries As Integer = 0
+    ' Drives the entry form from a timer: each entry screen gets the next soft key of keys (D enter,
+    ' A quit), each message popup is closed with OK and counted.
+    Private Function EntryDriver(ByVal keys As String, ByVal popups As List(Of String)) As Timer
         Dim driver As New Timer With {.Interval = 200}
+        Dim entries As Integer = 0
         AddHandler driver.Tick, Sub()
                                     For Each f As Form In Application.OpenForms
                                         If TypeOf f Is frmOBDAREX_Msgpopup AndAlso f.Visible Then
-                                            popups += 1
+                                            popups.Add(msgpopup.message)
                                             f.DialogResult = DialogResult.OK
                                             Exit Sub
                                         End If
                                     Next
                                     For Each f As Form In Application.OpenForms
-                                        If TypeOf f Is frmOBDAREX_NumericalEntry AndAlso f.Visible Then
+                                        If TypeOf f Is frmOBDAREX_NumericalEntry AndAlso f.Visible AndAlso entries < keys.Length Then
                                             entries += 1
-                                            Dim key As String = If(entries = 1, "picboxSoftD_Click", "picboxSoftA_Click")
-                                            f.GetType.GetMethod(key, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})
+                                            f.GetType.GetMethod("picboxSoft" & keys(entries - 1) & "_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})
                                             Exit Sub
                                         End If
                                     Next
                                 End Sub
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
         driver.Start()
+        Return driver
+    End Function
+
+    <Fact>
+    Public Sub NumberOutsideTheRangeIsRefused()
+        Dim entered As Integer = 500
+        Dim popups As New List(Of String)
+        Dim driver As Timer = EntryDriver("DA", popups)
         Dim result As DialogResult = numin.showdialoglimitedrange("Interval", "Value:", entered, 0, "", classnumin.states.blank, classnumin.states.blank, 0, 365, False)
         driver.Stop()
-        Assert.Equal(1, popups)
-        Assert.Equal(2, entries)
+        Assert.Equal({"Value must be from 0 to 365."}, popups)
         Assert.Equal(classnumin.actionresults.quit, numin.action)
         Assert.Equal(DialogResult.Cancel, result)
         Assert.Equal(500, entered)
+    End Sub
+
+    <Fact>
+    Public Sub NumberInsideTheRangeIsTaken()
+        Dim entered As Single = 0.4!
+        Dim popups As New List(Of String)
+        Dim driver As Timer = EntryDriver("D", popups)
+        Dim result As DialogResult = numin.showdialoglimitedrange("Tolerance", "Value:", entered, 29, "", 2, 2, 0.2, 0.5, False)
+        driver.Stop()
+        Assert.Empty(popups)
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal(0.4!, entered)
     End Sub
 
     ' chronyd serves the time on 127.0.0.1:123 without touching this machine's clock (-x).

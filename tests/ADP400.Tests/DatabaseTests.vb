@@ -38,6 +38,21 @@ Public Class DatabaseTests
         Assert.False(log.load(2))
     End Sub
 
+    ' Event times are written as Date.ToString; the filter compares them with 'yyyy-MM-dd' bounds.
+    <Fact>
+    Public Sub EventsFilterByDate()
+        LayDatabases("syslog.sdf")
+        Dim log As New classsyslog
+        log.add(classsyslog.types.LOGENTRY_INFO, "tester", "today")
+        Dim filter As New classconfig.classlogoptions.classfilteroptions
+        filter.startdate = Today.AddDays(-1)
+        filter.enddate = Today
+        Assert.Equal(1L, log.count(filter))
+        filter.startdate = Today.AddDays(1)
+        filter.enddate = Today.AddDays(2)
+        Assert.Equal(0L, log.count(filter))
+    End Sub
+
     <Fact>
     Public Sub MethodAddedIsThereAfterReload()
         LayDatabases("CONFIG.SDF")

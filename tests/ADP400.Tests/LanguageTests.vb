@@ -48,6 +48,7 @@ Public Class LanguageTests
             Assert.False(String.IsNullOrEmpty(lang.titles(1)))
         Next
         Assert.Equal(10, lang.available("english").Split(",").Length)
+        lang.loadlanguage("ENGLISH")
         menus.presetmenu(41, New Label)
         Assert.Equal(4, menus.count)
     End Sub

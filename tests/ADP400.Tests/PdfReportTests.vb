@@ -26,10 +26,9 @@ Public Class PdfReportTests
         Next
         Dim filter As New classconfig.classlogoptions.classfilteroptions
         filter.order = classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst
-        Dim file As String = AppFolder & "/User/Exported/test/list.pdf"
-        System.IO.File.Delete(file)
+        If System.IO.Directory.Exists(AppFolder & "/User/Exported/test") Then System.IO.Directory.Delete(AppFolder & "/User/Exported/test", True)
         Assert.True(pdfoutput.outputsavedresultlist("list.pdf", Folder, New PictureBox, New PictureBox With {.Image = New Bitmap(70, 70)}, filter))
-        Return file
+        Return AppFolder & "/User/Exported/test/list.pdf"
     End Function
 
     ' The text shown on a page: the strings of its text operators, in the order they are drawn.

@@ -18,6 +18,7 @@ Public Class StartUpTests
             Dim active As Boolean = False
             AddHandler home.Shown, Sub()
                                        active = globals.measurementdisplayactive And polsensor.pol.updated
+                                       home.formLeaving()
                                        home.Close()
                                    End Sub
             home.ShowDialog()
