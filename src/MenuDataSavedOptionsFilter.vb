@@ -98,7 +98,7 @@ Public Class MenuDataSavedOptionsFilter
                             ' date.
                             If menus.curpos = 1 Then datevalue = .startdate Else datevalue = .enddate
                             If (menus.curpos = 1 And .startdate_isset()) Or (menus.curpos = 2 And .enddate_isset()) Then
-                                alist.autolistfromarray(selectedoption, menus.item(menus.curpos).name, New String() {lang.keyrefs(27) & " " & datevalue.ToString(config.datetime.dateformatstring(0)), lang.keyrefs(9)}, False)
+                                alist.autolistfromarray(selectedoption, menus.item(menus.curpos).name, New String() {lang.keyrefs(27) & " " & datevalue.ToString(config.datetime.currentdateformat()), lang.keyrefs(9)}, False)
                                 If alist.action <> classalist.actionresult.selected Then
                                     selectedoption = -1
                                 ElseIf selectedoption = 1 Then

@@ -57,7 +57,7 @@ Public Class MenuSetupRecordingPorts
                     Case 2 'LIMS address'
                         ipaddressin.address = config.record.limsipaddress
                         ipaddressin.title = lang.names(214)
-                        ipaddressin.caption = lang.names(370)
+                        ipaddressin.caption = lang.names(226) & ":"
                         ipaddressin.showdialog()
                         If ipaddressin.action = classipaddressin.ipaddressinaction.enter Then
                             config.record.limsipaddress = ipaddressin.address

@@ -1,4 +1,5 @@
-' Tests of the screens that the menus open: the date/time entry, the statistics of a statistics run.
+' Tests of the screens that the menus open: the saved-results filter, the date/time entry, the
+' statistics of a statistics run.
 ' The screens' own steps are called by name, as their key handlers call them.
 Imports System.Reflection
 
@@ -12,6 +13,23 @@ Public Class ScreenTests
         For Each c As Char In digits
             Run(entry, "typedigit", c)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub SampleIdFilterNarrowsTheSavedResults()
+        LayDatabases("results.sdf")
+        instrument.model = "ADP450"
+        For Each batch As String In {"B1", "B2", "B1"}
+            optics.result.batch = batch
+            optics.result.datenum = Now
+            optics.result.savetodatabase()
+        Next
+        ' The filter screen stores the sample id typed for it in filter.batch; the list counts
+        ' what the filter lets through.
+        Dim filter As New classconfig.classlogoptions.classfilteroptions
+        Assert.Equal(3L, MenuDataSaved.loadeditem.count(filter))
+        filter.batch = "B1"
+        Assert.Equal(2L, MenuDataSaved.loadeditem.count(filter))
     End Sub
 
     <Fact>
@@ -51,7 +69,7 @@ Public Class ScreenTests
         For Each r As Double In readings
             Dim m As New optics.classresult
             m.reading = r
-            m.numformat = &H10
+            m.numformat = &H13
             m.temp(0) = 20
             statresults.measurement(statresults.count) = m
             statresults.count += 1
