@@ -33,13 +33,14 @@ Public Class classpeltier
     End Property
 
     ' The block goes to the aim (time constant 5 s) while the controller's own PID runs (P),
-    ' else to what the fixed power gives; the prism follows the block (20 s).
+    ' else to what the fixed power gives; the prism follows the block (60 s: with a much faster
+    ' prism the program's outer loop, which corrects the aim from the prism's trend, oscillates).
     Private Sub update()
         Dim dt As Double = (DateTime.Now - lastupdate).TotalSeconds
         lastupdate = DateTime.Now
         Dim target As Double = If(auto, aim, ambient + power * 0.3)
         controller += (target - controller) * (1 - Math.Exp(-dt / 5))
-        prism += (controller - prism) * (1 - Math.Exp(-dt / 20))
+        prism += (controller - prism) * (1 - Math.Exp(-dt / 60))
     End Sub
 
     Private Shared Function f(ByVal value As Double, ByVal format As String) As String
