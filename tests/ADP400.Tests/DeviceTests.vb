@@ -4,43 +4,19 @@
 Public Class DeviceTests
     Implements IDisposable
 
-    Private sim As Process
+    Private sim As DeviceSim
 
     Public Sub New()
         Environment.CurrentDirectory = AppFolder
         IO.File.Delete(IO.Path.Combine(AppFolder, "devicesim.state"))
-        StartSim()
-    End Sub
-
-    ' Starts DeviceSim in the app folder (it links COM1, COM3 and COM4 there) and waits till it is ready.
-    Private Sub StartSim()
-        Dim exe As String = IO.Path.Combine(RepoRoot(), "stubs", "DeviceSim", "bin", "Debug", "net48", "DeviceSim.exe")
-        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & AppFolder)
-        psi.UseShellExecute = False
-        psi.RedirectStandardInput = True
-        psi.RedirectStandardOutput = True
-        sim = Process.Start(psi)
-        Dim line As String
-        Do
-            line = sim.StandardOutput.ReadLine()
-        Loop Until line Is Nothing OrElse line = "DeviceSim: ready"
-    End Sub
-
-    ' Sends a command to DeviceSim and waits till it has taken it.
-    Private Sub SimCommand(ByVal command As String)
-        sim.StandardInput.WriteLine(command)
-        Dim line As String
-        Do
-            line = sim.StandardOutput.ReadLine()
-        Loop Until line Is Nothing OrElse line = "DeviceSim: " & command
+        sim = New DeviceSim()
     End Sub
 
     Private Sub StopSim()
         For Each port As IO.Ports.SerialPort In {ComPol, ComPortTEC, ComRFID}
             If port IsNot Nothing AndAlso port.IsOpen Then port.Close()
         Next
-        sim.StandardInput.WriteLine("quit")
-        If Not sim.WaitForExit(5000) Then sim.Kill()
+        sim.Dispose()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -63,7 +39,7 @@ Public Class DeviceTests
     <Fact>
     Public Sub SensorReadingFollowsTheSampleRotation()
         SensorOn()
-        SimCommand("rotation 12.5")
+        sim.Send("rotation 12.5")
         Assert.True(pol.collect())
         Assert.Equal(12.5, pol.phaseavg, 3)
         Assert.True(pol.polbuf > 0)
@@ -72,12 +48,12 @@ Public Class DeviceTests
     <Fact>
     Public Sub LowLevelZeroZeroesTheSensorOutput()
         SensorOn()
-        SimCommand("rotation 5")
+        sim.Send("rotation 5")
         pol.collect()
         Assert.True(pol.lowlevelzero())
         pol.collect()
         Assert.Equal(0.0, pol.phaseavg, 3)
-        SimCommand("rotation 7.25")
+        sim.Send("rotation 7.25")
         pol.collect()
         Assert.Equal(2.25, pol.phaseavg, 3)
     End Sub
@@ -89,7 +65,7 @@ Public Class DeviceTests
         pol.collect()
         Threading.Thread.Sleep(600)
         Assert.True(pol.timerBufferCleared.ElapsedMilliseconds >= 600)
-        SimCommand("rotation 30")
+        sim.Send("rotation 30")
         pol.collect()
         Assert.True(pol.timerBufferCleared.ElapsedMilliseconds < 600)
     End Sub
@@ -105,7 +81,7 @@ Public Class DeviceTests
         optics.calib.wavconst = 0.0125
         sendpolcalib()
         StopSim()
-        StartSim()
+        sim = New DeviceSim()
         ComPol.Open()
         pol.getinfo()
         Assert.Equal("PA24680", pol.serial)
@@ -147,7 +123,7 @@ Public Class DeviceTests
     <Fact>
     Public Sub PresentedTagIsReadOnce()
         RFID_Com_Setup()
-        SimCommand("tag 0123456789")
+        sim.Send("tag 0123456789")
         Dim waited As Stopwatch = Stopwatch.StartNew()
         Do Until RFID_Com_Status() <> 0 OrElse waited.ElapsedMilliseconds > 3000
             Threading.Thread.Sleep(50)

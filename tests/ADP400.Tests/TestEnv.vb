@@ -42,15 +42,17 @@ Public Class DeviceSim
         Loop Until line Is Nothing OrElse line = "DeviceSim: ready"
     End Sub
 
-    ' A command as the README's control lines give it (rotation, tag).
-    Public Sub Send(ByVal line As String)
-        Proc.StandardInput.WriteLine(line)
-        Proc.StandardInput.Flush()
-        Proc.StandardOutput.ReadLine()
+    ' Sends a command (rotation, tag) and waits till the simulator has taken it.
+    Public Sub Send(ByVal command As String)
+        Proc.StandardInput.WriteLine(command)
+        Dim line As String
+        Do
+            line = Proc.StandardOutput.ReadLine()
+        Loop Until line Is Nothing OrElse line = "DeviceSim: " & command
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not Proc.HasExited Then Proc.Kill()
-        Proc.WaitForExit()
+        Proc.StandardInput.WriteLine("quit")
+        If Not Proc.WaitForExit(5000) Then Proc.Kill()
     End Sub
 End Class
