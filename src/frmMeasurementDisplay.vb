@@ -221,7 +221,6 @@ Partial Public Class frmMeasurementDisplay
     End Sub
 
     Private Sub frmMeasurementDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        gform = Me.CreateGraphics()   'the field's was made before the form had its size
         picboxHeaderInfo.SetBounds(0, 0, 480, headerheight)   'the header bitmap holds title and info
         labTitle.Visible = False
         polsensor.pol.start()   'measurement thread

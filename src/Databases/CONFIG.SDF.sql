@@ -1,12 +1,13 @@
 -- CONFIG.SDF: settings (config), methods, scales, temperature compensations (tcs), users and user types.
 -- Rows are the program's own factory defaults (classmethods/classscales/classtcs/classusers.initialise)
--- for an ADP model at 589 nm. Laid with: sqlite3 CONFIG.SDF < CONFIG.SDF.sql
+-- for an ADP model at 589 nm, its Peltier controlling the temperature (temp_mode 1). Laid with: sqlite3 CONFIG.SDF < CONFIG.SDF.sql
 CREATE TABLE config (lookup nvarchar(100) PRIMARY KEY, value nvarchar(255));
 INSERT INTO config (lookup, value) VALUES
   ('methods_usemethods', '0'),
   ('methods_selected', '0'),
   ('methods_hidenom', '0'),
   ('methods_selectmeth', '0'),
+  ('temp_mode', '1'),
   ('users_protectionlevel', '1'),
   ('users_selectiontype', '0'),
   ('users_pinlength', '3'),

@@ -1,6 +1,10 @@
-/* Stand-in for a serial port driver's modem-line ioctls on a pseudo-terminal: Mono 6.8's
- * SerialPort fails to open a pty because TIOCMGET/TIOCMSET/TIOCMBIS/TIOCMBIC return ENOTTY.
- * Loaded with LD_PRELOAD, it answers those as success (DSR, CTS and CD set). */
+/* Loaded with LD_PRELOAD, two stand-ins for what Windows CE gave the program and Mono 6.8 doesn't:
+ * - a serial port driver's modem-line ioctls on a pseudo-terminal: Mono's SerialPort fails to open
+ *   a pty because TIOCMGET/TIOCMSET/TIOCMBIS/TIOCMBIC return ENOTTY; answered as success (DSR, CTS
+ *   and CD set);
+ * - a window's graphics covering the instrument's whole 480x272 screen: the forms make their
+ *   Graphics (CreateGraphics) before they get their size, and Mono's libgdiplus fixes the cairo
+ *   surface at the window's size then (300x300), so later drawing right of x = 300 was lost. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <errno.h>
@@ -23,4 +27,11 @@ int ioctl(int fd, unsigned long req, ...)
         return 0;
     }
     return r;
+}
+
+void *cairo_xlib_surface_create(void *dpy, unsigned long drawable, void *visual, int width, int height)
+{
+    static void *(*real)(void *, unsigned long, void *, int, int);
+    if (!real) real = (void *(*)(void *, unsigned long, void *, int, int))dlsym(RTLD_NEXT, "cairo_xlib_surface_create");
+    return real(dpy, drawable, visual, width < 480 ? 480 : width, height < 272 ? 272 : height);
 }
