@@ -835,6 +835,7 @@ Partial Public Class frmMeasurementDisplay
         If menus.quittomeasurementdisplay <> classmenu.enumquittomeasdisplay.no Then users.logoutuser()
         swSinceReturned.Reset()
         swSinceReturned.Start()
+        Me.Focus()   'Mono without a window manager gives the keys back to no form when a dialog or menu closes
     End Sub
 
 
