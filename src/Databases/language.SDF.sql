@@ -363,7 +363,7 @@ INSERT INTO names (number, T044) VALUES
   (272, ''),
   (273, 'Report Printer'),
   (274, 'Reading:'),
-  (275, 'Results'),
+  (275, 'Tube'),
   (276, 'Sucrose:'),
   (277, ''),
   (278, 'Data'),
