@@ -405,7 +405,7 @@ Partial Module colourandconnect
 			singleusbdiskname(_path)
 			Try
 				subdirectories = diSource.GetDirectories
-				Dim diDestDir As String = diSource.FullName.Replace(_path + "\", "\SDMemory\ADP400\User\")
+				Dim diDestDir As String = diSource.FullName.Replace(_path, "\SDMemory\ADP400\User")
 
 				'Create the destination directory if it doesn't exist
 				If Not Directory.Exists(diDestDir) Then
@@ -420,7 +420,7 @@ Partial Module colourandconnect
 				'Copy the files and overwrite destination files if they already exist.
 				files = diSource.GetFiles
 				For Each _file In files
-					File.Copy(_file.FullName, _file.FullName.Replace(_path + "\", "\SDMemory\ADP400\User\"), True)
+					File.Copy(_file.FullName, _file.FullName.Replace(_path, "\SDMemory\ADP400\User"), True)
 				Next
 			Catch ex As Exception
 			End Try
