@@ -643,17 +643,18 @@ Public Class classconfig
         End Function
 
         ''' <summary>
-        ''' The instrument keeps local time as UTC plus localtimeoffset, plus an hour in summertime.
+        ''' Local time is the time server's UTC plus localtimeoffset, plus an hour in summertime.
         ''' </summary>
         Private Function utcoffset() As TimeSpan
             Return localtimeoffset + TimeSpan.FromHours(summertime)
         End Function
 
         ''' <summary>
-        ''' Sets the system clock (UTC, through SetSystemTime) to the local time newdate.
+        ''' Sets the clock (UTC, through SetSystemTime) so that Now gives the local time newdate: the
+        ''' clock keeps local time; offset and summertime are already in newdate.
         ''' </summary>
         Public Function setclockfromdate(ByVal newdate As Date) As Boolean
-            Dim utc As Date = newdate - utcoffset()
+            Dim utc As Date = newdate.ToUniversalTime()
             Dim st As New Declare_RFM340_DLL.SYSTEMTIME
             st.Year = utc.Year
             st.Month = utc.Month
@@ -664,10 +665,17 @@ Public Class classconfig
             st.Second = utc.Second
             st.Milliseconds = utc.Millisecond
             Try
-                Return SetSystemTime(st) <> 0
+                If SetSystemTime(st) = 0 Then Return False
             Catch ex As Exception
                 Return False
             End Try
+            ' Mono's form timers run on this clock, so one set back would wait as long: the home
+            ' screen's one-second timer, which draws the time for every header, starts again.
+            If measurementdisplayactive AndAlso frmMeasurementDisplay.timerBackgroundTasksOneSecond.Enabled Then
+                frmMeasurementDisplay.timerBackgroundTasksOneSecond.Enabled = False
+                frmMeasurementDisplay.timerBackgroundTasksOneSecond.Enabled = True
+            End If
+            Return True
         End Function
 
         ''' <summary>

@@ -5,9 +5,7 @@
 ADP400_STUBS="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 ADP400_APPDIR=/SDMemory/ADP400
 
-if [ ! -f "$ADP400_STUBS/device/libcedevice.so" ] || [ ! -f "$ADP400_STUBS/device/libptyshim.so" ]; then
-    make -s -C "$ADP400_STUBS/device" >&2
-fi
+make -s -C "$ADP400_STUBS/device" >&2    # builds them when missing or older than their source
 
 mkdir -p "$ADP400_APPDIR/Databases" "$ADP400_APPDIR/User" "$ADP400_APPDIR/Temp"
 

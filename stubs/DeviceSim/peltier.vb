@@ -15,7 +15,8 @@ Public Class classpeltier
     Private power As Double = 0
     Private controller As Double = ambient
     Private prism As Double = ambient
-    Private lastupdate As DateTime = DateTime.Now
+    ' The model's own time, which setting the board's clock (stubs/device) does not move.
+    Private sincelast As Stopwatch = Stopwatch.StartNew()
 
     Public Sub New(ByVal port As classpty, ByVal nv As classstate)
         Me.port = port
@@ -36,8 +37,8 @@ Public Class classpeltier
     ' else to what the fixed power gives; the prism follows the block (60 s: with a much faster
     ' prism the program's outer loop, which corrects the aim from the prism's trend, oscillates).
     Private Sub update()
-        Dim dt As Double = (DateTime.Now - lastupdate).TotalSeconds
-        lastupdate = DateTime.Now
+        Dim dt As Double = sincelast.Elapsed.TotalSeconds
+        sincelast.Restart()
         Dim target As Double = If(auto, aim, ambient + power * 0.3)
         controller += (target - controller) * (1 - Math.Exp(-dt / 5))
         prism += (controller - prism) * (1 - Math.Exp(-dt / 60))

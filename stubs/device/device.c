@@ -2,9 +2,14 @@
  * (TX25_/TX53_/TXUL_RFM340-DLL.DLL), the WinCE USB device DLLs (TX*WinCEUSBDLL.dll),
  * Ntlmssp.dll and the coredll.dll calls. Mono's <dllmap> in ADP400.exe.config maps every
  * spelling to this library. The USB printer appends what it prints to the file named by
- * ADP400_PRINTER (default /SDMemory/ADP400/printer.out). */
+ * ADP400_PRINTER (default /SDMemory/ADP400/printer.out). SetSystemTime sets the board's clock: it keeps
+ * the time given as an offset from this machine's clock in /SDMemory/ADP400/clock.offset, which the
+ * preloaded ptyshim.c adds to the time functions the program reads. */
 #include <stdio.h>
 #include <stdlib.h>
+#include <sys/syscall.h>
+#include <time.h>
+#include <unistd.h>
 
 /* RFM340 hardware DLL */
 int Power_LED(int state) { return 0; }
@@ -45,10 +50,28 @@ int WUSB_GetTimeOuts(void *devicedata, void *timeouts) { return 0; }
 int WUSB_SetTimeOuts(void *devicedata, void *timeouts) { return 0; }
 void WUSB_ClosePort(void *devicedata) { }
 
-/* coredll.dll: no programs are started and the clock is left alone. */
+/* coredll.dll: no programs are started by CreateProcess. */
 int CreateProcess(char *image, char *cmdline, void *pa, void *ta, int inherit, int flags,
                   void *env, void *dir, unsigned char *si, void *pi) { return 0; }
 int GetLastError(void) { return 2; }
 int keybd_event(unsigned char vk, unsigned char scan, int flags, int extra) { return 1; }
 void mouse_event(long flags, long dx, long dy, long buttons, long extra) { }
-unsigned int SetSystemTime(void *systemtime) { return 0; }
+
+/* Win32 SYSTEMTIME (UTC); nonzero when the clock was set. */
+typedef struct { unsigned short year, month, dayofweek, day, hour, minute, second, milliseconds; } SYSTEMTIME;
+unsigned int SetSystemTime(const SYSTEMTIME *st)
+{
+    if (st->year < 1601 || st->month < 1 || st->month > 12 || st->day < 1 || st->day > 31 ||
+        st->hour > 23 || st->minute > 59 || st->second > 59 || st->milliseconds > 999) return 0;
+    struct tm tm = { .tm_year = st->year - 1900, .tm_mon = st->month - 1, .tm_mday = st->day,
+                     .tm_hour = st->hour, .tm_min = st->minute, .tm_sec = st->second };
+    time_t t = timegm(&tm);
+    struct timespec now;   /* this machine's clock, past the shim's offset */
+    syscall(SYS_clock_gettime, CLOCK_REALTIME, &now);
+    long long offset = ((long long)t - now.tv_sec) * 1000000000LL + st->milliseconds * 1000000LL - now.tv_nsec;
+    FILE *f = fopen("/SDMemory/ADP400/clock.offset.new", "w");
+    if (!f) return 0;
+    fprintf(f, "%lld\n", offset);
+    if (fclose(f) != 0 || rename("/SDMemory/ADP400/clock.offset.new", "/SDMemory/ADP400/clock.offset") != 0) return 0;
+    return 1;
+}

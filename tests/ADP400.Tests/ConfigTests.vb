@@ -134,31 +134,4 @@ Public Class ConfigTests
         Assert.Equal(0.4!, entered)
     End Sub
 
-    ' chronyd serves the time on 127.0.0.1:123 without touching this machine's clock (-x).
-    <Fact>
-    Public Sub ClockSyncAsksTheTimeServer()
-        Dim conf As String = IO.Path.Combine(IO.Path.GetTempPath(), "adp400-chrony.conf")
-        IO.File.WriteAllText(conf, "bindaddress 127.0.0.1" & vbLf & "port 123" & vbLf & "allow 127.0.0.1" & vbLf &
-                             "local stratum 10" & vbLf & "cmdport 0" & vbLf & "pidfile " & conf & ".pid" & vbLf)
-        Dim chronyd As Process = Process.Start(New ProcessStartInfo("chronyd", "-x -d -u root -f " & conf) With {.UseShellExecute = False, .RedirectStandardError = True})
-        Try
-            config.datetime.timeserver = "127.0.0.1"
-            config.datetime.localtimeoffset = TimeSpan.FromHours(2)
-            config.datetime.summertime = 1
-            Dim networktime As Date = Nothing
-            Dim waited As New Stopwatch
-            waited.Start()
-            Do
-                config.datetime.syncroniseclocktonetwork(classconfig.classdatetime.enumsyncclockmode.sync_auto, networktime)
-                If networktime = Nothing Then Threading.Thread.Sleep(200)
-            Loop While networktime = Nothing And waited.ElapsedMilliseconds < 10000
-            Assert.InRange((networktime - Date.UtcNow.AddHours(3)).TotalSeconds, -5, 5)
-        Finally
-            If Not chronyd.HasExited Then chronyd.Kill()
-            config.datetime.timeserver = ""
-            config.datetime.localtimeoffset = TimeSpan.Zero
-            config.datetime.summertime = 0
-        End Try
-    End Sub
-
 End Class

@@ -1,0 +1,87 @@
+' Tests of Setup -> System: the instrument's clock (Date & Time screen), through the screen's own
+' steps and the routines it calls. The clock is the board's (stubs/device keeps it in the app
+' folder's clock.offset); each clock test puts that file back.
+
+Public Class SystemSettingsTests
+
+    Private Const ClockFile As String = AppFolder & "/clock.offset"
+
+    Public Sub New()
+        LayDatabases("CONFIG.SDF")
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
+    End Sub
+
+    Private Shared Function KeepClock() As Byte()
+        Return If(IO.File.Exists(ClockFile), IO.File.ReadAllBytes(ClockFile), Nothing)
+    End Function
+
+    Private Shared Sub PutClockBack(ByVal kept As Byte())
+        If kept Is Nothing Then IO.File.Delete(ClockFile) Else IO.File.WriteAllBytes(ClockFile, kept)
+    End Sub
+
+    <Fact>
+    Public Sub ClockSetByHandIsWhatNowGives()
+        Dim kept As Byte() = KeepClock()
+        Try
+            Dim wanted As New Date(2024, 3, 15, 9, 45, 0)
+            Assert.True(config.datetime.setclockfromdate(wanted))
+            Assert.InRange((Now - wanted).TotalSeconds, 0, 5)
+        Finally
+            PutClockBack(kept)
+        End Try
+    End Sub
+
+    ' As the Date & Time screen does when it is left with summer time switched on.
+    <Fact>
+    Public Sub SummerTimeOnMovesTheClockAnHourOn()
+        Dim kept As Byte() = KeepClock()
+        Try
+            Using screen As New MenuSetupSystemTime
+                screen.setuptext(True)
+                Dim before As Date = Now
+                config.datetime.summertime = 1
+                menus.action = classmenu.menuaction.quit
+                screen.menuactions()
+                Assert.InRange((Now - before.AddHours(1)).TotalSeconds, 0, 5)
+            End Using
+        Finally
+            PutClockBack(kept)
+            config.datetime.summertime = 0
+        End Try
+    End Sub
+
+    ' chronyd serves this machine's time on 127.0.0.1:123; -x: it never sets it, and it is started
+    ' without the preloaded shim, so the board's clock is not its clock.
+    <Fact>
+    Public Sub TimeServerTimePlusTheOffsetIsWhatNowGives()
+        Dim conf As String = IO.Path.Combine(IO.Path.GetTempPath(), "adp400-chrony.conf")
+        IO.File.WriteAllText(conf, "bindaddress 127.0.0.1" & vbLf & "port 123" & vbLf & "allow 127.0.0.1" & vbLf &
+                             "local stratum 10" & vbLf & "cmdport 0" & vbLf & "pidfile " & conf & ".pid" & vbLf)
+        Dim psi As New ProcessStartInfo("chronyd", "-x -d -u root -f " & conf) With {.UseShellExecute = False, .RedirectStandardError = True}
+        psi.EnvironmentVariables.Remove("LD_PRELOAD")
+        Dim chronyd As Process = Process.Start(psi)
+        Dim kept As Byte() = KeepClock()
+        Try
+            IO.File.Delete(ClockFile)
+            Dim server As Date = Date.UtcNow
+            config.datetime.timeserver = "127.0.0.1"
+            config.datetime.localtimeoffset = TimeSpan.FromHours(2)
+            Dim networktime As Date = Nothing
+            Dim waited As New Stopwatch
+            waited.Start()
+            Do
+                config.datetime.syncroniseclocktonetwork(classconfig.classdatetime.enumsyncclockmode.sync_auto, networktime)
+                If networktime = Nothing Then Threading.Thread.Sleep(200)
+            Loop While networktime = Nothing And waited.ElapsedMilliseconds < 10000
+            Assert.InRange((networktime - server.Add(waited.Elapsed).AddHours(2)).TotalSeconds, -5, 1)
+            Assert.InRange((Now - networktime).TotalSeconds, 0, 5)
+        Finally
+            If Not chronyd.HasExited Then chronyd.Kill()
+            PutClockBack(kept)
+            config.datetime.timeserver = ""
+            config.datetime.localtimeoffset = TimeSpan.Zero
+        End Try
+    End Sub
+
+End Class
