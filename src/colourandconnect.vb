@@ -100,6 +100,9 @@ Partial Module colourandconnect
 
                     batteryprocess = System.Diagnostics.Process.Start("\SDMemory\Tools\Software Update.exe", "")
                     Application.Exit()
+                    ' Mono's Exit ends only the innermost dialog's loop; the ones below it would wait on
+                    ' with every window gone, so the program ends here.
+                    End
                 Case Else
                     updatesoftware = False
             End Select

@@ -1,6 +1,6 @@
 # Stand-in for the Windows CE surroundings of the instrument (sourced by bash, e.g. by ./run):
 # the app folder \SDMemory\ADP400, the registry keys start-up reads, the native DLLs
-# (stubs/device) and the "services" command (stubs/bin).
+# (stubs/device) and the programs the code starts (stubs/bin).
 
 ADP400_STUBS="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 ADP400_APPDIR=/SDMemory/ADP400
@@ -8,6 +8,11 @@ ADP400_APPDIR=/SDMemory/ADP400
 make -s -C "$ADP400_STUBS/device" >&2    # builds them when missing or older than their source
 
 mkdir -p "$ADP400_APPDIR/Databases" "$ADP400_APPDIR/User" "$ADP400_APPDIR/Temp"
+
+# Programs the code starts by their Windows CE path; the others (conmanclient2.exe, cmaccept.exe) are found on PATH.
+mkdir -p /Windows /SDMemory/Tools
+ln -sf "$ADP400_STUBS/bin/cerdisp.exe" /Windows/cerdisp.exe
+ln -sf "$ADP400_STUBS/bin/Software Update.exe" "/SDMemory/Tools/Software Update.exe"
 
 export LANG=C
 export MONO_IOMAP=all

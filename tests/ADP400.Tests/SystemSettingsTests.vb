@@ -1,6 +1,7 @@
-' Tests of Setup -> System: the instrument's clock (Date & Time screen), through the screen's own
-' steps and the routines it calls. The clock is the board's (stubs/device keeps it in the app
-' folder's clock.offset); each clock test puts that file back.
+' Tests of Setup -> System: the remote display (Display screen) and the instrument's clock (Date & Time
+' screen), through the screens' own steps and the routines they call. The clock is the board's
+' (stubs/device keeps it in the app folder's clock.offset); each clock test puts that file back.
+Imports System.Reflection
 
 Public Class SystemSettingsTests
 
@@ -18,6 +19,45 @@ Public Class SystemSettingsTests
 
     Private Shared Sub PutClockBack(ByVal kept As Byte())
         If kept Is Nothing Then IO.File.Delete(ClockFile) Else IO.File.WriteAllBytes(ClockFile, kept)
+    End Sub
+
+    ' As Select on Remote Display does, its list answered with the item at position pick.
+    Private Shared Sub SelectRemoteDisplay(ByVal screen As MenuSetupSystemDisp, ByVal pick As Integer)
+        Dim driver As New Timer With {.Interval = 200}
+        AddHandler driver.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        If TypeOf f Is frmOBDAREX_ListDialog AndAlso f.Visible Then
+                                            driver.Stop()
+                                            alist.curpos = pick
+                                            f.GetType.GetMethod("picboxSoftD_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        driver.Start()
+        menus.curpos = 1
+        menus.action = classmenu.menuaction.selected
+        screen.menuactions()
+        driver.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub RemoteDisplayOnStartsTheViewerAndOffStopsIt()
+        Using screen As New MenuSetupSystemDisp
+            screen.setuptext(True)
+            SelectRemoteDisplay(screen, 1)
+            Dim viewer As Process = process_remotedisp
+            Try
+                Assert.False(viewer.HasExited)
+                SelectRemoteDisplay(screen, 0)
+                Assert.Null(process_remotedisp)
+                Assert.True(viewer.HasExited)
+            Finally
+                If Not viewer.HasExited Then viewer.Kill()
+                process_remotedisp = Nothing
+                config.disp.remotedisp = 0
+            End Try
+        End Using
     End Sub
 
     <Fact>
