@@ -141,6 +141,9 @@ Public Class BSProgressBar
 		' has been replaced by the Value property procedure - only redraw if something has changed
 		drawProgressBar(e.Graphics)
 	End Sub
+	Private Sub BSProgressBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		g = Me.CreateGraphics	'a shown-again form has a new window
+	End Sub
 
 	''' <summary>
 	''' Outline and blocks are painted into the off-screen bitmap first, then copied to g in one

@@ -138,6 +138,9 @@ Public Class BSVertProgressBar
 			drawblocks(e.Graphics)
 		End If
 	End Sub
+	Private Sub BSVertProgressBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		g = Me.CreateGraphics	'a shown-again form has a new window
+	End Sub
 
 	Private Sub drawblocks(ByVal g As Graphics)
 		' Details: Draws the blocks based on the noofsegments variable

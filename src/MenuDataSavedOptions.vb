@@ -28,6 +28,7 @@ Public Class MenuDataSavedOptions
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
         BackColor = globals.backgroundcolour

@@ -22,6 +22,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
 

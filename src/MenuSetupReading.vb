@@ -34,6 +34,7 @@ Public Class MenuSetupReading
     Private WithEvents timerIdleExit As Timer
 
     Private Sub frmOBDAREX_MenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = CreateGraphics()   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 

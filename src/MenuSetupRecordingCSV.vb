@@ -30,6 +30,7 @@ Public Class MenuSetupRecordingCSV
 
 #Region "Form_Load"
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = CreateGraphics()   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

@@ -27,6 +27,7 @@ Public Class MenuSetupSystem
 #Region "Sub/Functions"
 
     Private Sub frmOBDAREX_MenuSetupSystem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
         'Hide the popup picbox:

@@ -13,6 +13,7 @@ Public Class MenuSetupSystemDispConfig
 
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
         Call globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour
         ' Snapshot of the display settings taken on entry; on quit it is compared with the live

@@ -33,6 +33,7 @@ Public Class MenuSetupUsersUserAdvanced
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection( _
         picboxSoftA, _

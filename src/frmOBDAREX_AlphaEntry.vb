@@ -140,6 +140,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
 #Region " Form control "
 
     Private Sub frmOBDAREX_AlphaEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
         Dim mysizeA, mysizeB As SizeF
         keydownvalue = 0
         layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)

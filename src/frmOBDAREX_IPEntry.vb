@@ -10,6 +10,7 @@ Public Class frmOBDAREX_IPEntry
     Friend softKeyDown As Char
 
     Private Sub frmOBDAREX_NumericalEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
 
         Dim smallfont As New Font(stdfontface, 12, Drawing.FontStyle.Regular)
 

@@ -346,6 +346,7 @@ Public Class frmOBDAREX_ListDialog
     alist.drawlist(e.Graphics)
   End Sub
   Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    g = Me.CreateGraphics()   'a shown-again form has a new window
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
     Me.BackColor = backgroundcolour
 

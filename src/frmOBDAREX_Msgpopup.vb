@@ -30,6 +30,7 @@ Public Class frmOBDAREX_Msgpopup
         timerIdleExit.Enabled = False
     End Sub
     Private Sub frmOBDAREX_Msgpopup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
         keydownvalue = 0
 
         'everyone 1

@@ -32,6 +32,7 @@ Public Class frm_UIPasswordEntry
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour

@@ -23,6 +23,7 @@ Public Class Menu_
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo) 'default layout procedure
         ' perform form specific setup etc
         Me.BackColor = COLOUR_PALETTE_GOOSEGREY
