@@ -303,6 +303,7 @@ Public Class BSProgressBar
 		' BitMap Related
 		g = Me.CreateGraphics
 		' No need to dispose of the graphics object
+		SetStyle(ControlStyles.Selectable, False)	'under Mono a selectable bar takes the arrow keys from its form
 	End Sub
 #End Region
 

@@ -193,6 +193,7 @@ Public Class BSVertProgressBar
 		' The stored Graphics lets the value setter draw outside Paint.
 		g = Me.CreateGraphics
 		' No need to dispose of the graphics object
+		SetStyle(ControlStyles.Selectable, False)	'under Mono a selectable bar takes the arrow keys from its form
 	End Sub
 #End Region
 

@@ -20,6 +20,15 @@ Public Class FormTests
         End Using
     End Function
 
+    ' A key as Mono's message loop hands it on: the focused control may take it as a dialog key first,
+    ' otherwise its window gets it (and the form, with KeyPreview, its KeyDown/KeyUp).
+    Private Shared Sub Key(ByVal screen As Form, ByVal msg As Integer, ByVal k As Keys)
+        Dim target As Control = If(screen.ActiveControl, screen)
+        Dim m As Message = Message.Create(target.Handle, msg, New IntPtr(CInt(k)), IntPtr.Zero)
+        If target.PreProcessControlMessage(m) = PreProcessControlState.MessageProcessed Then Return
+        GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, New Object() {m})
+    End Sub
+
     Private Shared Sub LoadUsers()
         LayDatabases()
         lang.loadavailable(False)
@@ -45,6 +54,32 @@ Public Class FormTests
             menu.ShowDialog()
         End Using
         Assert.Equal({True, True}, moved.ToArray())
+    End Sub
+
+    ' Left held during power-up asks for Backup/Restore Settings (the progress bar must not take the
+    ' arrow keys as dialog keys); the test leaves the screen (its timers stopped) before its steps touch the devices.
+    <Fact>
+    Public Sub LeftAtPowerUpRequestsBackupRestore()
+        LayDatabases()
+        Using sim As New DeviceSim()
+            Declare_RFM340_DLL.Initialise()
+            Declare_RFM340_DLL.Hardware_Open()
+            polsensor.AssignComPort()
+            Dim label As String = ""
+            Using powerup As New frmPowerUpLoading
+                AddHandler powerup.Shown, Sub()
+                                              Key(powerup, &H100, Keys.Left)
+                                              label = powerup.Controls("labSoftwareData").Text
+                                              Key(powerup, &H101, Keys.Left)
+                                              For Each t As String In {"timerProgress", "timerSpinner"}
+                                                  CType(Run(powerup, "get_" & t), Timer).Enabled = False
+                                              Next
+                                              powerup.DialogResult = DialogResult.Cancel
+                                          End Sub
+                powerup.ShowDialog()
+            End Using
+            Assert.StartsWith("Backup/Restore Request", label)
+        End Using
     End Sub
 
 End Class
