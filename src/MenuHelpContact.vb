@@ -64,7 +64,7 @@ Public Class MenuHelpContact
         ' Pictures folder is only checked when it does not. Pages must be consecutive, and a
         ' missing or wrongly sized page stops the count for all later ones.
         If IO.File.Exists("\SDMemory\ADP400\User\Pictures\contactinfo0.png") = True Then
-            bmcustom0 = New Bitmap("\SDMemory\ADP400\User\Pictures\contactinfo0.png")
+            bmcustom0 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\User\Pictures\contactinfo0.png")))
             ' Every custom page is compared with the size of built-in page 0. Pages are drawn at
             ' the same origin without clearing, so a matching size lets a new page cover the
             ' previous one.
@@ -79,7 +79,7 @@ Public Class MenuHelpContact
             End If
 
             If okcombined = True And IO.File.Exists("\SDMemory\ADP400\User\Pictures\contactinfo1.png") = True Then
-                bmcustom1 = New Bitmap("\SDMemory\ADP400\User\Pictures\contactinfo1.png")
+                bmcustom1 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\User\Pictures\contactinfo1.png")))
                 If bmcustom1.Width = w And bmcustom1.Height = h Then
                     noofpages = noofpages + 1
                 Else
@@ -90,7 +90,7 @@ Public Class MenuHelpContact
             End If
 
             If okcombined = True And IO.File.Exists("\SDMemory\ADP400\User\Pictures\contactinfo2.png") = True Then
-                bmcustom2 = New Bitmap("\SDMemory\ADP400\User\Pictures\contactinfo2.png")
+                bmcustom2 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\User\Pictures\contactinfo2.png")))
                 ' In this folder, a page 2 of the wrong size is only left out, and pages 0 and 1
                 ' stay custom.
                 If bmcustom2.Width = w And bmcustom2.Height = h Then
@@ -99,7 +99,7 @@ Public Class MenuHelpContact
             End If
         Else
             If IO.File.Exists("\SDMemory\ADP400\Pictures\contactinfo0.png") = True Then
-                bmcustom0 = New Bitmap("\SDMemory\ADP400\Pictures\contactinfo0.png")
+                bmcustom0 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\Pictures\contactinfo0.png")))
                 If bmcustom0.Width = w And bmcustom0.Height = h Then
                     custombitmap = True
                     noofpages = noofpages + 1
@@ -109,7 +109,7 @@ Public Class MenuHelpContact
                 End If
 
                 If okcombined = True And IO.File.Exists("\SDMemory\ADP400\Pictures\contactinfo1.png") = True Then
-                    bmcustom1 = New Bitmap("\SDMemory\ADP400\Pictures\contactinfo1.png")
+                    bmcustom1 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\Pictures\contactinfo1.png")))
                     If bmcustom1.Width = w And bmcustom1.Height = h Then
                         noofpages = noofpages + 1
                     Else
@@ -120,7 +120,7 @@ Public Class MenuHelpContact
                 End If
 
                 If okcombined = True And IO.File.Exists("\SDMemory\ADP400\Pictures\contactinfo2.png") = True Then
-                    bmcustom2 = New Bitmap("\SDMemory\ADP400\Pictures\contactinfo2.png")
+                    bmcustom2 = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\Pictures\contactinfo2.png")))
                     If bmcustom2.Width = w And bmcustom2.Height = h Then
                         noofpages = noofpages + 1
                     Else

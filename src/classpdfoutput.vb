@@ -234,7 +234,7 @@ Partial Module colourandconnect
 
         Private Function headerbitmap() As Bitmap
             If IO.File.Exists("\SDMemory\ADP400\User\Customisation\headerlogo.bmp") Then
-                Return New Bitmap("\SDMemory\ADP400\User\Customisation\headerlogo.bmp")
+                Return New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes("\SDMemory\ADP400\User\Customisation\headerlogo.bmp")))
             Else
                 Return My.Resources.bm_defaultheaderlogo
             End If

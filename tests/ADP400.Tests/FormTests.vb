@@ -1,5 +1,8 @@
 ' Tests of the screens as Mono runs them: each is shown, keyed and closed through its own handlers.
 Imports System.Reflection
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+Imports PdfSharp.Pdf.Advanced
 
 Public Class FormTests
 
@@ -80,6 +83,39 @@ Public Class FormTests
             End Using
             Assert.StartsWith("Backup/Restore Request", label)
         End Using
+    End Sub
+
+    ' The user's contact page (User\Pictures) and report logo (User\Customisation), named by "\SDMemory\…" paths.
+    <Fact>
+    Public Sub UsersOwnContactPageAndReportLogo()
+        LoadUsers()
+        Dim pictures As String = AppFolder & "/User/Pictures", custom As String = AppFolder & "/User/Customisation"
+        Try
+            System.IO.Directory.CreateDirectory(pictures)
+            System.IO.Directory.CreateDirectory(custom)
+            Using bm As New Bitmap(480, 190)
+                bm.Save(pictures & "/contactinfo0.png", Imaging.ImageFormat.Png)
+                bm.Save(custom & "/headerlogo.bmp", Imaging.ImageFormat.Bmp)
+            End Using
+            Using contact As New MenuHelpContact
+                Run(contact, "frmOBDAREX_MainMenuDisplay_Load", contact, EventArgs.Empty)
+                Dim shown As Boolean = contact.GetType().GetField("custombitmap", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(contact)
+                Run(contact, "MenuHelpContact_Closing", contact, New ComponentModel.CancelEventArgs())
+                Assert.True(shown)
+            End Using
+            Assert.True(pdfoutput.createsingle(New optics.classresult With {.lastzero = "", .lastspan = ""}, "\SDMemory\ADP400\User\Exported\test\", "logo.pdf"))
+            Using doc As PdfDocument = PdfReader.Open(AppFolder & "/User/Exported/test/logo.pdf", PdfDocumentOpenMode.Import)
+                Dim widths As New List(Of Integer)
+                For Each ref As PdfReference In doc.Pages(0).Resources.Elements.GetDictionary("/XObject").Elements.Values
+                    widths.Add(CType(ref.Value, PdfDictionary).Elements.GetInteger("/Width"))
+                Next
+                Assert.Contains(480, widths)
+            End Using
+        Finally
+            System.IO.Directory.Delete(pictures, True)
+            System.IO.Directory.Delete(custom, True)
+            If System.IO.Directory.Exists(AppFolder & "/User/Exported/test") Then System.IO.Directory.Delete(AppFolder & "/User/Exported/test", True)
+        End Try
     End Sub
 
 End Class
