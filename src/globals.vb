@@ -2625,7 +2625,6 @@ Module globals
         picprogress.Image = newbitmap
         picprogress.Refresh()
         tg.Dispose()
-        newbitmap.Dispose()
 
     End Sub
 
@@ -2649,7 +2648,6 @@ Module globals
         picprogress.Image = newbitmap
         picprogress.Refresh()
         tg.Dispose()
-        newbitmap.Dispose()
 
     End Sub
 

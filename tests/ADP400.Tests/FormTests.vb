@@ -118,4 +118,36 @@ Public Class FormTests
         End Try
     End Sub
 
+    ' Saved results exported on one visit and cleared on the next: the list is empty afterwards.
+    <Fact>
+    Public Sub SavedResultsClearedAfterAnExport()
+        LoadUsers()
+        For Each batch As String In {"B1", "B2"}
+            optics.result.batch = batch
+            optics.result.datenum = Now
+            optics.result.savetodatabase()
+        Next
+        Dim filter As New classconfig.classlogoptions.classfilteroptions
+        Dim visits As New List(Of Boolean)
+        Try
+            Using saved As New MenuDataSaved
+                AddHandler saved.Load, Sub() saved.BeginInvoke(New MethodInvoker(Sub()
+                                            Dim pic As PictureBox = saved.Controls("picExporting"), wait As PictureBox = saved.Controls("PictureBoxWait")
+                                            If visits.Count = 0 Then
+                                                visits.Add(optics.result.exporttocsv(pic, wait, "list.csv", "\SDMemory\ADP400\User\Exported\test\", filter))
+                                            Else
+                                                visits.Add(optics.result.clearfiltered(pic, wait, filter))
+                                            End If
+                                            saved.Close()
+                                        End Sub))
+                saved.ShowDialog()
+                saved.ShowDialog()
+            End Using
+            Assert.Equal({True, True}, visits.ToArray())
+            Assert.Equal(0L, MenuDataSaved.loadeditem.count(filter))
+        Finally
+            If System.IO.Directory.Exists(AppFolder & "/User/Exported/test") Then System.IO.Directory.Delete(AppFolder & "/User/Exported/test", True)
+        End Try
+    End Sub
+
 End Class
