@@ -138,6 +138,9 @@ Public Class BSVertProgressBar
 			drawblocks(e.Graphics)
 		End If
 	End Sub
+	Private Sub BSVertProgressBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		g = Me.CreateGraphics	'a shown-again form has a new window
+	End Sub
 
 	Private Sub drawblocks(ByVal g As Graphics)
 		' Details: Draws the blocks based on the noofsegments variable
@@ -190,6 +193,7 @@ Public Class BSVertProgressBar
 		' The stored Graphics lets the value setter draw outside Paint.
 		g = Me.CreateGraphics
 		' No need to dispose of the graphics object
+		SetStyle(ControlStyles.Selectable, False)	'under Mono a selectable bar takes the arrow keys from its form
 	End Sub
 #End Region
 
