@@ -553,11 +553,11 @@ Module globals
     Public Enum enumyesno
         no = 0
     End Enum
-    'lang.keyrefs() indexes, as the other screens use them: 1 quit (soft key A), 8 enter (menu
-    'soft key D), 16 OK, 22 next page
+    'lang.keyrefs() indexes, as the other screens use them: 1 quit (soft key A), 5 print (the
+    'calibration report's soft key D), 16 OK, 22 next page
     Public Enum enumFunctionKey
         right = 1
-        enter = 8
+        enter = 5
     End Enum
     Public Enum enumKeyRefs
         KeyMore = 22

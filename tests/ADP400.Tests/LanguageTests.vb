@@ -66,4 +66,44 @@ Public Class LanguageTests
         Assert.Contains("5", String.Format(lang.dialogsnext(442, 1), 5))
     End Sub
 
+    ' A setting's row is named for the value it shows: export options (format, destination, schedule) and
+    ' the backup (schedule, destination), where one setting keeps one word on both screens.
+    <Fact>
+    Public Sub ExportAndBackupRowsNameTheirValues()
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
+        Dim rows = Function(first As Integer, last As Integer) Enumerable.Range(first, last - first + 1).Select(Function(i) menus.item(i).name & ": " & menus.item(i).value).ToArray()
+        Using export As New MenuDataSavedOptionsExport
+            export.exportoptions = New classconfig.classlogoptions("test")
+            export.exportoptions.format = classconfig.classlogoptions.enumformat.pdf
+            export.GetType.GetMethod("OnLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(export, {EventArgs.Empty})
+            Assert.Equal({"Format: PDF", "Destination: USB", "Schedule: None"}, rows(0, 2))
+        End Using
+        Using backup As New MenuMaintenanceBackup
+            backup.GetType.GetMethod("OnLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(backup, {EventArgs.Empty})
+            Assert.Equal({"Schedule", "Destination"}, {menus.item(1).name, menus.item(2).name})
+        End Using
+    End Sub
+
+    ' The order row of the log options reads the order the list is shown in (sortorder newestfirst, oldestfirst).
+    <Fact>
+    Public Sub SortOrderRowReadsTheListOrder()
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
+        Dim kept As Byte = config.syslogopts.filter.order
+        Dim shown As New List(Of String)
+        Try
+            Using options As New MenuDataSyslogOptions
+                For Each order As Byte In {classconfig.classlogoptions.classfilteroptions.sortorder.newestfirst, classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst}
+                    config.syslogopts.filter.order = order
+                    options.setuptext(True)
+                    shown.Add(menus.item(1).value)
+                Next
+            End Using
+        Finally
+            config.syslogopts.filter.order = kept
+        End Try
+        Assert.Equal({"Newest first", "Oldest first"}, shown)
+    End Sub
+
 End Class
