@@ -804,7 +804,7 @@ Public Class MenuSetupReading
         Dim names(200) As String
         Dim i As Integer
 
-        Call SQL.DB_Open(True, "\SDMemory\ADP400\Databases\libraryscales.SDF", _
+        Call SQL.DB_Open(True, "\SDMemory\ADP400\Databases\libraryscales.sdf", _
                            "DATABASE_PASSWORD")
         Call SQL.Get_Column("name", "scales", names, "", "")
         Call SQL.DB_Open(False, "", "")
