@@ -78,7 +78,7 @@ Public Class MenuMaintenanceDiagnostics
         ' Backup current menu in case of change
         menus.backupto(backupmenu)
 
-        ' Items with flag 4 set are disabled and ignore select and quit.
+        ' Items with flag 4 set are disabled and ignore select.
         If (menus.item(menus.curpos).flags And 4) = 0 Then
 
             If (menus.action And classmenu.menuaction.selected) <> 0 Then
@@ -116,7 +116,6 @@ Public Class MenuMaintenanceDiagnostics
                 ' Go up one level
             ElseIf (menus.action And (classmenu.menuaction.quit Or classmenu.menuaction.hotquit)) <> 0 Then
                 Dim home As Integer = menus.curpos
-                menus.action = classmenu.menuaction.none
             End If
 
         End If
