@@ -816,7 +816,9 @@ Public Class classconfig
         End Property
 
         ''' <summary>
-        ''' Backs the databases up now to the chosen destination, then dates the next reminder.
+        ''' Backs the databases up now to the chosen destination, then dates the next reminder and
+        ''' says so. A USB backup with no disk, several disks or a failed copy says that instead
+        ''' (as the Data menu's USB jobs do) and returns False.
         ''' </summary>
         Public Function backupnow(ByVal pic As PictureBox) As Boolean
             Dim ok As Boolean
@@ -824,11 +826,21 @@ Public Class classconfig
                 ok = backuptoftp(False, pic, Nothing)
             Else
                 ok = usbdisk.backup()
+                If Not ok Then
+                    Dim m As String = lang.dialogsnext(227, 1)
+                    If usbdisk.lastnoofusbdisks = 0 Then
+                        m = lang.dialogsnext(218, 1)
+                    ElseIf usbdisk.lastnoofusbdisks > 1 Then
+                        m = lang.dialogsnext(224, 2)
+                    End If
+                    msgpopup.showdialog(lang.dialogs(9), m, lang.keyrefsmuli(1, 0, 0, 0), 2, False, False, False, False, False, False, False)
+                End If
             End If
             If ok Then
                 backuplast = Now
                 config.calc_filterreminder(backupreminder, backuplast, backupscheduled)
                 save()
+                msgpopup.showdialog(lang.names(432), String.Format(lang.dialogsnext(600, 1), backuplast.ToString(config.datetime.currentdateformat())), lang.keyrefsmuli(1, 0, 0, 0), 2, False, False, False, False, False, False, False)
             End If
             Return ok
         End Function
