@@ -7,6 +7,7 @@ Module StartUp
         Declare_RFM340_DLL.Hardware_Open()   'must be called once before using other functions
         polsensor.AssignComPort()            'frmPowerUpLoading opens the sensor port
         frmPowerUpLoading.ShowDialog()       'loads config (and its language), instrument, calibration, methods, users
+        instrument.softwareinfo.CollectData() 'software version codes (Help -> Information, reports)
         tec.startstoppeltier()               'temperature control as the stored mode says
         globals.init7segbitmaps()
         frmSplashScreen.ShowDialog()         'sensor on and validated
