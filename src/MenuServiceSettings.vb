@@ -91,6 +91,14 @@ Public Class MenuServiceSettings
                             numin.showdialoglimitedrange(menus.title, menus.item(8).name & " (°C)", .mincontroltemp, 16, "", classnumin.states.negative, classnumin.states.decimalpoint, -20, .maxcontroltemp, False)
                         Case 9
                             numin.showdialoglimitedrange(menus.title, menus.item(9).name & " (°C)", .maxcontroltemp, 16, "", classnumin.states.negative, classnumin.states.decimalpoint, .mincontroltemp, 100, False)
+                        Case 10
+                            ' As start-up runs it: the LED set to absorbance 0.5, then kept in the sensor. A new
+                            ' screen each time, as the screen runs its sequence once.
+                            Using ledauto As New MenuServiceSettingsLEDAuto
+                                ledauto.aimabsod = 0.5
+                                ledauto.ShowDialog()
+                            End Using
+                            savepolnv()
                     End Select
                 End With
                 menus.action = classmenu.menuaction.none
@@ -134,7 +142,8 @@ Public Class MenuServiceSettings
         menus.item(7).setup("Fan Max Speed", 1, "")
         menus.item(8).setup("Min Control Temp", 1, "")
         menus.item(9).setup("Max Control Temp", 1, "")
-        menus.count = 10
+        menus.item(10).setup("Auto Setting LED", 0, "")
+        menus.count = 11
         labTitle.Font = stdfont
         labTitle.Text = menus.title
         menuupdate()
