@@ -40,7 +40,7 @@ Public Class MenuServiceTools
 
         ' The stored debug mode is used directly as an index here. Any value outside 0 to 5 would
         ' throw.
-        menus.item(3).value = debugmodes(config.service.debugmode)
+        menus.item(4).value = debugmodes(config.service.debugmode)
 
         'displays the value of remotedispenabled
         menus.item(7).value = lang.values(0 + remotedispenabled)

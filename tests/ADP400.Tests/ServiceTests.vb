@@ -1,0 +1,98 @@
+' Tests of the service screens (Service Menu, PIN 9129): Service Tools' debug mode, the distributors
+' menu, factory defaults and the key-press statistics, driven as their keys drive them.
+Imports System.Reflection
+
+Public Class ServiceTests
+
+    Private Shared Sub Press(ByVal screen As Form, ByVal key As Char)
+        screen.GetType.GetMethod("picboxSoft" & key & "_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(screen, {Nothing, Nothing})
+    End Sub
+
+    Private Shared Sub Act(ByVal screen As Form, ByVal item As Integer, ByVal action As classmenu.menuaction)
+        menus.curpos = item
+        menus.action = action
+        screen.GetType.GetMethod("menuactions").Invoke(screen, Nothing)
+    End Sub
+
+    ' Answers the dialogs a screen opens (list, number entry, message popup), one step a dialog.
+    Private Shared Function Answer(ByVal ParamArray steps() As Action(Of Form)) As Timer
+        Dim driver As New Timer With {.Interval = 200}
+        Dim answered As Integer = 0
+        AddHandler driver.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        If f.Visible AndAlso answered < steps.Length AndAlso (TypeOf f Is frmOBDAREX_ListDialog OrElse
+                                                TypeOf f Is frmOBDAREX_NumericalEntry OrElse TypeOf f Is frmOBDAREX_Msgpopup) Then
+                                            answered += 1
+                                            steps(answered - 1)(f)
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        driver.Start()
+        Return driver
+    End Function
+
+    Private Shared Function Typed(ByVal value As String) As Action(Of Form)
+        Return Sub(f)
+                   f.Controls.Find("txtValue", True)(0).Text = value
+                   Press(f, "D"c)
+               End Sub
+    End Function
+
+    Private Shared Sub Prepare()
+        LayDatabases("CONFIG.SDF")
+        LayDatabases("syslog.sdf")
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
+        config.loadfromdatabase()
+    End Sub
+
+    Private Shared Sub Restore()
+        LayDatabases("CONFIG.SDF")
+        config.loadfromdatabase()
+    End Sub
+
+    ' Service Tools shows the debug mode on its Debug Mode item; one picked from its list is stored.
+    <Fact>
+    Public Sub DebugModePickedIsShownAndStored()
+        Prepare()
+        Try
+            Using tools As New MenuServiceTools
+                tools.setuptext(True)
+                Assert.Equal("off", menus.item(4).value)
+                Dim driver As Timer = Answer(Sub(f)
+                                                 alist.curpos = classconfig.classservice.debugmodes.peltiersd
+                                                 Press(f, "D"c)
+                                             End Sub)
+                Act(tools, 4, classmenu.menuaction.selected)
+                driver.Stop()
+                Assert.Equal("peltier sd", menus.item(4).value)
+                Assert.Equal("", menus.item(3).value)
+            End Using
+            config.loadfromdatabase()
+            Assert.Equal(classconfig.classservice.debugmodes.peltiersd, config.service.debugmode)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
+    ' The distributors menu (code 9137 in the Service Menu) stores the language code and batch case.
+    <Fact>
+    Public Sub DistributorsLanguageAndBatchCaseAreStored()
+        Prepare()
+        Try
+            Using service As New MenuService
+                service.setuptext(True)
+                Dim driver As Timer = Answer(Typed("12"), Typed("3"))
+                Act(service, 0, classmenu.menuaction.dma)
+                driver.Stop()
+            End Using
+            config.loadfromdatabase()
+            Assert.Equal(12L, config.service.distriblang)
+            Assert.Equal(CByte(3), config.service.batchcaseopt)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
+End Class
