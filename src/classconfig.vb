@@ -777,9 +777,9 @@ Public Class classconfig
         Inherits classsettings
 
         ''' <summary>
-        ''' classsystemsettings.classtemp.modes.
+        ''' classsystemsettings.classtemp.modes; by default a Peltier model controls the temperature.
         ''' </summary>
-        Public mode As Byte = 0
+        Public mode As Byte = instrument.usepeltier
         ''' <summary>
         ''' °C, 0.2 to 0.5.
         ''' </summary>

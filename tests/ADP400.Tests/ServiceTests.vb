@@ -39,6 +39,15 @@ Public Class ServiceTests
                End Sub
     End Function
 
+    Private Shared Function Logged() As List(Of String)
+        Dim texts As New List(Of String)
+        For i As Integer = 0 To CInt(syslog.count("")) - 1
+            syslog.load(i)
+            texts.Add(syslog.text)
+        Next
+        Return texts
+    End Function
+
     Private Shared Sub Prepare()
         LayDatabases("CONFIG.SDF")
         LayDatabases("syslog.sdf")
@@ -90,6 +99,37 @@ Public Class ServiceTests
             config.loadfromdatabase()
             Assert.Equal(12L, config.service.distriblang)
             Assert.Equal(CByte(3), config.service.batchcaseopt)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
+    ' Defaulting the System group puts its settings back, logs it, and on the Peltier model the
+    ' temperature stays controlled, also after a restart.
+    <Fact>
+    Public Sub DefaultingSystemRestoresItAndKeepsTemperatureControl()
+        Prepare()
+        LayDatabases("instrument.sdf")
+        instrument.load()
+        config.disp.backlight = 30
+        config.disp.save()
+        Try
+            Using defaults As New MenuServiceToolsDefault With {.deflevel = 3}
+                AddHandler defaults.Shown, Sub()
+                                               Act(defaults, 2, classmenu.menuaction.selected)
+                                               Act(defaults, 4, classmenu.menuaction.right)
+                                               Act(defaults, 0, classmenu.menuaction.quit)
+                                               Dim driver As Timer = Answer(Sub(f) Press(f, "C"c))
+                                               Act(defaults, 2, classmenu.menuaction.quit)
+                                               driver.Stop()
+                                           End Sub
+                defaults.ShowDialog()
+            End Using
+            Assert.Equal(CByte(1), config.temp.mode)
+            config.loadfromdatabase()
+            Assert.Equal(CByte(80), config.disp.backlight)
+            Assert.Equal(CByte(1), config.temp.mode)
+            Assert.Contains("Instrument defaulted (" & lang.names(18) & ").", Logged())
         Finally
             Restore()
         End Try
