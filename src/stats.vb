@@ -123,7 +123,7 @@ Friend Module stats
             If ((globals.config.service.statsmode And 2) <> 0) Then
                 _formname = formname
 
-                Dim dbfilename As String = "\SDMemory\ADP400\Databases\stats.sdf"
+                Dim dbfilename As String = "\SDMemory\ADP400\Databases\" + STATSDBFILENAME
                 sqlConnectionString = "data source = " + dbfilename + ";Password=" + STATSDBPASSWORD + ";"
 
                 Dim reader As System.Data.Common.DbDataReader
@@ -131,8 +131,6 @@ Friend Module stats
 
                 ' check if database exist and create it if it doesn't
                 If Not System.IO.File.Exists(dbfilename) Then
-                    Dim sqlengine As New SqlCeEngine(sqlConnectionString)
-                    sqlengine.CreateDatabase()
                     createstatstables(dbfilename)
                 End If
 
@@ -279,8 +277,6 @@ Friend Module stats
             Dim dbfilename As String = "\SDMemory\ADP400\Databases\" + STATSDBFILENAME
             sqlConnectionString = "data source = " + dbfilename + ";Password=" + STATSDBPASSWORD + ";"
             If Not System.IO.File.Exists(dbfilename) Then
-                Dim sqlengine As New SqlCeEngine(sqlConnectionString)
-                sqlengine.CreateDatabase()
                 createstatstables(dbfilename)
             End If
             sqlConnection.ConnectionString = sqlConnectionString

@@ -135,4 +135,32 @@ Public Class ServiceTests
         End Try
     End Sub
 
+    ' In statistics mode 2 the keys pressed on a screen are counted in stats.sdf when it closes.
+    <Fact>
+    Public Sub KeyPressesAreCountedInStatisticsMode2()
+        Prepare()
+        For Each name As String In IO.Directory.GetFiles(AppFolder & "/Databases")
+            If IO.Path.GetFileName(name).ToLower = "stats.sdf" Then IO.File.Delete(name)
+        Next
+        config.service.statsmode = 2
+        Try
+            Using settings As New MenuServiceSettings
+                AddHandler settings.Shown, Sub()
+                                               Dim keyup As MethodInfo = settings.GetType.GetMethod("menu_KeyUp", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                               keyup.Invoke(settings, {settings, New KeyEventArgs(Keys.F3)})
+                                               keyup.Invoke(settings, {settings, New KeyEventArgs(Keys.F1)})
+                                           End Sub
+                settings.ShowDialog()
+            End Using
+            Dim counts As String = ""
+            SQL.DB_Open(True, "\SDMemory\ADP400\Databases\STATS.SDF", "")
+            SQL.Get_Text_Generic("data", "keyactivity", "object LIKE 'ADP400.MenuServiceSettings%'", counts)
+            SQL.DB_Open(False)
+            ' softA, softB, softC, softD ... not held, then held.
+            Assert.StartsWith("1,0,1,0,0,", counts)
+        Finally
+            Restore()
+        End Try
+    End Sub
+
 End Class
