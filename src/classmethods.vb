@@ -905,7 +905,7 @@ Public Class classmethods
         ' Only when methods are enabled and the first two entries are hidden can the selection be
         ' anything other than 0.
         If methods.usemethods Then
-            If Not methods.hidenom Then
+            If methods.hidenom = 0 Then
                 methods.selected = 0
             Else
                 If noofactivemethods() > 0 Then
