@@ -3,7 +3,6 @@ Public Class MenuSetupRecordingPorts
     Private headerbitmap As New Bitmap(480, headerheight)
     'stats'
     Private stats As New ADP400.stats.classStatsForm(Me.ToString())
-    Private backuprecord As New classconfig.classrecord
     ''' <summary>
     ''' This graphics object is used for menu redraws outside Paint, after navigation and after each
     ''' action.
@@ -16,8 +15,6 @@ Public Class MenuSetupRecordingPorts
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
-        ' This copy is compared at exit to decide whether to save and log.
-        config.record.copycontents(backuprecord)
         setuptext(True)
         screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
         timerUpdateHeader.Enabled = True
@@ -73,11 +70,7 @@ Public Class MenuSetupRecordingPorts
         'process menu actions'
         If (menus.action And classmenu.menuaction.quit) Or menus.quittomeasurementdisplay Then
             menus.action = classmenu.menuaction.quit
-            ' Settings are saved and logged only when they differ from the copy taken at load.
-            If config.record.different(backuprecord) Then
-                config.record.save()
-                syslog.add(classsyslog.types.settings, "Record settings changed.")
-            End If
+            ' The settings are saved and logged by the parent, MenuSetupRecording, when it is left.
             MyBase.DialogResult = Windows.Forms.DialogResult.Cancel
         End If
 
