@@ -7,7 +7,10 @@ Module StartUp
         Declare_RFM340_DLL.Hardware_Open()   'must be called once before using other functions
         polsensor.AssignComPort()            'frmPowerUpLoading opens the sensor port
         frmPowerUpLoading.ShowDialog()       'loads config (and its language), instrument, calibration, methods, users
+        tec.teccontrol.pause = True          'the TEC thread, polling COM1 since power-up, leaves it to the start
+        Threading.Thread.Sleep(1000)         'once the exchange of its current tick is done
         tec.startstoppeltier()               'temperature control as the stored mode says
+        tec.teccontrol.pause = False
         globals.init7segbitmaps()
         frmSplashScreen.ShowDialog()         'sensor on and validated
         frmMeasurementDisplay.ShowDialog()   'home screen until switched off (hold A, confirm)

@@ -1,0 +1,112 @@
+' Tests of the temperature control of the Peltier model (tec.vb) against the controller on COM1
+' (DeviceSim): control on and off as Setup > System > Temperature switches it, and the Service
+' Tools' Peltier cycle test.
+Imports System.Reflection
+
+Public Class TemperatureTests
+    Implements IDisposable
+
+    Private ReadOnly sim As DeviceSim
+
+    ' As power-up does for the Peltier model: the stores, then the controller set up (control off).
+    ' A power-up another test ran leaves its TEC thread and port behind: both are stopped first.
+    Public Sub New()
+        If tec.ComPortTEC.IsOpen Then
+            tec.teccontrol.finish = True
+            Threading.Thread.Sleep(1500)
+            tec.ComPortTEC.Close()
+        End If
+        LayDatabases("CONFIG.SDF")
+        LayDatabases("instrument.sdf")
+        LayDatabases("sensor.sdf")
+        sim = New DeviceSim()
+        lang.loadavailable(False)
+        lang.loadlanguage("ENGLISH")
+        config.loadfromdatabase()
+        instrument.load()
+        tec.tempconsts.load()
+        methods.loadfromdatabase()
+        methods.selected = 0
+        Assert.True(tec.teccontrol.setup())
+    End Sub
+
+    ' Control off as the screen leaves it, the thread stopped, the port closed.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        config.temp.mode = 0
+        Switch()
+        tec.teccontrol.finish = True
+        Do While tec.teccontrol.running
+            Threading.Thread.Sleep(50)
+        Loop
+        tec.ComPortTEC.Close()
+        sim.Dispose()
+        LayDatabases("CONFIG.SDF")
+        config.loadfromdatabase()
+        methods.loadfromdatabase()
+    End Sub
+
+    ' As power-up and the start do: the TEC thread started, the method and its setpoint selected,
+    ' then control switched on.
+    Private Shared Sub ControlOn(ByVal settemp As Single)
+        methods.items(0).settemp = settemp
+        tec.teccontrol.start()
+        methods.initselectedmethod()
+        Switch()
+    End Sub
+
+    ' What Setup > System > Temperature does once its mode is picked; the TEC thread is paused
+    ' meanwhile, as at the start.
+    Private Shared Sub Switch()
+        tec.teccontrol.pause = True
+        Threading.Thread.Sleep(1000)
+        tec.startstoppeltier()
+        tec.teccontrol.pause = False
+    End Sub
+
+    ' Control on drives the controller towards the selected method's setpoint; off lets it fall back.
+    <Fact>
+    Public Sub ControlFollowsTheMethodSetpointAndStopsWhenOff()
+        ControlOn(30)
+        Threading.Thread.Sleep(3000)
+        Assert.Equal(30.0!, tec.teccontrol.setpoint)
+        Dim heating As Single = tec.teccontrol.tempdegc(TPPCONT)
+        Assert.InRange(heating, 23.0!, 30.0!)
+        config.temp.mode = 0
+        Switch()
+        Threading.Thread.Sleep(2000)
+        Dim off As Single = tec.teccontrol.tempdegc(TPPCONT)
+        Threading.Thread.Sleep(2000)
+        Assert.InRange(tec.teccontrol.tempdegc(TPPCONT), 22.0!, off - 0.5!)
+    End Sub
+
+    ' A cycle test with both setpoints at the temperature the sample holds already (short): each is
+    ' reached and held, and the test passes.
+    <Fact>
+    Public Sub PeltierCycleTestReachesBothSetpoints()
+        ControlOn(22)
+        Dim logs As String = AppFolder & "/User/Logs"
+        IO.Directory.CreateDirectory(logs)
+        Array.ForEach(IO.Directory.GetFiles(logs, "*_PeltierCycleTest.csv"), AddressOf IO.File.Delete)
+        Using cycle As New MenuServiceToolsPeltiercycleTest With {.lowersetpoint = 22, .uppersetpoint = 22, .lowerdurationmins = 0,
+                                                                   .upperdurationmins = 0, .noofcycles = 1, .tickinitialdurationsecs = 0}
+            Dim results As Control = cycle.Controls.Find("panelResultsA", True)(0)
+            Dim shown As String = ""
+            Dim waited As Stopwatch = Stopwatch.StartNew()
+            Dim quit As New Timer With {.Interval = 500}
+            AddHandler quit.Tick, Sub()
+                                      If results.Visible Then shown = cycle.Controls.Find("labResult", True)(0).Text
+                                      If results.Visible Or waited.Elapsed.TotalSeconds > 90 Then
+                                          quit.Stop()
+                                          cycle.GetType.GetMethod("picboxSoftA_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(cycle, {Nothing, Nothing})
+                                      End If
+                                  End Sub
+            quit.Start()
+            cycle.ShowDialog()
+            Assert.Equal("Pass", shown)
+        End Using
+        Dim log As String = IO.File.ReadAllText(IO.Directory.GetFiles(logs, "*_PeltierCycleTest.csv")(0))
+        Array.ForEach(IO.Directory.GetFiles(logs, "*_PeltierCycleTest.csv"), AddressOf IO.File.Delete)
+        Assert.Equal(2, log.Split({"Setpoint 22 reached"}, StringSplitOptions.None).Length - 1)
+    End Sub
+
+End Class
