@@ -247,8 +247,11 @@ Friend Module stats
 
         Public Sub save()
             If ((globals.config.service.statsmode And 2) <> 0) Then
+                ' A screen made while statistics were off has no database set up, so nothing is saved.
                 If sqlConnection.State = ConnectionState.Closed Then
-                    sqlConnection.Open()
+                    Try : sqlConnection.Open()
+                    Catch ex As Exception
+                    End Try
                 End If
 
                 sqlCommand.Connection = sqlConnection

@@ -135,20 +135,32 @@ Public Class ServiceTests
         End Try
     End Sub
 
-    ' In statistics mode 2 the keys pressed on a screen are counted in stats.sdf when it closes.
+    Private Shared Sub KeyUp(ByVal screen As Form, ByVal key As Keys)
+        screen.GetType.GetMethod("menu_KeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(screen, {screen, New KeyEventArgs(key)})
+    End Sub
+
+    ' Statistics mode 2 set on Service Settings (which closes without statistics of its own): from
+    ' then on the keys pressed on a screen are counted in the stats database when it closes.
     <Fact>
-    Public Sub KeyPressesAreCountedInStatisticsMode2()
+    Public Sub KeyPressesAreCountedOnceStatisticsMode2IsSet()
         Prepare()
         For Each name As String In IO.Directory.GetFiles(AppFolder & "/Databases")
             If IO.Path.GetFileName(name).ToLower = "stats.sdf" Then IO.File.Delete(name)
         Next
-        config.service.statsmode = 2
         Try
             Using settings As New MenuServiceSettings
                 AddHandler settings.Shown, Sub()
-                                               Dim keyup As MethodInfo = settings.GetType.GetMethod("menu_KeyUp", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                               keyup.Invoke(settings, {settings, New KeyEventArgs(Keys.F3)})
-                                               keyup.Invoke(settings, {settings, New KeyEventArgs(Keys.F1)})
+                                               Dim driver As Timer = Answer(Typed("2"))
+                                               Act(settings, 5, classmenu.menuaction.selected)
+                                               driver.Stop()
+                                               KeyUp(settings, Keys.F1)
+                                           End Sub
+                settings.ShowDialog()
+            End Using
+            Using settings As New MenuServiceSettings
+                AddHandler settings.Shown, Sub()
+                                               KeyUp(settings, Keys.F3)
+                                               KeyUp(settings, Keys.F1)
                                            End Sub
                 settings.ShowDialog()
             End Using
