@@ -123,7 +123,7 @@ Friend Module stats
             If ((globals.config.service.statsmode And 2) <> 0) Then
                 _formname = formname
 
-                Dim dbfilename As String = "\SDMemory\ADP400\Databases\stats.sdf"
+                Dim dbfilename As String = "\SDMemory\ADP400\Databases\" + STATSDBFILENAME
                 sqlConnectionString = "data source = " + dbfilename + ";Password=" + STATSDBPASSWORD + ";"
 
                 Dim reader As System.Data.Common.DbDataReader
@@ -131,8 +131,6 @@ Friend Module stats
 
                 ' check if database exist and create it if it doesn't
                 If Not System.IO.File.Exists(dbfilename) Then
-                    Dim sqlengine As New SqlCeEngine(sqlConnectionString)
-                    sqlengine.CreateDatabase()
                     createstatstables(dbfilename)
                 End If
 
@@ -249,8 +247,11 @@ Friend Module stats
 
         Public Sub save()
             If ((globals.config.service.statsmode And 2) <> 0) Then
+                ' A screen made while statistics were off has no database set up, so nothing is saved.
                 If sqlConnection.State = ConnectionState.Closed Then
-                    sqlConnection.Open()
+                    Try : sqlConnection.Open()
+                    Catch ex As Exception
+                    End Try
                 End If
 
                 sqlCommand.Connection = sqlConnection
@@ -279,8 +280,6 @@ Friend Module stats
             Dim dbfilename As String = "\SDMemory\ADP400\Databases\" + STATSDBFILENAME
             sqlConnectionString = "data source = " + dbfilename + ";Password=" + STATSDBPASSWORD + ";"
             If Not System.IO.File.Exists(dbfilename) Then
-                Dim sqlengine As New SqlCeEngine(sqlConnectionString)
-                sqlengine.CreateDatabase()
                 createstatstables(dbfilename)
             End If
             sqlConnection.ConnectionString = sqlConnectionString
