@@ -81,8 +81,8 @@ Public Class MenuCalibration
                     Case 0
                         optics.directcalibration(1)
                     Case 1
-                        ' Undo runs only when the right-hand button closes the popup.
-                        If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(7) & lang.dialogs(14) & lang.dialogs(15), lang.keyrefs(1) & ",," & lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False, False, False, False, False) = classmsgpopup.action_button_results.right Then
+                        ' Undo runs only when Yes (soft key C) closes the popup.
+                        If msgpopup.showdialog(lang.dialogs(9), lang.dialogs(7) & lang.dialogs(14) & lang.dialogs(15), lang.keyrefs(1) & ",," & lang.keyrefs(18) & "," & lang.keyrefs(19), 4, False, False, False, False, False, False, False) = msgpopupresults.yesbutton Then
                             ' After the undo, polarisation is recalculated from the restored
                             ' calibration before it is sent to the sensor.
                             optics.calib.undo()

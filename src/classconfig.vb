@@ -610,10 +610,10 @@ Public Class classconfig
         End Enum
 
         ''' <summary>
-        ''' The date formats offered, in the order of format. Index 0 is also the form stored
-        ''' calibration dates are written in.
+        ''' Index 0 is the form stored calibration dates are written in, as convertdatestrtodate
+        ''' reads them; the date formats offered follow, in the order of format.
         ''' </summary>
-        Public ReadOnly dateformatstring() As String = {"dd/MM/yyyy", "MM/dd/yyyy", "yyyy/MM/dd"}
+        Public ReadOnly dateformatstring() As String = {"dd/MM/yy", "dd/MM/yyyy", "MM/dd/yyyy", "yyyy/MM/dd"}
         Public format As Byte = 0
         Public summertime As Byte = 0
         Public localtimeoffset As TimeSpan = TimeSpan.Zero
@@ -624,12 +624,12 @@ Public Class classconfig
 
         Public ReadOnly Property currentdateformat() As String
             Get
-                Return dateformatstring(format)
+                Return dateformatstring(format + 1)
             End Get
         End Property
 
         ''' <summary>
-        ''' Reformats a stored date ("dd/MM/yyyy HH:mm", see dateformatstring(0)) in the current
+        ''' Reformats a stored date ("dd/MM/yy HH:mm", see dateformatstring(0)) in the current
         ''' format. Text that is no such date comes back unchanged.
         ''' </summary>
         Public Function datestrformat(ByVal stored As String) As String
