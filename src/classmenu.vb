@@ -116,7 +116,7 @@ Public Class classmenu
     '-------------------------------------------------------------------
     Friend Sub drawmenu(ByVal g As Graphics)
         Dim Index As Byte
-        Dim menuitem As Byte = menus.curpos
+        Dim menuitem As Byte
         Dim menuname As String
         Dim menuvalue As String
         Dim numberstring As String
