@@ -217,7 +217,7 @@ Partial Public Module optics
             Else
                 If users.protectionlevel = classusers.protectionlevels.cfr Then
                     If pol.timerBufferFull.IsRunning Then
-                        If result.saved <= enumsaved.noreading Then
+                        If result.saved <= enumsaved.stabilising Then
                             dotzero = True
                         End If
                     End If
