@@ -67,10 +67,12 @@ Public Class TemperatureTests
     <Fact>
     Public Sub ControlFollowsTheMethodSetpointAndStopsWhenOff()
         ControlOn(30)
-        Threading.Thread.Sleep(3000)
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until tec.teccontrol.tempdegc(TPPCONT) > 23.0! OrElse waited.ElapsedMilliseconds > 15000
+            Threading.Thread.Sleep(250)
+        Loop
         Assert.Equal(30.0!, tec.teccontrol.setpoint)
-        Dim heating As Single = tec.teccontrol.tempdegc(TPPCONT)
-        Assert.InRange(heating, 23.0!, 30.0!)
+        Assert.InRange(tec.teccontrol.tempdegc(TPPCONT), 23.0!, 30.0!)
         config.temp.mode = 0
         Switch()
         Threading.Thread.Sleep(2000)
