@@ -488,7 +488,7 @@ Public Class classconfig
         ''' 0 none, 1 daily, 2 weekly, 3 monthly.
         ''' </summary>
         Public scheduled As Byte = 0
-        Public lastexported As Date = New Date(1900, 1, 1)
+        Public lastexported As Date = Date.MinValue    'never exported, as the export screen reads it
         Public lastscheduled As Date = New Date(1900, 1, 1)
         Public filter As New classfilteroptions
 
