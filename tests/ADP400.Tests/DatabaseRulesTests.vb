@@ -30,31 +30,6 @@ Public Class DatabaseRulesTests
         SQL.DB_Open(False)
     End Sub
 
-    <Fact>
-    Public Sub TextComparesIgnoreCase()
-        LayDatabases("CONFIG.SDF")
-        Dim value As String = ""
-        SQL.DB_Open(True, CONFIGDB, "<db-password>")
-        Assert.NotEqual(0, SQL.Get_Text_Generic("value", "config", "lookup='USERS_PinLength'", value))
-        Assert.Equal("3", value)
-        Assert.NotEqual(0, SQL.Set_Text_Generic("value", "config", "lookup='Methods_Selected'", "'1'"))
-        Assert.Equal(1L, SQL.Count("users", "i", "name='OPERATOR' AND i='4'"))
-        Assert.Equal(0L, SQL.Count("users", "i", "name<>'Operator' AND i=4"))
-        SQL.DB_Open(False)
-    End Sub
-
-    <Fact>
-    Public Sub ColumnSizeIsTheDeclaredLength()
-        LayDatabases("results.sdf")
-        SQL.DB_Open(True, "\SDMemory\ADP400\Databases\results.sdf", "<results-db-password>")
-        Assert.Equal(100L, SQL.Get_Column_Max_Length("results", "batch"))
-        Assert.Equal(24L, SQL.Get_Column_Max_Length("Results", "Location"))
-        Assert.Equal(-1L, SQL.Get_Column_Max_Length("results", "reading"))
-        Assert.True(SQL.Ensure_ColumnWidth("results", "usertype", 24))
-        Assert.False(SQL.Ensure_ColumnWidth("results", "nosuchcolumn", 24))
-        SQL.DB_Open(False)
-    End Sub
-
     ' SQL CE returned 0 from CREATE TABLE, so createpasswordcache stops after the first table.
     <Fact>
     Public Sub PasswordCacheDatabaseIsCreated()

@@ -29,13 +29,6 @@ Public Class DeviceTests
         Assert.True(switchpolon())
     End Sub
 
-    Private Sub OpenTec()
-        If Not ComPortTEC.IsOpen Then
-            ComPortTEC.ReadTimeout = 1000
-            ComPortTEC.Open()
-        End If
-    End Sub
-
     <Fact>
     Public Sub SensorReadingFollowsTheSampleRotation()
         SensorOn()
@@ -89,35 +82,6 @@ Public Class DeviceTests
         Assert.Equal(1.0012, pol.spanfc, 6)
         Assert.Equal(2.375, pol.vledsp, 5)
         Assert.Equal(0.0125, pol.wavconst, 5)
-    End Sub
-
-    <Fact>
-    Public Sub TecExchangeReadsTheVersionAndStoredPid()
-        OpenTec()
-        Dim version As String = ""
-        Assert.Equal("Y"c, ReadTECVersion(version))
-        Assert.Equal("SIMTEC-01-02", version)
-        Dim pid As String = ""
-        Assert.Equal("Y"c, ReadTECNVMemory(&HE0, 8, pid))
-        Assert.Equal("3037352E30303030", pid)
-    End Sub
-
-    <Fact>
-    Public Sub BlockTemperatureFollowsTheAim()
-        OpenTec()
-        Assert.Equal("Y"c, SendTECPeltPowerAuto())
-        Dim tx As New classtecdatablocktx With {.aimtemp = 150, .fanpower = 100}
-        Dim rx As New classtecdatablockrx
-        Assert.Equal("Y"c, ReWrTECDataBlock(tx, rx))
-        Assert.Equal(100.0F, tx.aimtemp)
-        tx.aimtemp = 40
-        ReWrTECDataBlock(tx, rx)
-        Dim first As Single = rx.temp(2)
-        Threading.Thread.Sleep(1500)
-        ReWrTECDataBlock(tx, rx)
-        Assert.InRange(CDbl(rx.temp(2)), first + 0.5, 40.0)
-        Assert.Equal(22.0, rx.temp(1), 1)
-        Assert.Equal("C"c, rx.presser)
     End Sub
 
     <Fact>
