@@ -22,6 +22,7 @@ Public Class CalibrationTests
     ' reader's link open.
     Friend Shared Function PowerUp() As DeviceSim
         LayDatabases()
+        optics.phaseavgzerooff = 0   'no zero yet, as at the program's start
         lang.loadavailable(False)
         lang.loadlanguage("ENGLISH")
         instrument.load()

@@ -32,8 +32,8 @@ Public Class CfrTests
         Dim saved As Long
         LoginTests.OnHome(Sub(home)
                               Assert.True(LoginTests.WaitFor(Function() autozero = AUTOZERODONE And optics.result.saved <> optics.enumsaved.stabilising, 10))
-                              LoginTests.WaitFor(Function() False, 1)   ' a tick shows Read on A
                               sim.Send("rotation 20")
+                              Assert.True(LoginTests.WaitFor(Function() optics.result.saved <> optics.enumsaved.stabilising And HomeTests.Key(home, 0) = lang.keyrefs(4), 10))   ' a tick shows Read on A
                               saved = optics.result.noofsavedresults()
                               home.pressed_read()
                               Assert.Equal(optics.enumsaved.stabilising, optics.result.saved)

@@ -122,6 +122,7 @@ Public Class FormTests
     <Fact>
     Public Sub SavedResultsClearedAfterAnExport()
         LoadUsers()
+        instrument.model = "ADP450"
         For Each batch As String In {"B1", "B2"}
             optics.result.batch = batch
             optics.result.datenum = Now

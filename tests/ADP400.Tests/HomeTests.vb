@@ -27,6 +27,8 @@ Public Class HomeTests
                 Dim home = Screens.frmMeasurementDisplay   'made after power-up, as the program makes it
                 WhenShown(home, Sub()
                                     WaitFor(Function() polsensor.autozero = 2)
+                                    Dim settled As Stopwatch = Stopwatch.StartNew()   'home swallows soft key A for a second after it opens
+                                    WaitFor(Function() settled.ElapsedMilliseconds > 1000)
                                     steps(home, sim)
                                     If home.Visible Then home.formLeaving() : home.Close()
                                 End Sub)

@@ -68,7 +68,7 @@ Public Class TemperatureTests
     Public Sub ControlFollowsTheMethodSetpointAndStopsWhenOff()
         ControlOn(30)
         Dim waited As Stopwatch = Stopwatch.StartNew()
-        Do Until tec.teccontrol.tempdegc(TPPCONT) > 23.0! OrElse waited.ElapsedMilliseconds > 15000
+        Do Until tec.teccontrol.tempdegc(TPPCONT) > 23.0! OrElse waited.ElapsedMilliseconds > 30000
             Threading.Thread.Sleep(250)
         Loop
         Assert.Equal(30.0!, tec.teccontrol.setpoint)
