@@ -56,11 +56,12 @@ Public Class CalibrationTests
     Friend Shared Function Drive(ByVal messages As List(Of String), ParamArray steps() As String) As Timer
         Dim driver As New Timer With {.Interval = 200}
         Dim done As Integer = 0
+        Dim shown As New Showings
         AddHandler driver.Tick, Sub()
                                     If done = steps.Length Then Exit Sub
                                     Dim screen() As String = steps(done).Split(":"c)
                                     For Each f As Form In Application.OpenForms
-                                        If f.Visible AndAlso f.GetType.Name.EndsWith(screen(0)) Then
+                                        If f.GetType.Name.EndsWith(screen(0)) AndAlso shown.Ready(f) Then
                                             done += 1
                                             If TypeOf f Is frmOBDAREX_Msgpopup Then messages.Add(msgpopup.message)
                                             For Each key As Char In screen(1)

@@ -87,16 +87,17 @@ Public Class ConfigTests
     Private Function EntryDriver(ByVal keys As String, ByVal popups As List(Of String)) As Timer
         Dim driver As New Timer With {.Interval = 200}
         Dim entries As Integer = 0
+        Dim shown As New Showings
         AddHandler driver.Tick, Sub()
                                     For Each f As Form In Application.OpenForms
-                                        If TypeOf f Is frmOBDAREX_Msgpopup AndAlso f.Visible Then
+                                        If TypeOf f Is frmOBDAREX_Msgpopup AndAlso shown.Ready(f) Then
                                             popups.Add(msgpopup.message)
                                             f.DialogResult = DialogResult.OK
                                             Exit Sub
                                         End If
                                     Next
                                     For Each f As Form In Application.OpenForms
-                                        If TypeOf f Is frmOBDAREX_NumericalEntry AndAlso f.Visible AndAlso entries < keys.Length Then
+                                        If TypeOf f Is frmOBDAREX_NumericalEntry AndAlso entries < keys.Length AndAlso shown.Ready(f) Then
                                             entries += 1
                                             f.GetType.GetMethod("picboxSoft" & keys(entries - 1) & "_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})
                                             Exit Sub

@@ -10,6 +10,7 @@ Public Class ScaleTests
     Private Function Driver(ByVal popups As List(Of String), ByVal ParamArray steps() As String) As Timer
         Dim driverTimer As New Timer With {.Interval = 200}
         Dim stepno As Integer = 0
+        Dim shown As New Showings
         AddHandler driverTimer.Tick, Sub()
                                          For Each f As Form In Application.OpenForms
                                              If f.Visible AndAlso f.GetType.Name = "MessageBoxForm" Then
@@ -18,7 +19,7 @@ Public Class ScaleTests
                                                  f.Close()
                                                  Exit Sub
                                              End If
-                                             If f.Visible AndAlso stepno < steps.Length AndAlso (TypeOf f Is frmOBDAREX_Msgpopup OrElse TypeOf f Is frmOBDAREX_ListDialog) Then
+                                             If stepno < steps.Length AndAlso (TypeOf f Is frmOBDAREX_Msgpopup OrElse TypeOf f Is frmOBDAREX_ListDialog) AndAlso shown.Ready(f) Then
                                                  Dim answer As String = steps(stepno)
                                                  stepno += 1
                                                  Dim key As String = answer

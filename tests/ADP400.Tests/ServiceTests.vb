@@ -18,10 +18,11 @@ Public Class ServiceTests
     Private Shared Function Answer(ByVal ParamArray steps() As Action(Of Form)) As Timer
         Dim driver As New Timer With {.Interval = 200}
         Dim answered As Integer = 0
+        Dim shown As New Showings
         AddHandler driver.Tick, Sub()
                                     For Each f As Form In Application.OpenForms
-                                        If f.Visible AndAlso answered < steps.Length AndAlso (TypeOf f Is frmOBDAREX_ListDialog OrElse
-                                                TypeOf f Is frmOBDAREX_NumericalEntry OrElse TypeOf f Is frmOBDAREX_Msgpopup) Then
+                                        If answered < steps.Length AndAlso (TypeOf f Is frmOBDAREX_ListDialog OrElse
+                                                TypeOf f Is frmOBDAREX_NumericalEntry OrElse TypeOf f Is frmOBDAREX_Msgpopup) AndAlso shown.Ready(f) Then
                                             answered += 1
                                             steps(answered - 1)(f)
                                             Exit Sub

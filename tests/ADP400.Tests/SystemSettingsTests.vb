@@ -24,9 +24,10 @@ Public Class SystemSettingsTests
     ' As Select on Remote Display does, its list answered with the item at position pick.
     Private Shared Sub SelectRemoteDisplay(ByVal screen As MenuSetupSystemDisp, ByVal pick As Integer)
         Dim driver As New Timer With {.Interval = 200}
+        Dim shown As New Showings
         AddHandler driver.Tick, Sub()
                                     For Each f As Form In Application.OpenForms
-                                        If TypeOf f Is frmOBDAREX_ListDialog AndAlso f.Visible Then
+                                        If TypeOf f Is frmOBDAREX_ListDialog AndAlso shown.Ready(f) Then
                                             driver.Stop()
                                             alist.curpos = pick
                                             f.GetType.GetMethod("picboxSoftD_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, Nothing})

@@ -25,6 +25,17 @@ Public Module TestEnv
     End Sub
 End Module
 
+' Which shown screens a driver may answer: Mono loads a form on its first message, after it is visible, so a
+' screen is answered once it has stayed shown for a tick, and each showing once (a re-shown form has a new window).
+Public Class Showings
+    Private ReadOnly seen As New HashSet(Of IntPtr), answered As New HashSet(Of IntPtr)
+
+    Public Function Ready(ByVal f As Form) As Boolean
+        If Not f.Visible OrElse answered.Contains(f.Handle) OrElse seen.Add(f.Handle) Then Return False
+        Return answered.Add(f.Handle)
+    End Function
+End Class
+
 ' The serial device simulator (stubs/DeviceSim) on the app folder's COM links, stopped on Dispose.
 Public Class DeviceSim
     Implements IDisposable
