@@ -49,7 +49,9 @@ Public Class TemperatureTests
     ' then control switched on.
     Private Shared Sub ControlOn(ByVal settemp As Single)
         methods.items(0).settemp = settemp
+        tec.teccontrol.teccontrol = False   'off until switched on, as at power-up: an earlier test's start may have left it on
         tec.teccontrol.start()
+        Threading.Thread.Sleep(1500)   'the thread's first tick takes it as off, so switching on sets this controller on
         methods.initselectedmethod()
         Switch()
     End Sub
