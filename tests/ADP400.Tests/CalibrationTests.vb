@@ -97,6 +97,7 @@ Public Class CalibrationTests
         optics.calib.save()
         Dim messages As New List(Of String)
         Dim driver As Timer = Drive(messages, "Msgpopup:D", "Msgpopup:C")
+        users.keeploggedin = 0   'the screen is never shown, so nothing would stop its idle-exit timer (a power-up reloads it)
         Using screen As New MenuCalibration
             screen.setuptext(True)
             For Each answer As Double In {1.05, 1.0}

@@ -9,12 +9,15 @@ Public Class MenuActionKeyTests
         If lang.names Is Nothing Then lang.names = New String(444) {}
         If lang.values Is Nothing Then lang.values = New String(186) {}
         config.disp.header = before
+        Dim keep As Integer = users.keeploggedin
+        users.keeploggedin = 0   'the screen is never shown, so nothing would stop its idle-exit timer
         Using form As New MenuSetupSystemDispConfig
             form.setuptext(True)
             menus.curpos = 0
             menus.action = action
             form.menuactions()
         End Using
+        users.keeploggedin = keep
         Assert.Equal(after, config.disp.header)
     End Sub
 
