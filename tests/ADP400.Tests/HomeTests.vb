@@ -60,25 +60,19 @@ Public Class HomeTests
     ' Runs the steps on the form's own message loop once the form has shown for a moment (as a user reacts).
     Friend Shared Sub WhenShown(ByVal form As Form, ByVal steps As Action)
         Dim timer As New Timer With {.Interval = 300}
-        Dim seen As Boolean = False
+        Dim shown As New Showings
         AddHandler timer.Tick, Sub()
-                                   If seen And form.Visible Then
+                                   If shown.Ready(form) Then
                                        timer.Dispose()
                                        steps()
                                    End If
-                                   seen = form.Visible
                                End Sub
         timer.Start()
     End Sub
 
     ' Lets the screens run (timers, the sensor thread) until the condition holds, 20 s at most.
     Friend Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim waited As Stopwatch = Stopwatch.StartNew()
-        Do Until condition() OrElse waited.ElapsedMilliseconds > 20000
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Assert.True(condition())
+        Assert.True(LoginTests.WaitFor(condition, 20))
     End Sub
 
     Friend Shared Sub Press(ByVal form As Form, ByVal key As Keys, Optional ByVal heldms As Integer = 0)
