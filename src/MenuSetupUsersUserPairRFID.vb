@@ -38,6 +38,7 @@ Public Class MenuSetupUsersUserPairRFID
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sb As StringBuilder
+        DialogResult = Windows.Forms.DialogResult.None   'a shown-again form keeps its last one under Mono
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         BackColor = backgroundcolour
 

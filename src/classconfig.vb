@@ -215,6 +215,7 @@ Public Class classconfig
         disp.initialise()
         datetime.initialise()
         temp.initialise()
+        tec.startstoppeltier()   'the controller follows the defaulted mode, as Setup -> System -> Temperature does
         maint.initialise()
     End Sub
 

@@ -1355,7 +1355,7 @@ Public Class classusers
                     If ignoreinactive = False Or member(count).active Then
                         foundat = count + 1
                     Else
-                        If member(count).failedlogin >= userlockout Then foundat = count + 1
+                        If (userlockout > 0) And (member(count).failedlogin >= userlockout) Then foundat = count + 1
                     End If
                 End If
             Next

@@ -22,7 +22,7 @@ Partial Module colourandconnect
     Public Const PELTIERICONS_TICK As Integer = 5
     Public Const PELTIERICONS_CROSS As Integer = 6
 
-    Public Declare Function NTLMSetUserInfo Lib "Ntlmssp.dll" (ByVal pszUser As String, ByVal pszPassword As String) As Boolean
+    Public Declare Function NTLMSetUserInfo Lib "Ntlmssp.dll" (ByVal pszUser As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal pszPassword As String) As Boolean   'a user without a PIN passes NULL
     Public Declare Function NTLMDeleteUser Lib "Ntlmssp.dll" (ByVal pszUser As String) As Boolean
 
     Public COLOUR_PALETTE_XYLEMBLUE As Drawing.Color = Color.FromArgb(0, 133, 173)
@@ -620,8 +620,8 @@ Partial Module colourandconnect
 
             For Each usbdiskssdirinfo In subdirs
                 If (((usbdiskssdirinfo.FullName Like "?USBDisk*")) Or
-                    ((usbdiskssdirinfo.FullName Like "\USBStick*")) Or
-                    ((usbdiskssdirinfo.FullName Like "\Hard Disk*"))) Then
+                    ((usbdiskssdirinfo.FullName Like "?USBStick*")) Or
+                    ((usbdiskssdirinfo.FullName Like "?Hard Disk*"))) Then
                     'folder exists
                     Try
                         usbdiskfilenames = IO.Directory.GetFiles(usbdiskssdirinfo.FullName)
@@ -651,8 +651,8 @@ Partial Module colourandconnect
 
             For Each usbdiskssdirinfo In subdirs
                 If (((usbdiskssdirinfo.FullName Like "?USBDisk*")) Or
-                    ((usbdiskssdirinfo.FullName Like "\USBStick*")) Or
-                    ((usbdiskssdirinfo.FullName Like "\Hard Disk*"))) Then
+                    ((usbdiskssdirinfo.FullName Like "?USBStick*")) Or
+                    ((usbdiskssdirinfo.FullName Like "?Hard Disk*"))) Then
                     'folder exists
                     usbdisksdiscovered = usbdisksdiscovered + 1
                     singleusbdiskfullname = usbdiskssdirinfo.FullName

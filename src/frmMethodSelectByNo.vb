@@ -146,6 +146,7 @@ Public Class frmMethodSelectByNo
         timerKeydown.Enabled = True
     End Sub
     Friend Sub picboxSoftA_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseUp
+        timerKeydown.Enabled = False
         picboxSoftA.BackColor = COLOUR_BUTTON_A_UP
         picboxSoftA_Click(sender, e)
     End Sub
@@ -159,6 +160,7 @@ Public Class frmMethodSelectByNo
         timerKeydown.Enabled = True
     End Sub
     Private Sub picboxSoftB_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftB.MouseUp
+        timerKeydown.Enabled = False
         picboxSoftB.BackColor = COLOUR_BUTTON_B_UP
         picboxSoftB_Click(sender, e)
     End Sub
@@ -172,6 +174,7 @@ Public Class frmMethodSelectByNo
         timerKeydown.Enabled = True
     End Sub
     Private Sub picboxSoftC_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftC.MouseUp
+        timerKeydown.Enabled = False
         picboxSoftC.BackColor = COLOUR_BUTTON_C_UP
         picboxSoftC_Click(sender, e)
     End Sub
@@ -184,6 +187,7 @@ Public Class frmMethodSelectByNo
         timerKeydown.Enabled = True
     End Sub
     Private Sub picboxSoftD_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseUp
+        timerKeydown.Enabled = False
         picboxSoftD.BackColor = COLOUR_BUTTON_D_UP
         picboxSoftD_Click(sender, e)
     End Sub

@@ -162,13 +162,13 @@ Public Class frmSplashScreen
                 config.calc_filterreminder(config.maint.backupreminder, config.maint.backuplast, config.maint.backupscheduled)
             End If
 
-            If config.savedresultsopts.lastexported = New DateTime(1900, 1, 1) Then
+            If config.savedresultsopts.lastexported <= New DateTime(1900, 1, 1) Then
                 config.savedresultsopts.lastexported = Now
                 config.savedresultsopts.lastscheduled = Now
                 config.savedresultsopts.save()
             End If
 
-            If config.syslogopts.lastexported = New DateTime(1900, 1, 1) Then
+            If config.syslogopts.lastexported <= New DateTime(1900, 1, 1) Then
                 config.syslogopts.lastexported = Now
                 config.syslogopts.lastscheduled = Now
                 config.syslogopts.save()

@@ -33,6 +33,7 @@ Public Class frm_UIPasswordEntry
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         g = Me.CreateGraphics   'a shown-again form has a new window
+        Me.DialogResult = Windows.Forms.DialogResult.None   'and keeps its last result under Mono
 
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour

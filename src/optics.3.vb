@@ -473,7 +473,6 @@ Partial Public Module optics
         phaseavgzerooff = -polsensor.pol.phaseavg + odphasecorrection(polsensor.pol.absod)
         polsensor.pol.od = 0
 
-        optics.calib.current.lastzeroby = users.member(0).name
         Dim localtime As Date = Now
         optics.calib.current.lastzerodate = localtime.ToString(globals.config.datetime.dateformatstring(0)) & " " & localtime.ToString("HH:mm")
         If globals.config.glp.batch = 0 Then
@@ -511,6 +510,7 @@ Partial Public Module optics
 
         ' Saved last, so the stored calibration carries the new zero by, date and details
         ' together.
+        optics.calib.current.lastzeroby = user
         optics.calib.save()
     End Sub
 

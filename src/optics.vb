@@ -201,12 +201,12 @@ Partial Public Module optics
                         ' noreading sorts at or below the stabilising states and readingtaken at
                         ' or above the taken states. Reordering the enum changes which results get
                         ' recalculated.
-                        If result.saved <= enumsaved.noreading Then
+                        If result.saved <= enumsaved.stabilising Then
                             dotzero = True
                         End If
                     Else 'temp control
                         If teccontrol.timerInStabTol.Elapsed.TotalSeconds > methods.selectedmethod.stability.noof Then
-                            If result.saved <= enumsaved.noreading Then
+                            If result.saved <= enumsaved.stabilising Then
                                 dotzero = True
                             End If
                         End If

@@ -26,10 +26,15 @@ Public Class CfrTests
         config.loadfromdatabase()
     End Sub
 
-    ' Read (A) on home: "Preparing data..." until the buffer is stable, then the reading is taken and saved.
-    <Fact>
-    Public Sub ReadingIsTakenWhenStableAndSaved()
+    ' Read (A) on home: "Preparing data..." until the buffer is stable (or the method's stability delay has
+    ' passed), then the reading is taken and saved.
+    <Theory>
+    <InlineData(classmethods.classmethod.classstability.STABNONE)>
+    <InlineData(classmethods.classmethod.classstability.STABDELAY)>
+    Public Sub ReadingIsTakenWhenStableAndSaved(ByVal stability As Byte)
         Dim saved As Long
+        methods.selectedmethod.stability.mode = stability
+        methods.selectedmethod.stability.noof = 2
         LoginTests.OnHome(Sub(home)
                               Assert.True(LoginTests.WaitFor(Function() autozero = AUTOZERODONE And optics.result.saved <> optics.enumsaved.stabilising, 10))
                               sim.Send("rotation 20")
@@ -44,6 +49,15 @@ Public Class CfrTests
         Assert.True(reading.loadfromdatabase(saved, True))
         Assert.Equal("20.00", reading.reading.ToString("0.00"))
         Assert.Equal(users.member(operatorindex).actualname, reading.user)
+    End Sub
+
+    ' A user accepted on the CFR review has no PIN yet; adding it still hands its name to the network login.
+    <Fact>
+    Public Sub UserAcceptedOnTheReviewIsAdded()
+        Dim member As New classusers.classmember With {.name = "reviewed", .actualname = "Reviewed User", .usertype = users.member(users.findname("calibrator", True)).usertype}
+        Assert.True(users.add(member))
+        users.loadfromdatabase()
+        Assert.True(users.findname("reviewed") > 0)
     End Sub
 
     ' Sign (C) on a saved result's signatures: the user confirms with the PIN, passes it and comments; the

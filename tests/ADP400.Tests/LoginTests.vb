@@ -73,30 +73,33 @@ Public Class LoginTests
         Assert.Equal("User '' failed to login.", syslog.text)
     End Sub
 
-    ' Setup → Users → a user → Advanced → RFID tag: the tag presented is paired with the user.
+    ' Setup → Users → a user → Advanced → RFID tag: the tag presented is paired with the user, also on a
+    ' second pairing in the same run.
     <Fact>
     Public Sub TagPresentedOnThePairingScreenIsPaired()
         Dim messages As New List(Of String)
-        Dim driver As Timer = CalibrationTests.Drive(messages, "Msgpopup:A")
-        Dim presenter As New Timer With {.Interval = 200}
-        AddHandler presenter.Tick, Sub()
-                                       If Application.OpenForms.OfType(Of MenuSetupUsersUserPairRFID).Any() Then
-                                           presenter.Stop()
-                                           sim.Send("tag " & Tag)
-                                       End If
-                                   End Sub
-        presenter.Start()
-        Dim screen As New MenuSetupUsersUserAdvanced With {.userindex = operatorindex}
-        AddHandler screen.Shown, Sub()
-                                     menus.curpos = 2
-                                     menus.action = classmenu.menuaction.selected
-                                     screen.menuactions()
-                                     screen.Close()
-                                 End Sub
-        screen.ShowDialog()
+        Dim driver As Timer = CalibrationTests.Drive(messages, "Msgpopup:A", "Msgpopup:A")
+        For Each presented As String In {Tag, "0123456780"}
+            Dim presenter As New Timer With {.Interval = 200}
+            AddHandler presenter.Tick, Sub()
+                                           If Application.OpenForms.OfType(Of MenuSetupUsersUserPairRFID).Any() Then
+                                               presenter.Stop()
+                                               sim.Send("tag " & presented)
+                                           End If
+                                       End Sub
+            presenter.Start()
+            Dim screen As New MenuSetupUsersUserAdvanced With {.userindex = operatorindex}
+            AddHandler screen.Shown, Sub()
+                                         menus.curpos = 2
+                                         menus.action = classmenu.menuaction.selected
+                                         screen.menuactions()
+                                         screen.Close()
+                                     End Sub
+            screen.ShowDialog()
+            Assert.Equal(presented, users.member(operatorindex).tagid)
+        Next
         driver.Stop()
-        Assert.Equal({"The RFID tag has been paired."}, messages)
-        Assert.Equal(Tag, users.member(operatorindex).tagid)
+        Assert.Equal({"The RFID tag has been paired.", "The RFID tag has been paired."}, messages)
     End Sub
 
     ' On home a user's tag logs that user in and, presented again, out; an idle user is logged out after

@@ -106,7 +106,7 @@ Public Class ServiceTests
     End Sub
 
     ' Defaulting the System group puts its settings back, logs it, and on the Peltier model the
-    ' temperature stays controlled, also after a restart.
+    ' temperature is controlled again (the controller switched on), also after a restart.
     <Fact>
     Public Sub DefaultingSystemRestoresItAndKeepsTemperatureControl()
         Prepare()
@@ -114,6 +114,9 @@ Public Class ServiceTests
         instrument.load()
         config.disp.backlight = 30
         config.disp.save()
+        tec.teccontrol.teccontrol = False   'measure only, as Setup > System > Temperature leaves it
+        Dim sim As New DeviceSim()   'the controller on COM1, as power-up sets it up
+        Assert.True(tec.teccontrol.setup())
         Try
             Using defaults As New MenuServiceToolsDefault With {.deflevel = 3}
                 AddHandler defaults.Shown, Sub()
@@ -127,11 +130,14 @@ Public Class ServiceTests
                 defaults.ShowDialog()
             End Using
             Assert.Equal(CByte(1), config.temp.mode)
+            Assert.True(tec.teccontrol.teccontrol)
             config.loadfromdatabase()
             Assert.Equal(CByte(80), config.disp.backlight)
             Assert.Equal(CByte(1), config.temp.mode)
             Assert.Contains("Instrument defaulted (" & lang.names(18) & ").", Logged())
         Finally
+            tec.ComPortTEC.Close()
+            sim.Dispose()
             Restore()
         End Try
     End Sub
