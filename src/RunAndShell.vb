@@ -25,6 +25,9 @@ Module RunAndShell
             iRet = CreateProcess(OurDir & src, "", IntPtr.Zero, IntPtr.Zero, dwCreationFlags, dwCreationFlags, IntPtr.Zero, IntPtr.Zero, SI, Processinf)
             If iRet Then
                 Application.Exit()
+                ' Mono's Exit ends only the innermost dialog's loop; the ones below it would wait on
+                ' with every window gone, so the program ends here.
+                End
                 Return 0
             Else
                 iRet = GetLastError()

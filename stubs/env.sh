@@ -13,6 +13,7 @@ mkdir -p "$ADP400_APPDIR/Databases" "$ADP400_APPDIR/User" "$ADP400_APPDIR/Temp"
 mkdir -p /Windows /SDMemory/Tools
 ln -sf "$ADP400_STUBS/bin/cerdisp.exe" /Windows/cerdisp.exe
 ln -sf "$ADP400_STUBS/bin/Software Update.exe" "/SDMemory/Tools/Software Update.exe"
+ln -sf "$ADP400_STUBS/bin/Hardware-Test.exe" /SDMemory/Tools/Hardware-Test.exe
 
 export LANG=C
 export MONO_IOMAP=all

@@ -5,6 +5,8 @@
  * ADP400_PRINTER (default /SDMemory/ADP400/printer.out). SetSystemTime sets the board's clock: it keeps
  * the time given as an offset from this machine's clock in /SDMemory/ADP400/clock.offset, which the
  * preloaded ptyshim.c adds to the time functions the program reads. */
+#include <errno.h>
+#include <spawn.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <sys/syscall.h>
@@ -50,10 +52,23 @@ int WUSB_GetTimeOuts(void *devicedata, void *timeouts) { return 0; }
 int WUSB_SetTimeOuts(void *devicedata, void *timeouts) { return 0; }
 void WUSB_ClosePort(void *devicedata) { }
 
-/* coredll.dll: no programs are started by CreateProcess. */
+/* coredll.dll: CreateProcess starts the image (its "\" path read as "/") with the command line as its one
+ * argument, without waiting; nonzero when started, else GetLastError gives the Win32 error. */
+extern char **environ;
+static int last_error;
 int CreateProcess(char *image, char *cmdline, void *pa, void *ta, int inherit, int flags,
-                  void *env, void *dir, unsigned char *si, void *pi) { return 0; }
-int GetLastError(void) { return 2; }
+                  void *env, void *dir, unsigned char *si, void *pi)
+{
+    char path[4096];
+    snprintf(path, sizeof path, "%s", image);
+    for (char *c = path; *c; c++) if (*c == '\\') *c = '/';
+    char *argv[] = { path, cmdline && *cmdline ? cmdline : NULL, NULL };
+    pid_t pid;
+    int err = posix_spawn(&pid, path, NULL, NULL, argv, environ);
+    last_error = err == 0 ? 0 : err == ENOENT ? 2 : err == EACCES ? 5 : 31;   /* file not found, access denied, failed */
+    return err == 0;
+}
+int GetLastError(void) { return last_error; }
 int keybd_event(unsigned char vk, unsigned char scan, int flags, int extra) { return 1; }
 void mouse_event(long flags, long dx, long dy, long buttons, long extra) { }
 

@@ -1,5 +1,5 @@
 ' Tests of the service screens (Service Menu, PIN 9129): Service Tools' debug mode, the distributors
-' menu, factory defaults and the key-press statistics, driven as their keys drive them.
+' menu, factory defaults, hardware tests and the key-press statistics, driven as their keys drive them.
 Imports System.Reflection
 
 Public Class ServiceTests
@@ -179,6 +179,19 @@ Public Class ServiceTests
             Assert.StartsWith("1,0,1,0,0,", counts)
         Finally
             Restore()
+        End Try
+    End Sub
+
+    ' Service Tools > Hardware Tests with a tool that can't be started (here not executable): the error is
+    ' returned and the program goes on (a started tool ends the program).
+    <Fact>
+    Public Sub HardwareTestsThatCannotStartTheToolReturnTheError()
+        IO.File.WriteAllText(AppFolder & "/Temp/Hardware-Test.exe", "")
+        Try
+            Assert.Equal(5, RunAndShell.RunProgram("\SDMemory\ADP400\Temp\", "Hardware-Test.exe"))   'access denied
+        Finally
+            Environment.CurrentDirectory = AppFolder
+            IO.File.Delete(AppFolder & "/Temp/Hardware-Test.exe")
         End Try
     End Sub
 
