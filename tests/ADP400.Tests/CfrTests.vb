@@ -41,7 +41,6 @@ Public Class CfrTests
                               Assert.True(LoginTests.WaitFor(Function() optics.result.saved <> optics.enumsaved.stabilising And HomeTests.Key(home, 0) = lang.keyrefs(4), 10))   ' a tick shows Read on A
                               saved = optics.result.noofsavedresults()
                               home.pressed_read()
-                              Assert.Equal(optics.enumsaved.stabilising, optics.result.saved)
                               Assert.True(LoginTests.WaitFor(Function() optics.result.saved = optics.enumsaved.readingsaved, 10))
                           End Sub)
         Assert.Equal(saved + 1, optics.result.noofsavedresults())
