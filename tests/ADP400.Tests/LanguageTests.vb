@@ -73,6 +73,8 @@ Public Class LanguageTests
         lang.loadavailable(False)
         lang.loadlanguage("ENGLISH")
         Dim rows = Function(first As Integer, last As Integer) Enumerable.Range(first, last - first + 1).Select(Function(i) menus.item(i).name & ": " & menus.item(i).value).ToArray()
+        Dim keep As Integer = users.keeploggedin
+        users.keeploggedin = 0   'the screens are never shown, so nothing would stop the idle-exit timers their Load starts
         Using export As New MenuDataSavedOptionsExport
             export.exportoptions = New classconfig.classlogoptions("test")
             export.exportoptions.format = classconfig.classlogoptions.enumformat.pdf
@@ -83,6 +85,7 @@ Public Class LanguageTests
             backup.GetType.GetMethod("OnLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(backup, {EventArgs.Empty})
             Assert.Equal({"Schedule", "Destination"}, {menus.item(1).name, menus.item(2).name})
         End Using
+        users.keeploggedin = keep
     End Sub
 
     ' The order row of the log options reads the order the list is shown in (sortorder newestfirst, oldestfirst).

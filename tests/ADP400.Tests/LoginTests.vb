@@ -93,7 +93,8 @@ Public Class LoginTests
                                          menus.curpos = 2
                                          menus.action = classmenu.menuaction.selected
                                          screen.menuactions()
-                                         screen.Close()
+                                         menus.action = classmenu.menuaction.quit   'left with A, which stops its idle-exit timer
+                                         screen.menuactions()
                                      End Sub
             screen.ShowDialog()
             Assert.Equal(presented, users.member(operatorindex).tagid)
