@@ -97,7 +97,7 @@ Public Class CalibrationTests
         optics.calib.save()
         Dim messages As New List(Of String)
         Dim driver As Timer = Drive(messages, "Msgpopup:D", "Msgpopup:C")
-        users.keeploggedin = 0   'the screen is never shown, so nothing would stop its idle-exit timer (a power-up reloads it)
+        IdleExitOff()   'a power-up reloads it
         Using screen As New MenuCalibration
             screen.setuptext(True)
             For Each answer As Double In {1.05, 1.0}
@@ -124,7 +124,7 @@ Public Class CalibrationTests
         optics.calib.current.lastspandate = New Date(2026, 3, 5).ToString(config.datetime.dateformatstring(0)) & " 14:30"
         Dim messages As New List(Of String)
         Dim driver As Timer = Drive(messages, "Msgpopup:A")
-        users.keeploggedin = 0   'the screen is never shown, so nothing would stop its idle-exit timer (a power-up reloads it)
+        IdleExitOff()   'a power-up reloads it
         Using screen As New MenuCalibrationReport
             For Each handler As String In {"MenuCalibrationInfo_GotFocus", "picboxSoftD_Click"}
                 screen.GetType.GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(screen, {Nothing, Nothing})

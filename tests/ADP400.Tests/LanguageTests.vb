@@ -73,8 +73,7 @@ Public Class LanguageTests
         lang.loadavailable(False)
         lang.loadlanguage("ENGLISH")
         Dim rows = Function(first As Integer, last As Integer) Enumerable.Range(first, last - first + 1).Select(Function(i) menus.item(i).name & ": " & menus.item(i).value).ToArray()
-        Dim keep As Integer = users.keeploggedin
-        users.keeploggedin = 0   'the screens are never shown, so nothing would stop the idle-exit timers their Load starts
+        Dim keep As Integer = IdleExitOff()
         Using export As New MenuDataSavedOptionsExport
             export.exportoptions = New classconfig.classlogoptions("test")
             export.exportoptions.format = classconfig.classlogoptions.enumformat.pdf

@@ -9,8 +9,7 @@ Public Class MenuActionKeyTests
         If lang.names Is Nothing Then lang.names = New String(444) {}
         If lang.values Is Nothing Then lang.values = New String(186) {}
         config.disp.header = before
-        Dim keep As Integer = users.keeploggedin
-        users.keeploggedin = 0   'the screen is never shown, so nothing would stop its idle-exit timer
+        Dim keep As Integer = IdleExitOff()
         Using form As New MenuSetupSystemDispConfig
             form.setuptext(True)
             menus.curpos = 0

@@ -116,8 +116,8 @@ Public Class ServiceTests
         config.disp.save()
         tec.teccontrol.teccontrol = False   'measure only, as Setup > System > Temperature leaves it
         Dim sim As New DeviceSim()   'the controller on COM1, as power-up sets it up
-        Assert.True(tec.teccontrol.setup())
         Try
+            Assert.True(tec.teccontrol.setup())
             Using defaults As New MenuServiceToolsDefault With {.deflevel = 3}
                 AddHandler defaults.Shown, Sub()
                                                Act(defaults, 2, classmenu.menuaction.selected)

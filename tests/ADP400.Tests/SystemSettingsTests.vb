@@ -9,7 +9,7 @@ Public Class SystemSettingsTests
 
     Public Sub New()
         LayDatabases("CONFIG.SDF")
-        users.keeploggedin = 0   'the screens are never shown, so nothing would stop their idle-exit timers
+        IdleExitOff()
         lang.loadavailable(False)
         lang.loadlanguage("ENGLISH")
     End Sub

@@ -23,6 +23,14 @@ Public Module TestEnv
         End Using
         Environment.CurrentDirectory = AppFolder
     End Sub
+
+    ' Screens a test drives without showing them never reach their own quit, the only thing that stops their
+    ' idle-exit timers (plain Timer fields, which Dispose leaves running); one left running ends a later test's
+    ' dialog 30 s on. With keep-logged-in 0 they don't start: this sets it and returns the time before.
+    Public Function IdleExitOff() As Integer
+        IdleExitOff = users.keeploggedin
+        users.keeploggedin = 0
+    End Function
 End Module
 
 ' Which shown screens a driver may answer: Mono loads a form on its first message, after it is visible, so a

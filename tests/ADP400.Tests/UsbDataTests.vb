@@ -64,7 +64,7 @@ Public Class UsbDataTests
         instrument.load()
         config.loadfromdatabase()
         users.loadfromdatabase()
-        users.keeploggedin = 0
+        IdleExitOff()
         Return keep
     End Function
 
