@@ -71,7 +71,7 @@ Public Class MenuSetupSystemTemp
 				Select Case menus.curpos
 					Case 0
 						alist.autolist(config.temp.mode, menus.item(menus.curpos).name, 51, 2)
-						startstoppeltier()
+						If config.temp.mode <> prevtempmode Then startstoppeltier()
 						If config.temp.mode Then
 							syslog.add(classsyslog.types.success, "Temperature control enabled.")
 						Else

@@ -214,8 +214,10 @@ Public Class classconfig
     Public Sub initialise_system()
         disp.initialise()
         datetime.initialise()
+        Dim prevtempmode As Byte = temp.mode
         temp.initialise()
-        tec.startstoppeltier()   'the controller follows the defaulted mode, as Setup -> System -> Temperature does
+        'the controller follows a changed mode, as Setup -> System -> Temperature does; a reset would clear its auto power
+        If temp.mode <> prevtempmode Then tec.startstoppeltier()
         maint.initialise()
     End Sub
 

@@ -79,7 +79,7 @@ Partial Module colourandconnect
 					Try
 						Dim _directories() As DirectoryInfo = diSource.GetDirectories()
 						For Each d In _directories
-							If d.FullName.ToLower <> "\SDMemory\ADP400\User\customisation".ToLower Then
+							If Not (d.FullName.ToLower Like "?sdmemory?adp400?user?customisation") Then
 								Directory.Delete(d.FullName, True)
 							End If
 						Next

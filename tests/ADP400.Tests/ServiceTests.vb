@@ -106,38 +106,67 @@ Public Class ServiceTests
     End Sub
 
     ' Defaulting the System group puts its settings back, logs it, and on the Peltier model the
-    ' temperature is controlled again (the controller switched on), also after a restart.
+    ' temperature is controlled again (the controller switched on), also after a restart. Defaulting
+    ' it again with control on leaves the controller in control: the block stays at the setpoint.
     <Fact>
     Public Sub DefaultingSystemRestoresItAndKeepsTemperatureControl()
         Prepare()
         LayDatabases("instrument.sdf")
         instrument.load()
+        tec.tempconsts.load()
+        methods.loadfromdatabase()
+        methods.selected = 0
+        methods.items(0).settemp = 20
+        methods.initselectedmethod()
         config.disp.backlight = 30
         config.disp.save()
-        tec.teccontrol.teccontrol = False   'measure only, as Setup > System > Temperature leaves it
-        Dim sim As New DeviceSim()   'the controller on COM1, as power-up sets it up
+        config.temp.mode = 0   'measure only, as Setup > System > Temperature leaves it
+        tec.teccontrol.teccontrol = False
+        Dim defaultsystem As Action = Sub()
+                                          Using defaults As New MenuServiceToolsDefault With {.deflevel = 3}
+                                              AddHandler defaults.Shown, Sub()
+                                                                             Act(defaults, 2, classmenu.menuaction.selected)
+                                                                             Act(defaults, 4, classmenu.menuaction.right)
+                                                                             Act(defaults, 0, classmenu.menuaction.quit)
+                                                                             Dim driver As Timer = Answer(Sub(f) Press(f, "C"c))
+                                                                             Act(defaults, 2, classmenu.menuaction.quit)
+                                                                             driver.Stop()
+                                                                         End Sub
+                                              defaults.ShowDialog()
+                                          End Using
+                                      End Sub
+        Dim sim As DeviceSim = Nothing
         Try
+            sim = New DeviceSim()   'the controller on COM1 and its thread, as power-up sets them up
             Assert.True(tec.teccontrol.setup())
-            Using defaults As New MenuServiceToolsDefault With {.deflevel = 3}
-                AddHandler defaults.Shown, Sub()
-                                               Act(defaults, 2, classmenu.menuaction.selected)
-                                               Act(defaults, 4, classmenu.menuaction.right)
-                                               Act(defaults, 0, classmenu.menuaction.quit)
-                                               Dim driver As Timer = Answer(Sub(f) Press(f, "C"c))
-                                               Act(defaults, 2, classmenu.menuaction.quit)
-                                               driver.Stop()
-                                           End Sub
-                defaults.ShowDialog()
-            End Using
+            tec.teccontrol.start()
+            Threading.Thread.Sleep(1500)   'its first tick takes control as off
+            tec.teccontrol.pause = True   'the thread keeps off the port while the mode changes
+            Threading.Thread.Sleep(1000)
+            defaultsystem()
+            tec.teccontrol.pause = False
             Assert.Equal(CByte(1), config.temp.mode)
             Assert.True(tec.teccontrol.teccontrol)
             config.loadfromdatabase()
             Assert.Equal(CByte(80), config.disp.backlight)
             Assert.Equal(CByte(1), config.temp.mode)
             Assert.Contains("Instrument defaulted (" & lang.names(18) & ").", Logged())
+            Dim waited As Stopwatch = Stopwatch.StartNew()   'the thread sends auto power; the block falls to 20
+            Do Until tec.teccontrol.tempdegc(TPPCONT) < 20.5! OrElse waited.ElapsedMilliseconds > 30000
+                Threading.Thread.Sleep(250)
+            Loop
+            defaultsystem()   'control on already: the controller is left in control
+            Threading.Thread.Sleep(10000)
+            Assert.InRange(tec.teccontrol.tempdegc(TPPCONT), 10.0!, 20.5!)
         Finally
+            tec.teccontrol.teccontrol = False
+            tec.teccontrol.finish = True
+            Do While tec.teccontrol.running
+                Threading.Thread.Sleep(50)
+            Loop
             tec.ComPortTEC.Close()
-            sim.Dispose()
+            If sim IsNot Nothing Then sim.Dispose()
+            methods.loadfromdatabase()
             Restore()
         End Try
     End Sub

@@ -85,24 +85,29 @@ Public Class UsbDataTests
         users.loggedin = loggedin
     End Sub
 
-    ' A copy keeps the user files and a move takes them off the instrument; each lands in its dated folder.
+    ' A copy keeps the user files and a move takes them off the instrument, but for the customisation
+    ' (the report logo); each lands in its dated folder.
     <Fact>
     Public Sub AllDataIsCopiedThenMovedToTheStick()
-        Dim pdf As String = AppFolder & "/User/PDFs/2026/01/report.pdf"
+        Dim pdf As String = AppFolder & "/User/PDFs/2026/01/report.pdf", logo As String = AppFolder & "/User/Customisation/headerlogo.bmp"
         Directory.CreateDirectory(Path.GetDirectoryName(pdf))
         File.WriteAllText(pdf, "pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(logo))
+        File.WriteAllText(logo, "logo")
         Directory.CreateDirectory(Stick)
         Try
             DataMenu(2)
             Assert.True(File.Exists(pdf))
             DataMenu(3)
             Assert.False(File.Exists(pdf))
+            Assert.True(File.Exists(logo))
             For Each job As String In {"Copied Files", "Moved Files"}
                 Dim dated As String = Directory.GetDirectories(Stick & "/PA12345/" & job).Single()
                 Assert.Equal("pdf", File.ReadAllText(dated & "/PDFs/2026/01/report.pdf"))
             Next
         Finally
             Directory.Delete(Stick, True)
+            File.Delete(logo)
         End Try
     End Sub
 
