@@ -160,11 +160,7 @@ Public Class ServiceTests
             Assert.InRange(tec.teccontrol.tempdegc(TPPCONT), 10.0!, 20.5!)
         Finally
             tec.teccontrol.teccontrol = False
-            tec.teccontrol.finish = True
-            Do While tec.teccontrol.running
-                Threading.Thread.Sleep(50)
-            Loop
-            tec.ComPortTEC.Close()
+            StopTec()
             If sim IsNot Nothing Then sim.Dispose()
             methods.loadfromdatabase()
             Restore()

@@ -11,11 +11,7 @@ Public Class TemperatureTests
     ' As power-up does for the Peltier model: the stores, then the controller set up (control off).
     ' A power-up another test ran leaves its TEC thread and port behind: both are stopped first.
     Public Sub New()
-        If tec.ComPortTEC.IsOpen Then
-            tec.teccontrol.finish = True
-            Threading.Thread.Sleep(1500)
-            tec.ComPortTEC.Close()
-        End If
+        If tec.ComPortTEC.IsOpen Then StopTec()
         LayDatabases("CONFIG.SDF")
         LayDatabases("instrument.sdf")
         LayDatabases("sensor.sdf")
@@ -34,11 +30,7 @@ Public Class TemperatureTests
     Public Sub Dispose() Implements IDisposable.Dispose
         config.temp.mode = 0
         Switch()
-        tec.teccontrol.finish = True
-        Do While tec.teccontrol.running
-            Threading.Thread.Sleep(50)
-        Loop
-        tec.ComPortTEC.Close()
+        StopTec()
         sim.Dispose()
         LayDatabases("CONFIG.SDF")
         config.loadfromdatabase()

@@ -31,6 +31,15 @@ Public Module TestEnv
         IdleExitOff = users.keeploggedin
         users.keeploggedin = 0
     End Function
+
+    ' Ends the controller's thread (a test's own, or one an earlier start left) and closes its port.
+    Public Sub StopTec()
+        tec.teccontrol.finish = True
+        Do While tec.teccontrol.running
+            Threading.Thread.Sleep(50)
+        Loop
+        tec.ComPortTEC.Close()
+    End Sub
 End Module
 
 ' Which shown screens a driver may answer: Mono loads a form on its first message, after it is visible, so a
