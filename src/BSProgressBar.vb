@@ -57,10 +57,10 @@ Public Class BSProgressBar
 					_visible = value
 					Me.Width = _widthbackup
 					Me.Height = _heightbackup
-					' Treat the bar as empty, since the Refresh below makes Paint redraw it in
-					' full.
-					lastsegments = 0
+					' The Refresh below makes Paint redraw the bar in full, so the count on screen
+					' becomes the new count.
 					calc_noofsegments()
+					lastsegments = noofsegments
 					Me.Refresh()
 				End If
 			End If
@@ -128,6 +128,7 @@ Public Class BSProgressBar
 				lastsegments = noofsegments
 				noofsegments = 0
 				drawblocks(g)
+				_value = Value
 
 			End If
 
@@ -157,7 +158,9 @@ Public Class BSProgressBar
 			' BitMap Related
 			gb.Clear(Me.BackColor)
 			' Draw outline of progress bar only, the rest is done by drawblocks method
-			gb.DrawRectangle(New Pen(Me.ForeColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+			Using outlinepen As New Pen(Me.ForeColor, 1)
+				gb.DrawRectangle(outlinepen, 0, 0, Me.Width - 1, Me.Height - 1)
+			End Using
 			' draw the blocks
 			drawblocks(gb)
 
@@ -277,6 +280,14 @@ Public Class BSProgressBar
 		' 35, since 47 * 0.75 = 35.25 is rounded on assignment to Int32.
 		segmentwidth = (Me.Height - 4) * 0.75
 		segmentheight = Me.Height - 4
+		Dim newwidth As Int32 = Math.Max(Me.Width, bmmeasbuff.Width)
+		Dim newheight As Int32 = Math.Max(Me.Height, bmmeasbuff.Height)
+		If newwidth > bmmeasbuff.Width OrElse newheight > bmmeasbuff.Height Then
+			gb.Dispose()
+			bmmeasbuff.Dispose()
+			bmmeasbuff = New Bitmap(newwidth, newheight)
+			gb = Graphics.FromImage(bmmeasbuff)
+		End If
 	End Sub
 
 	Private Sub calc_noofsegments()
