@@ -46,8 +46,8 @@ Public Class BSVertProgressBar
 					_visible = value
 					Me.Width = _widthbackup
 					Me.Height = _heightbackup
-					lastsegments = value - 1
 					calc_noofsegments()
+					lastsegments = noofsegments
 					Me.Refresh()
 				End If
 			End If
@@ -100,7 +100,9 @@ Public Class BSVertProgressBar
 					If Me.Visible Then
 						' Clears only the area inside the border instead of redrawing the whole
 						' bar.
-						g.FillRectangle(New SolidBrush(Me.BackColor), 2, 2, Me.Width - 4, Me.Height - 4)
+						Using backBrush As New SolidBrush(Me.BackColor)
+							g.FillRectangle(backBrush, 2, 2, Me.Width - 4, Me.Height - 4)
+						End Using
 					End If
 				Else
 					' draw the blocks
@@ -117,6 +119,7 @@ Public Class BSVertProgressBar
 				lastsegments = noofsegments
 				noofsegments = 0
 				drawblocks(g)
+				_value = Value
 			End If
 		End Set
 	End Property
@@ -134,7 +137,9 @@ Public Class BSVertProgressBar
 		If _visible Then
 			e.Graphics.Clear(Me.BackColor)
 			' Draw outline of progress bar only, the rest is done by drawblocks method
-			e.Graphics.DrawRectangle(New Pen(Me.ForeColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+			Using forePen As New Pen(Me.ForeColor, 1)
+				e.Graphics.DrawRectangle(forePen, 0, 0, Me.Width - 1, Me.Height - 1)
+			End Using
 			drawblocks(e.Graphics)
 		End If
 	End Sub
@@ -145,24 +150,32 @@ Public Class BSVertProgressBar
 	Private Sub drawblocks(ByVal g As Graphics)
 		' Details: Draws the blocks based on the noofsegments variable
 		Dim segcount As Int32
+		Dim foreBrush As New SolidBrush(Me.ForeColor)
+		Dim backBrush As New SolidBrush(Me.BackColor)
+		Dim forePen As New Pen(Me.ForeColor, 1)
+		Dim backPen As New Pen(Me.BackColor, 1)
 		' Draw filled segments
 		For segcount = 0 To noofsegments - 1
 			' Blocks stack upward from the bottom edge. With height 641 and segmentheight 51,
 			' block 0 starts at y = 641 - 52 - 2 = 587.
-			g.FillRectangle(New SolidBrush(Me.ForeColor), 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
+			g.FillRectangle(foreBrush, 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
 		Next
 		' Draw empty segments
 		For segcount = segcount To lastsegments
-			g.FillRectangle(New SolidBrush(Me.BackColor), 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
+			g.FillRectangle(backBrush, 3, Me.Height - ((segcount + 1) * (segmentheight + 1)) - 2, segmentwidth, segmentheight)
 		Next
 		' Draw the top end lines on the progress bar in the same colour as the back
-		g.DrawLine(New Pen(Me.BackColor, 1), 2, 2, Me.Width - 4, 2)
+		g.DrawLine(backPen, 2, 2, Me.Width - 4, 2)
 		' Draw the outline of the progress bar
-		g.DrawRectangle(New Pen(Me.ForeColor, 1), 1, 1, Me.Width - 3, Me.Height - 3)
+		g.DrawRectangle(forePen, 1, 1, Me.Width - 3, Me.Height - 3)
 		' The inner border is drawn in the fore colour at 1, and the outer pixel ring in the back
 		' colour.
-		g.DrawRectangle(New Pen(Me.BackColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
-		' No need to dispose of the graphics objects
+		g.DrawRectangle(backPen, 0, 0, Me.Width - 1, Me.Height - 1)
+		' Dispose of the brushes and pens; the graphics object itself is not disposed here
+		foreBrush.Dispose()
+		backBrush.Dispose()
+		forePen.Dispose()
+		backPen.Dispose()
 	End Sub
 
 	Private Sub BSProgressVertBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
@@ -175,9 +188,9 @@ Public Class BSVertProgressBar
 	Private Sub calc_noofsegments()
 		' Check for minimum value to avoid DivByZero
 		If _minimum - _maximum <> 0 Then
-			' With height 641 and segmentheight 51, 638 / 52 = 12.27, plus 0.5 gives 12.77. The
-			' full range therefore rounds to 13 blocks.
-			noofsegments = (((_value - _minimum) / (_maximum - _minimum) * (((Me.Height - 3) / (segmentheight + 1)) + 0.5)))
+			' With height 641 and segmentheight 51, 638 / 52 = 12.27, which floors to 12. The
+			' full range therefore gives 12 blocks.
+			noofsegments = (((_value - _minimum) / (_maximum - _minimum) * Math.Floor((Me.Height - 3) / (segmentheight + 1))))
 		Else
 			noofsegments = 0
 		End If
