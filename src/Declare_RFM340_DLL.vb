@@ -48,6 +48,8 @@ Public Module Declare_RFM340_DLL
     ''' </summary>
     Public Const MOUSEEVENTF_LEFTDOWN As Integer = 2
     Public Const MOUSEEVENTF_LEFTUP As Integer = 4
+    ' Marks dx and dy as normalised absolute coordinates rather than relative movement.
+    Private Const MOUSEEVENTF_ABSOLUTE As Integer = &H8000
 
     ''' <summary>
     ''' Both calls pass the SYSTEMTIME structure declared at the end of this module by reference, so
@@ -55,8 +57,8 @@ Public Module Declare_RFM340_DLL
     ''' </summary>
     Public Declare Function GetSystemTime Lib "CoreDll.dll" (ByRef lpSystemTime As SYSTEMTIME) As UInteger
     Public Declare Function SetSystemTime Lib "CoreDll.dll" (ByRef lpSystemTime As SYSTEMTIME) As UInteger
-    Public Declare Function CeRunAppAtEvent Lib "Coredll" (ByVal pwszAppName As String, ByVal lWhichEvent As Long) As Boolean
-    Public Declare Sub mouse_event Lib "CoreDll.dll" (ByVal dwFlags As Long, ByVal dx As Long, ByVal dy As Long, ByVal cButtons As Long, ByVal dwExtraInfo As Long)
+    Public Declare Function CeRunAppAtEvent Lib "Coredll" (ByVal pwszAppName As String, ByVal lWhichEvent As Integer) As Boolean
+    Public Declare Sub mouse_event Lib "CoreDll.dll" (ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, ByVal cButtons As Integer, ByVal dwExtraInfo As Integer)
 
     ''' <summary>
     ''' Values for the board detected by Initialise. unknown means the registry could not be read.
@@ -106,6 +108,8 @@ Public Module Declare_RFM340_DLL
             ' Any failure while reading the registry ends here. The effect on later calls is the
             ' same as tx25, because unknown is not tested anywhere in this module.
             SOMType = SOMTypes.unknown
+        Finally
+            If regkey IsNot Nothing Then regkey.Close()
         End Try
     End Sub
 
@@ -152,9 +156,9 @@ Public Module Declare_RFM340_DLL
 
         ' Down must be sent before up, at the same point, so the two events form a single tap.
         ' Sending only the down event would leave the button held.
-        mouse_event(MOUSEEVENTF_LEFTDOWN, X1, Y1, 0, 0)
+        mouse_event(MOUSEEVENTF_LEFTDOWN Or MOUSEEVENTF_ABSOLUTE, X1, Y1, 0, 0)
 
-        mouse_event(MOUSEEVENTF_LEFTUP, X1, Y1, 0, 0)
+        mouse_event(MOUSEEVENTF_LEFTUP Or MOUSEEVENTF_ABSOLUTE, X1, Y1, 0, 0)
 
     End Sub
 
