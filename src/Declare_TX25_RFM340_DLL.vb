@@ -186,7 +186,7 @@ Module Declare_TX25_RFM340_DLL
 
 #Region " Time API "
 
-    <DllImport("CoreDll.dll")> _
+    <DllImport("CoreDll.dll", EntryPoint:="QueryPerformanceCounter")> _
     Public Function TX25_QueryPerformanceCounter(ByRef lpPerformanceCount As Long) As Integer
     End Function
 
@@ -198,15 +198,15 @@ Module Declare_TX25_RFM340_DLL
     Public Const SW_SHOW = 1
     Public Const GW_CHILD = 5
 
-    <DllImport("coredll.dll")> _
+    <DllImport("coredll.dll", EntryPoint:="FindWindow")> _
     Public Function TX25_FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
     End Function
 
-    <DllImport("coredll.dll")> _
+    <DllImport("coredll.dll", EntryPoint:="FindWindowEx")> _
     Public Function TX25_FindWindowEx(ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As IntPtr
     End Function
 
-    <DllImport("coredll.dll")> _
+    <DllImport("coredll.dll", EntryPoint:="ShowWindow")> _
     Public Function TX25_ShowWindow(ByVal hWnd As IntPtr, ByVal visible As Integer) As IntPtr
     End Function
 
