@@ -311,23 +311,23 @@ Module Declare_TX53_RFM340_DLL
     '-------------------------------------------------
     '   QueryPerformanceCounter
     '-------------------------------------------------- 
-    <DllImport("CoreDll.dll", EntryPoint:="TX53_QueryPerformanceCounter")> Public Function TX53_QueryPerformanceCounter(ByRef lpPerformanceCount As Long) As Integer
+    <DllImport("CoreDll.dll", EntryPoint:="QueryPerformanceCounter")> Public Function TX53_QueryPerformanceCounter(ByRef lpPerformanceCount As Long) As Integer
     End Function
 
-    <DllImport("coredll.dll", EntryPoint:="TX53_FindWindow")> Public Function TX53_FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    <DllImport("coredll.dll", EntryPoint:="FindWindow")> Public Function TX53_FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
     End Function
 
     ''' <summary>
     ''' hWnd1 and hWnd2 are Integer while the results are IntPtr. A handle returned here must go
     ''' through ToInt32 before it is passed back in.
     ''' </summary>
-    <DllImport("coredll.dll", EntryPoint:="TX53_FindWindowEx")> Public Function TX53_FindWindowEx(ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As IntPtr
+    <DllImport("coredll.dll", EntryPoint:="FindWindowEx")> Public Function TX53_FindWindowEx(ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As IntPtr
     End Function
 
     ''' <summary>
     ''' The visible argument takes SW_HIDE or SW_SHOW.
     ''' </summary>
-    <DllImport("coredll.dll", EntryPoint:="TX53_ShowWindow")> Public Function TX53_ShowWindow(ByVal hWnd As IntPtr, ByVal visible As Integer) As IntPtr
+    <DllImport("coredll.dll", EntryPoint:="ShowWindow")> Public Function TX53_ShowWindow(ByVal hWnd As IntPtr, ByVal visible As Integer) As IntPtr
     End Function
 
 
