@@ -313,19 +313,19 @@ Module Declare_TXUL_RFM340_DLL
     ''''''''''''''''''''''''''''''''''''''''
     'Windows
     ''''''''''''''''''''''''''''''''''''''''
-    <DllImport("CoreDll.dll", EntryPoint:="TXUL_QueryPerformanceCounter")> _
+    <DllImport("CoreDll.dll", EntryPoint:="QueryPerformanceCounter")> _
     Public Function TXUL_QueryPerformanceCounter(ByRef lpPerformanceCount As Int64) As Int32
     End Function
 
-    <DllImport("coredll.dll", EntryPoint:="TXUL_FindWindow")> _
+    <DllImport("coredll.dll", EntryPoint:="FindWindow")> _
     Public Function TXUL_FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
     End Function
 
-    <DllImport("coredll.dll", EntryPoint:="TXUL_FindWindowEx")> _
+    <DllImport("coredll.dll", EntryPoint:="FindWindowEx")> _
     Public Function TXUL_FindWindowEx(ByVal hWnd1 As Int32, ByVal hWnd2 As Int32, ByVal lpsz1 As String, ByVal lpsz2 As String) As IntPtr
     End Function
 
-    <DllImport("coredll.dll", EntryPoint:="TXUL_ShowWindow")> _
+    <DllImport("coredll.dll", EntryPoint:="ShowWindow")> _
     Public Function TXUL_ShowWindow(ByVal hWnd As IntPtr, ByVal visible As Int32) As IntPtr
     End Function
 
