@@ -31,6 +31,7 @@ Public Class MenuCalibrationReport
         Else
             softkeycaption(3) = lang.keyrefs(enumFunctionKey.enter)
         End If
+        g.Dispose()
 
     End Sub
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -113,6 +114,7 @@ Public Class MenuCalibrationReport
                 Dim filename As String
                 Dim MD5sum() As Byte
                 DrawPopupMessage(g, lang.dialogsnext(243, 1), stdfont, "")
+                g.Dispose()
                 If config.record.printer = enumOutputDevices.pdffile Then
                     ' Name pattern is serial_yyMMdd_HHmmss_CalibReport.pdf. Two reports started
                     ' within the same second get the same name.
@@ -303,7 +305,9 @@ Public Class MenuCalibrationReport
         g.DrawString(lang.names(6), stdfontbold, stdbrushblack, 21, 44)
         ' The rule runs from 8 px after the bold heading to 21 px from the right edge, 13 px below
         ' the heading. The span block repeats this layout 92 px lower.
-        g.DrawLine(New Pen(Color.Black), 21 + stringwidth(lang.names(6), stdfontbold, g) + 8, 44 + 13, screenwidth - 21, 44 + 13)
+        Using linepen As New Pen(Color.Black)
+            g.DrawLine(linepen, 21 + stringwidth(lang.names(6), stdfontbold, g) + 8, 44 + 13, screenwidth - 21, 44 + 13)
+        End Using
         g.DrawString(config.datetime.datestrformat(calib.current.lastzerodate), stdfont, stdbrushblack, 21 + 62, 70)
         ' Text starts at x = 21 + 62 = 83 with an 8 px right margin, so the available width is
         ' screenwidth - 91. If trimstring reports it trimmed, a "." marks the cut.
@@ -313,7 +317,9 @@ Public Class MenuCalibrationReport
         g.DrawString(tempstr, stdfont, stdbrushblack, 21 + 62, 70 + 31)
 
         g.DrawString(lang.names(7), stdfontbold, stdbrushblack, 21, 44 + 92)
-        g.DrawLine(New Pen(Color.Black), 21 + stringwidth(lang.names(7), stdfontbold, g) + 8, 44 + 13 + 92, screenwidth - 21, 44 + 13 + 92)
+        Using linepen As New Pen(Color.Black)
+            g.DrawLine(linepen, 21 + stringwidth(lang.names(7), stdfontbold, g) + 8, 44 + 13 + 92, screenwidth - 21, 44 + 13 + 92)
+        End Using
         g.DrawString(config.datetime.datestrformat(calib.current.lastspandate), stdfont, stdbrushblack, 21 + 62, 70 + 92)
         If trimstring(tempstr, calib.current.lastspandetails, screenwidth - 83 - 8, enumtrimside.left, stdfont, g) Then
             tempstr &= "."
