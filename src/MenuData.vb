@@ -247,7 +247,7 @@ Public Class MenuData
                 End Select
 
                 ' Resetting the action stops the next key from running the same selection again.
-                menus.action = classmenu.menuaction.none
+                If menus.action <> classmenu.menuaction.quit Then menus.action = classmenu.menuaction.none
             Else
                 ' Left/Right are consumed and reset with no effect on this menu.
                 If menus.action And (classmenu.menuaction.left Or classmenu.menuaction.right) Then
