@@ -329,6 +329,15 @@ Public Class MenuDataSavedOptions
     Private Sub menu_Closed(ByVal sender As Object, _
         ByVal e As System.EventArgs) Handles MyBase.Closed
         stats.save()
+        If g IsNot Nothing Then
+            g.Dispose()
+            g = Nothing
+        End If
+    End Sub
+
+    Private Sub menu_VisibleChanged(ByVal sender As Object, _
+        ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+        If Me.Visible AndAlso g Is Nothing Then g = Me.CreateGraphics
     End Sub
 
     ''' <summary>
