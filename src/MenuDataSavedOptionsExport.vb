@@ -228,6 +228,7 @@ Public Class MenuDataSavedOptionsExport
 
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Me.stats.save()
+        g.Dispose()
     End Sub
 
 #Region "Button Procedures"
