@@ -23,6 +23,7 @@ Public Class MenuDataSavedResultSignatures
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim g As Graphics = Me.CreateGraphics
+        g.Dispose()
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         BackColor = globals.backgroundcolour
 
@@ -215,7 +216,9 @@ Public Class MenuDataSavedResultSignatures
         If page > 2 Then page = 0
         ' Draws straight onto the form rather than waiting for a repaint, so the new page shows at
         ' once.
-        drawpage(Me.CreateGraphics())
+        Dim gpage As Graphics = Me.CreateGraphics()
+        drawpage(gpage)
+        gpage.Dispose()
     End Sub
 
     Friend Sub picboxSoftA_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftA.MouseDown
@@ -288,16 +291,21 @@ Public Class MenuDataSavedResultSignatures
         Dim ftsmallvalues As New System.Drawing.Font(globals.stdfont.Name, 10, FontStyle.Regular)
         ' Clears only the area between header and footer, leaving a 4 pixel margin at each edge.
         ' That is why the height takes away 8.
-        g.FillRectangle(New SolidBrush(BackColor), 0, globals.headerheight + 4, 480, globals.screenheight - globals.headerheight - globals.footerheight - 8)
+        Dim bgbrush As New SolidBrush(BackColor)
+        g.FillRectangle(bgbrush, 0, globals.headerheight + 4, 480, globals.screenheight - globals.headerheight - globals.footerheight - 8)
+        bgbrush.Dispose()
         With MenuDataSaved.loadeditem
             If page = 0 Then
-                drawSignatureDetails(g, ypos, .signaturesubmitter, globals.lang.names(381), xval, linespacingnormal, xposColA, ftsmallcaptions, ftsmalltitles, ftsmallvalues)
+                drawSignatureDetails(g, ypos, .signaturesubmitter, globals.lang.names(381), linespacingnormal, xval, xposColA, ftsmalltitles, ftsmallcaptions, ftsmallvalues)
             ElseIf page = 1 Then
-                drawSignatureDetails(g, ypos, .signaturereviewer, globals.lang.names(382), xval, linespacingnormal, xposColA, ftsmallcaptions, ftsmalltitles, ftsmallvalues)
+                drawSignatureDetails(g, ypos, .signaturereviewer, globals.lang.names(382), linespacingnormal, xval, xposColA, ftsmalltitles, ftsmallcaptions, ftsmallvalues)
             ElseIf page = 2 Then
-                drawSignatureDetails(g, ypos, .signatureapprover, globals.lang.names(383), xval, linespacingnormal, xposColA, ftsmallcaptions, ftsmalltitles, ftsmallvalues)
+                drawSignatureDetails(g, ypos, .signatureapprover, globals.lang.names(383), linespacingnormal, xval, xposColA, ftsmalltitles, ftsmallcaptions, ftsmallvalues)
             End If
         End With
+        ftsmalltitles.Dispose()
+        ftsmallcaptions.Dispose()
+        ftsmallvalues.Dispose()
     End Sub
 
     ''' <summary>
