@@ -195,11 +195,12 @@ Public Class MenuDataSyslog
                     'less than no. of items per page reached.
                     If listviewItems.Items.Count > 0 Then
                         ' No row is selected (selecteditem returned -1), so the first row is
-                        ' selected and the position resets to the start.
+                        ' selected and the position is recounted for it.
                         icursor = 0
                         'select the first item
                         listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
+                        listviewItems_SelectedIndexChanged(listviewItems, EventArgs.Empty)
                     End If
                 End If
                 updatelabStatus()
@@ -292,6 +293,7 @@ Public Class MenuDataSyslog
                         icursor = listviewItems.Items.Count - 1
                         listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
+                        listviewItems_SelectedIndexChanged(listviewItems, EventArgs.Empty)
                     End If
                 End If
 
@@ -549,8 +551,10 @@ Public Class MenuDataSyslog
                 'repopulate - entries may have changed.
                 Call populatelist()
 
-                config.syslogopts.lastexported = Now
-                config.syslogopts.save(True)
+                If processfile Then
+                    config.syslogopts.lastexported = Now
+                    config.syslogopts.save(True)
+                End If
             ElseIf MenuDataSyslogOptions.cleardata Then
                 ' Keeps the user's exported filter. The clear runs with that filter forced to yes,
                 ' and the setting is put back afterwards.
@@ -629,7 +633,7 @@ Public Class MenuDataSyslog
         picboxSoftD_Click(sender, e)
     End Sub
     Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        drawbutton(lang.keyrefs(34), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+        drawbutton(lang.keyrefs(34), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
