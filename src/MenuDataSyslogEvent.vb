@@ -56,6 +56,7 @@ Public Class MenuDataSyslogEvent
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim g As Graphics = Me.CreateGraphics
+        g.Dispose()
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour
         Me.labTitle.Font = globals.stdfont
@@ -133,7 +134,9 @@ Public Class MenuDataSyslogEvent
         ' Pages wrap 0, 1, 0.
         Me.page += CByte(1)
         If Me.page > 1 Then Me.page = 0
-        Me.drawpage(Me.CreateGraphics)
+        Dim g As Graphics = Me.CreateGraphics
+        Me.drawpage(g)
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -306,7 +309,9 @@ Public Class MenuDataSyslogEvent
 
         ' Clears only the area between header and footer, leaving a 4 px margin at top and bottom,
         ' so the frame drawn by Paint stays intact.
-        g.FillRectangle(New SolidBrush(Me.BackColor), 0, globals.headerheight + 4, 480, globals.screenheight - globals.headerheight - globals.footerheight - 8)
+        Using bgbrush As New SolidBrush(Me.BackColor)
+            g.FillRectangle(bgbrush, 0, globals.headerheight + 4, 480, globals.screenheight - globals.headerheight - globals.footerheight - 8)
+        End Using
 
         If Me.page = 0 Then
             text = globals.lang.names(136)
