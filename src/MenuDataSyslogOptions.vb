@@ -314,6 +314,10 @@ Public Class MenuDataSyslogOptions
         stats.save()
     End Sub
 
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        g.Dispose()
+    End Sub
+
     ''' <summary>
     ''' Back runs the full quit path, so changed options are saved on exit.
     ''' </summary>
