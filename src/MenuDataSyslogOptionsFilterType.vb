@@ -173,6 +173,7 @@ Public Class MenuDataSyslogOptionsFilterType
     End Sub
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
