@@ -630,6 +630,8 @@ Public Class MenuHelp
 					' tab.
 					reader = New IO.StreamReader(filename1, System.Text.Encoding.Unicode)
 
+					Try
+
 					Do
 						line = reader.ReadLine
 
@@ -643,6 +645,10 @@ Public Class MenuHelp
 						' kept.
 						If words.Length > 2 Then
 							Exit Do
+						End If
+
+						If words.Length < 2 Then
+							Continue Do
 						End If
 
 						Select Case words(0).ToLower
@@ -677,7 +683,9 @@ Public Class MenuHelp
 						End Select
 					Loop Until reader.EndOfStream Or line = Nothing
 
+					Finally
 					reader.Close()
+					End Try
 				Else
 					doitagain = False
 				End If
@@ -759,7 +767,11 @@ Public Class MenuHelp
 			fontused = stdfont
 		End If
 
-		graphicsbuffer.DrawString(lang.names(120), stdfont, New SolidBrush(Color.Black), 70, 10)
-		graphicsbuffer.DrawString(stringbuilder.AppendFormat(lang.dialogs(477), current, total).ToString, fontused, New SolidBrush(Color.Black), 70, 40)
+		Dim textbrush As New SolidBrush(Color.Black)
+		graphicsbuffer.DrawString(lang.names(120), stdfont, textbrush, 70, 10)
+		graphicsbuffer.DrawString(stringbuilder.AppendFormat(lang.dialogs(477), current, total).ToString, fontused, textbrush, 70, 40)
+
+		textbrush.Dispose()
+		graphicsbuffer.Dispose()
 	End Sub
 End Class
