@@ -129,6 +129,7 @@ Partial Public Class MenuHelpInfo
             gtemp = Me.CreateGraphics
 
             menus.drawmenu(gtemp)
+            gtemp.Dispose()
 
             timerUpdateHeader.Enabled = True
             menus.kickIdleExit(timerIdleExit)
@@ -228,12 +229,14 @@ Partial Public Class MenuHelpInfo
         menus.Menu_Up()
         g = Me.CreateGraphics
         menus.drawmenu(g)
+        g.Dispose()
     End Sub
     Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim g As Graphics
         menus.Menu_Down()
         g = Me.CreateGraphics
         menus.drawmenu(g)
+        g.Dispose()
 
     End Sub
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
