@@ -56,6 +56,7 @@ Public Class MenuHelpInfoData
         ' lang.values(3). It is read once here, so later changes are not shown until the form is
         ' loaded again.
         dhcpenabled = lang.values(2 + CInt(networksubkey.GetValue("EnableDHCP", "")))
+        networksubkey.Close()
 
         If EthernetConnected() Then
             ipaddress = GetIPv4Address()
@@ -226,7 +227,7 @@ Public Class MenuHelpInfoData
             End If
         Else
             'Note: Replace the Print menu button...
-            drawbutton(lang.keyrefs(5), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+            drawbutton(lang.keyrefs(5), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.right)
         End If
 
     End Sub
@@ -269,8 +270,6 @@ Public Class MenuHelpInfoData
         g.DrawImage(newPage, 0, headerheight + 4)
         newgraph.Dispose()
         newPage.Dispose()
-
-        g.Dispose()
     End Sub
 
     Private Sub drawVersionData(ByVal g As Graphics, ByVal y As Integer, ByVal caption As String, ByVal codeno As String, Optional ByVal version As String = "")
@@ -378,7 +377,10 @@ Public Class MenuHelpInfoData
         timerIdleExit.Enabled = False
 
         'Printer Off/Test Mode...
-        If config.record.mode = 0 Or config.record.mode = 2 Or config.record.printer = 0 Then Exit Sub
+        If config.record.mode = 0 Or config.record.mode = 2 Or config.record.printer = 0 Then
+            menus.kickIdleExit(timerIdleExit)
+            Exit Sub
+        End If
 
         ' Printer 3 writes a PDF named serial_yyMMdd_HHmmss_InformationReport.pdf instead of
         ' printing.
