@@ -92,7 +92,12 @@ Public Class MenuHelpPCSoftware
         page = page + 1
         If page > 1 Then page = 0
         ' Redraws at once rather than waiting for a paint.
-        drawSoftwareDetails(Me.CreateGraphics)
+        Dim g As Graphics = Me.CreateGraphics
+        Try
+            drawSoftwareDetails(g)
+        Finally
+            g.Dispose()
+        End Try
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
