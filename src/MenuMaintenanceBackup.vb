@@ -38,6 +38,7 @@ Public Class MenuMaintenanceBackup
     End Sub
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -273,6 +274,13 @@ Public Class MenuMaintenanceBackup
 
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         Me.stats.save()
+    End Sub
+
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If (g IsNot Nothing) Then
+            g.Dispose()
+            g = Nothing
+        End If
     End Sub
 
     Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
