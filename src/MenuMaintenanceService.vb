@@ -109,6 +109,7 @@ Public Class MenuMaintenanceService
         '==============
         'no printer option, or printer not installed
         If config.record.mode = config.enummode.ixPluseTerminal Or config.record.mode = config.enummode.OtterTerminal Or config.record.printer = 0 Then
+            menus.kickIdleExit(Me.timerIdleExit)
             Exit Sub
 
             '========================================
@@ -269,7 +270,7 @@ Public Class MenuMaintenanceService
     Private Sub picboxSoftB_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftB.Paint
         If config.record.mode = config.enummode.ixPluseTerminal Or config.record.mode = config.enummode.OtterTerminal Or config.record.printer = 0 Then
         Else
-            drawbutton(lang.keyrefs(33), e.Graphics, Me.picboxSoftD, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
+            drawbutton(lang.keyrefs(33), e.Graphics, Me.picboxSoftB, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
         End If
     End Sub
 
@@ -382,14 +383,14 @@ Public Class MenuMaintenanceService
             g.DrawImage(My.Resources.bm_serviceauthsymbol, iconrectOUTPUT, iconrectSOURCE, GraphicsUnit.Pixel)
             ' The separator starts 8 px after the 30 px icon and runs to x = 448, at half the
             ' header text height.
-            g.DrawLine(New Pen(Color.Black), CInt(tab + lockoffset.Width + 8 + 8 + 30), CInt(startheader + (lockoffset.Height / 2)), 448, CInt(startheader + (lockoffset.Height / 2)))
+            g.DrawLine(Pens.Black, CInt(tab + lockoffset.Width + 8 + 8 + 30), CInt(startheader + (lockoffset.Height / 2)), 448, CInt(startheader + (lockoffset.Height / 2)))
 
             startheader += lineheight
         ElseIf Me.page = 2 Then
             g.DrawString(lang.names(425) & ":", stdfontbold, colourandconnect.stdbrushblack, tab, startheader)
             'draw separator line under header
             Dim lockoffset As SizeF = g.MeasureString(lang.names(425) & ":", stdfontbold)
-            g.DrawLine(New Pen(Color.Black), CInt(tab + lockoffset.Width + 8), CInt(startheader + (lockoffset.Height / 2)), 448, CInt(startheader + (lockoffset.Height / 2)))
+            g.DrawLine(Pens.Black, CInt(tab + lockoffset.Width + 8), CInt(startheader + (lockoffset.Height / 2)), 448, CInt(startheader + (lockoffset.Height / 2)))
 
             startheader += lineheight
         End If
@@ -415,12 +416,14 @@ Public Class MenuMaintenanceService
                 ' The wrap width is screenwidth - 48, which leaves a 24 px margin on each side.
                 ' Text wider than one line gets a stripe lineheight * 2 = 60 px high; otherwise
                 ' the stripe is lineheight + 8 = 38 px.
-                If g.MeasureString(globals.maintenance.serviceinspection.daysuntilnextdue(False), globals.stdfontbold).Width > screenwidth - 48 Then
-                    'if extends beyond screen then use double height stripe
-                    g.FillRectangle(New SolidBrush(banner), 0, startheader, screenwidth, lineheight * 2)
-                Else
-                    g.FillRectangle(New SolidBrush(banner), 0, startheader, screenwidth, lineheight + 8)
-                End If
+                Using bannerbrush As New SolidBrush(banner)
+                    If g.MeasureString(globals.maintenance.serviceinspection.daysuntilnextdue(False), globals.stdfontbold).Width > screenwidth - 48 Then
+                        'if extends beyond screen then use double height stripe
+                        g.FillRectangle(bannerbrush, 0, startheader, screenwidth, lineheight * 2)
+                    Else
+                        g.FillRectangle(bannerbrush, 0, startheader, screenwidth, lineheight + 8)
+                    End If
+                End Using
             End If
             ' Integer plus Double is rounded back to Integer. On page 0, startheader is 49 + 30 +
             ' 30 = 109, and adding 7.5 gives 116.5, which is stored as 116.
@@ -449,6 +452,8 @@ Public Class MenuMaintenanceService
             startheader += lineheight
 
         End If
+
+        stdbrushwhite.Dispose()
 
 
     End Sub
