@@ -113,6 +113,7 @@ Public Class MenuService
             'redraw menu... ultimately a bit sucky, but s'fine
             Dim gr As Graphics = Me.CreateGraphics()
             menus.drawmenu(gr)
+            gr.Dispose()
 
             timerUpdateHeader.Enabled = True
             'If quitting, don't bother redrawing as will get
@@ -219,6 +220,7 @@ Public Class MenuService
         'redraw menu
         Dim gr As Graphics = Me.CreateGraphics()
         menus.drawmenu(gr)
+        gr.Dispose()
 
     End Sub
 
@@ -228,6 +230,7 @@ Public Class MenuService
         'redraw menu
         Dim gr As Graphics = Me.CreateGraphics()
         menus.drawmenu(gr)
+        gr.Dispose()
     End Sub
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         'RIGHT (Enter/Select)
