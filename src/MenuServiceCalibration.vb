@@ -78,9 +78,9 @@ Public Class MenuServiceCalibration
             menuupdate()
             'redraw the menu display
             globals.menus.drawmenu(g)
-            g.Dispose()
             timerUpdateHeader.Enabled = True
         End If
+        g.Dispose()
     End Sub
     Public Sub setuptext(Optional ByVal init As Boolean = False)
         globals.menus.dma = "9137"
@@ -89,8 +89,10 @@ Public Class MenuServiceCalibration
         globals.menus.item(1).setup("Wave Len. Correction", 0, "")
         globals.menus.item(2).setup("OD Phase Correction", classmenu.menuflags.disabled, "")
         globals.menus.item(3).setup("Probe", 0, "")
-        globals.menus.toppos = 0
-        globals.menus.curpos = 0
+        If init Then
+            globals.menus.toppos = 0
+            globals.menus.curpos = 0
+        End If
         ' Must equal the number of items set up above (indices 0 to 3).
         globals.menus.count = 4
         'populate the language title and menu details
@@ -170,6 +172,7 @@ Public Class MenuServiceCalibration
         globals.menus.Menu_Up()
         Dim g As Graphics = Me.CreateGraphics
         globals.menus.drawmenu(g)
+        g.Dispose()
     End Sub
 
     ''' <summary>
@@ -179,6 +182,7 @@ Public Class MenuServiceCalibration
         globals.menus.Menu_Down()
         Dim g As Graphics = Me.CreateGraphics
         globals.menus.drawmenu(g)
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
