@@ -109,6 +109,7 @@ Partial Public Class MenuServiceCalibrationFactoryspan
         Dim mygraphics As Graphics = Me.CreateGraphics()
 
         menus.drawmenu(mygraphics)
+        mygraphics.Dispose()
         timerUpdateHeader.Enabled = True
     End Sub
 
@@ -216,12 +217,14 @@ Partial Public Class MenuServiceCalibrationFactoryspan
 
         Dim mygraphics As Graphics = Me.CreateGraphics()
         menus.drawmenu(mygraphics)
+        mygraphics.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         menus.Menu_Down()
         Dim mygraphics As Graphics = Me.CreateGraphics()
         menus.drawmenu(mygraphics)
+        mygraphics.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
