@@ -122,7 +122,9 @@ Public Class MenuServiceCalibrationProbesGraph
         ' Band height in pixels is twice the limit as a fraction of the span. Example: limit 0.5,
         ' span 2, height 190 gives 95 pixels.
         Dim bandheight As Single = (instrument.peltieraccuracylimit * 2 / (ymax - ymin)) * picChartProbe.Height
-        g.FillRectangle(New SolidBrush(Color.LightGreen), 0, CInt(yplus), bmChart.Width, CInt(bandheight))
+        Dim bandbrush As New SolidBrush(Color.LightGreen)
+        g.FillRectangle(bandbrush, 0, CInt(yplus), bmChart.Width, CInt(bandheight))
+        bandbrush.Dispose()
 
 
         'converting into y pixels
@@ -208,6 +210,7 @@ Public Class MenuServiceCalibrationProbesGraph
         Next
 
         g.DrawString("Direction=" & peltier.direction.ToString & ",Heatcool=" & peltier.heatcool.ToString, fttiny, sbtextonform, 240, 0)
+        g.Dispose()
         picChartProbe.Image = bmChart
 
     End Sub
