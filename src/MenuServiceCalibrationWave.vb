@@ -104,6 +104,7 @@ Public Class MenuServiceCalibrationWave
         Dim formgraphics As Graphics
         formgraphics = Me.CreateGraphics()
         menus.drawmenu(formgraphics)
+        formgraphics.Dispose()
 
         timerUpdateHeader.Enabled = True
     End Sub
@@ -196,6 +197,7 @@ Public Class MenuServiceCalibrationWave
         Dim formgraphics As Graphics
         formgraphics = Me.CreateGraphics()
         menus.drawmenu(formgraphics)
+        formgraphics.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -205,6 +207,7 @@ Public Class MenuServiceCalibrationWave
         Dim formgraphics As Graphics
         formgraphics = Me.CreateGraphics()
         menus.drawmenu(formgraphics)
+        formgraphics.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As Object, ByVal e As System.EventArgs)
