@@ -132,8 +132,10 @@ Public Class MenuServiceSettingsLEDAuto
             attr.SetColorKey(pBox.GetPixel(0, 0), pBox.GetPixel(0, 0))
             Dim destRect As New Rectangle(36, 64, pBox.Width, pBox.Height)
             e.Graphics.DrawImage(pBox, destRect, 0, 0, pBox.Width, pBox.Height, GraphicsUnit.Pixel, attr)
-            e.Graphics.DrawString(lang.names(120), stdfontbold, New SolidBrush(Color.Black), 110, 70)
-            e.Graphics.DrawString("Setting LED Current", stdnarrowfont, New SolidBrush(Color.Black), New RectangleF(110, 101, 360, 50))
+            e.Graphics.DrawString(lang.names(120), stdfontbold, Brushes.Black, 110, 70)
+            e.Graphics.DrawString("Setting LED Current", stdnarrowfont, Brushes.Black, New RectangleF(110, 101, 360, 50))
+            attr.Dispose()
+            pBox.Dispose()
         End If
     End Sub
 
@@ -155,7 +157,7 @@ Public Class MenuServiceSettingsLEDAuto
             polsensor.ComPol.WriteLine(aimabsod.ToString)
             progress = PROGRESS_STARTED
         ElseIf progress = PROGRESS_STARTED Then
-            If polsensor.ComPol.BytesToRead > 0 Then
+            If datacount < 32 AndAlso polsensor.ComPol.BytesToRead > 0 Then
                 ' At most one character is read per tick, and each one moves the progress bar by
                 ' one step.
                 responseline = polsensor.ComPol.ReadChar
@@ -166,10 +168,10 @@ Public Class MenuServiceSettingsLEDAuto
             ' datacount is Static and is never reset, so each form instance runs the sequence
             ' once.
             If datacount = 32 Then
-                ' This waits on the UI thread until the sensor starts sending the result.
-                While polsensor.ComPol.BytesToRead = 0
-                    System.Threading.Thread.Sleep(50)
-                End While
+                ' Until the sensor starts sending the result, later ticks check again.
+                If polsensor.ComPol.BytesToRead = 0 Then
+                    Exit Sub
+                End If
 
                 ' Two bytes are discarded before the two result lines.
                 responseline = polsensor.ComPol.ReadByte
