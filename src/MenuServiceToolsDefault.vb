@@ -256,6 +256,7 @@ Public Class MenuServiceToolsDefault
 
             'redraw menu
             globals.menus.drawmenu(e)
+            e.Dispose()
 
             timerUpdateHeader_Tick(New Object, New System.EventArgs)
             timerUpdateHeader.Enabled = True
@@ -373,6 +374,7 @@ Public Class MenuServiceToolsDefault
         Dim drawgraphic As Graphics
         drawgraphic = Me.CreateGraphics()
         menus.drawmenu(drawgraphic)
+        drawgraphic.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -380,6 +382,7 @@ Public Class MenuServiceToolsDefault
         Dim drawgraphic As Graphics
         drawgraphic = Me.CreateGraphics()
         menus.drawmenu(drawgraphic)
+        drawgraphic.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -436,7 +439,7 @@ Public Class MenuServiceToolsDefault
     End Sub
 
     Private Sub picboxSoftD_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+        drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
