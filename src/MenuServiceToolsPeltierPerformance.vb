@@ -296,6 +296,9 @@ Public Class MenuServiceToolsPeltierPerformance
         Dim g As Graphics = Me.panelProgress.CreateGraphics
         'draw the bm on graphic g using the rectangle and draw with the attributes attr
         g.DrawImage(bm, rect, 0, 0, bm.Width, bm.Height, GraphicsUnit.Pixel, attr)
+        g.Dispose()
+        attr.Dispose()
+        bm.Dispose()
     End Sub
 
 
@@ -476,11 +479,11 @@ Public Class MenuServiceToolsPeltierPerformance
                     bsprogressbar.value = sw.ElapsedMilliseconds / 1000 / 60 * 100
                 End If
                 ' This runs after the timeout check in the same tick. A recovery within the window
-                ' records elapsed ms / 60,000 and restores the saved setpoint. The timeout path
+                ' records elapsed ms / 1,000 and restores the saved setpoint. The timeout path
                 ' leaves the 20 °C setpoint for Closing or soft key A to restore.
                 If waitingpresserup Then
                     If intick() Then
-                        sec_stab20at20 = sw.ElapsedMilliseconds / 1000 / 60
+                        sec_stab20at20 = sw.ElapsedMilliseconds / 1000
                         changepeltiersetpoint(backupsetpoint)
                         labProgress.Text = "Finished."
                         bsprogressbar.Visible = False
