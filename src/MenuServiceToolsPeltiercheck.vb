@@ -104,14 +104,16 @@ Public Class MenuServiceToolsPeltiercheck
     End Sub
 
     ''' <summary>
-    ''' Regaining focus resets progress to PROGRESS_START, so the sequence begins again from the
-    ''' first stage.
+    ''' While the check timer is stopped, regaining focus resets progress to PROGRESS_START, so the
+    ''' sequence begins from the first stage.
     ''' </summary>
     Private Sub MenuServiceToolsPeltiercheck_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
 
+        If (timerCheckProgress.Enabled = False) Then
+            progress = 0
+        End If
         timerCheckProgress.Enabled = True
         timerUpdateHeader.Enabled = True
-        progress = 0
 
     End Sub
 
@@ -341,6 +343,8 @@ Public Class MenuServiceToolsPeltiercheck
         imgatt.SetColorKey(imgoriginal.GetPixel(0, 0), imgoriginal.GetPixel(0, 0))
         Dim destRect1 As New Rectangle(17, 35, imgoriginal.Width, imgoriginal.Height)
         e.Graphics.DrawImage(imgoriginal, destRect1, 0, 0, imgoriginal.Width, imgoriginal.Height, GraphicsUnit.Pixel, imgatt)
+        imgatt.Dispose()
+        imgoriginal.Dispose()
     End Sub
 
     Private Sub timerCheckProgress_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerCheckProgress.Tick
@@ -388,6 +392,7 @@ Public Class MenuServiceToolsPeltiercheck
 
                     'Fail
                     fail = PELTIERTEST_FAIL_TICK20FAIL
+                    progress = PROGRESS_DONE
 
                 End If
 
@@ -535,6 +540,8 @@ Public Class MenuServiceToolsPeltiercheck
 
                     ' On timeout the sequence still moves on to the pause stage, so the cooling
                     ' stage always runs.
+                    sw.Reset()
+                    sw.Start()
                     progress = PROGRESS_EXTAMBPAUSE
 
                 End If
@@ -606,20 +613,20 @@ Public Class MenuServiceToolsPeltiercheck
 
                     Else
 
+                        ' Samples are read only after the first 10 s of cooling and only while not
+                        ' yet in tick. These sums feed the balance check and the results screen.
+                        vout = tec.tecdatablockrx.volt(0)
+                        voutmon = tec.tecdatablockrx.volt(1)
+
                         'Get peak output for peltiers during cooling whilst
                         'actively controlling the PID loop
                         If (vout < peakvout Or sumcount = 0) Then
                             peakvout = vout
                         End If
 
-                        If (vout < peakvoutmon Or sumcount = 0) Then
+                        If (voutmon < peakvoutmon Or sumcount = 0) Then
                             peakvoutmon = voutmon
                         End If
-
-                        ' Samples are read only after the first 10 s of cooling and only while not
-                        ' yet in tick. These sums feed the balance check and the results screen.
-                        vout = tec.tecdatablockrx.volt(0)
-                        voutmon = tec.tecdatablockrx.volt(1)
 
                         sumvout += vout
                         sumvoutmon += voutmon
@@ -673,48 +680,48 @@ Public Class MenuServiceToolsPeltiercheck
 
         If ((fail And PELTIERTEST_FAIL_TICK20FAIL) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Failed to reach 20"
+            faultLabel.Text = faultLabel.Text & "Failed to reach 20" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_TICK20FAILLIMITED) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Failed to reach 20, drive limited"
+            faultLabel.Text = faultLabel.Text & "Failed to reach 20, drive limited" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_HOLDTICK20) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Failed to hold tick at 20"
+            faultLabel.Text = faultLabel.Text & "Failed to hold tick at 20" & vbCrLf
         End If
 
 
         If ((fail And PELTIERTEST_FAIL_INTAMBUNSTSTAB) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Noise on SPARE1"
+            faultLabel.Text = faultLabel.Text & "Noise on SPARE1" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_TCONTUNSTAB) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "TCONT unstabile"
+            faultLabel.Text = faultLabel.Text & "TCONT unstabile" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_STABATEXTAMB) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Failed to reach ext amb"
+            faultLabel.Text = faultLabel.Text & "Failed to reach ext amb" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_STABATMINUS10) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Failed to reach 10 below ext amb"
+            faultLabel.Text = faultLabel.Text & "Failed to reach 10 below ext amb" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_DRIVEUNBALANCED) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Drive voltage not balanced"
+            faultLabel.Text = faultLabel.Text & "Drive voltage not balanced" & vbCrLf
         End If
 
         If ((fail And PELTIERTEST_FAIL_NEVERLIMITED) <> 0) Then
             faultLabel = labFaults
-            faultLabel.Text = faultLabel.Text & "Peltiers were never limited"
+            faultLabel.Text = faultLabel.Text & "Peltiers were never limited" & vbCrLf
         End If
 
     End Sub
