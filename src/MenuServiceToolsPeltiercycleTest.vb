@@ -256,6 +256,9 @@ Public Class MenuServiceToolsPeltiercycleTest
         ' next repaints.
         g = Me.panelProgress.CreateGraphics
         g.DrawImage(source, sourceLocation, 0, 0, source.Width, source.Height, GraphicsUnit.Pixel, sourceAttributes)
+        g.Dispose()
+        sourceAttributes.Dispose()
+        source.Dispose()
 
     End Sub
     Function intick() As Boolean
@@ -322,6 +325,7 @@ Public Class MenuServiceToolsPeltiercycleTest
                         recordProgress("Setpoint " & tec.teccontrol.setpoint.ToString & " reached, duration (secs) = " & swuppertimer.Elapsed.TotalSeconds)
                         sw.Reset()
                         sw.Start()
+                        swlowertimer.Stop()
                         If progress = PROGRESS_WAITTOREACHLOWER Then
                             Me.labProgress.Text = "Testing tick for " & lowerdurationmins.ToString("0") & " minutes."
                         Else
@@ -467,7 +471,7 @@ Public Class MenuServiceToolsPeltiercycleTest
         ElseIf period.TotalHours < 24 Then
             Return period.Hours.ToString & ":" & period.Minutes.ToString("00") & ":" & period.Seconds.ToString("00") & " hh:mm:ss"
         Else
-            Return period.TotalDays.ToString("0") & ":" & period.Hours.ToString("00") & ":" & period.Minutes.ToString("00") & ":" & period.Seconds.ToString("00") & " dd:hh:mm:ss"
+            Return period.Days.ToString("0") & ":" & period.Hours.ToString("00") & ":" & period.Minutes.ToString("00") & ":" & period.Seconds.ToString("00") & " dd:hh:mm:ss"
         End If
     End Function
     Public Sub recordProgress(ByVal comment As String)
@@ -514,7 +518,6 @@ Public Class MenuServiceToolsPeltiercycleTest
                             recordProgress(i.ToString & "," & j.ToString & "," & results(i).felloutoftick.Item(j))
                         Next
                     End If
-                    recordProgress(results(i).secstolower.ToString("0.0") & "," & results(i).secstoupper.ToString("0.0") & "," & results(i).felloutoftick.Count)
                 Next
             End If
 
