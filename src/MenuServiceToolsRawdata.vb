@@ -140,9 +140,9 @@ Public Class MenuServiceToolsRawdata
 
     Private Sub picboxSoftD_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
         If timerCollectPol.Enabled = True Then
-            drawbutton("Pause", e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+            drawbutton("Pause", e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
         Else
-            drawbutton("Continue", e.Graphics, picboxSoftA, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+            drawbutton("Continue", e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
         End If
 
     End Sub
