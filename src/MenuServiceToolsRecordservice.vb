@@ -119,6 +119,7 @@ Public Class MenuServiceToolsRecordservice
       If dma = False Then
         If globals.msgpopup.showdialog(globals.lang.dialogs(9), "Are you sure you want to quit? This service will not be recorded!", "Quit,,Yes,No", 2, False, False, False, False, False, False, False) <> 4 Then
           doquit = False
+          globals.menus.action = classmenu.menuaction.none
         End If
       End If
       If doquit Then
@@ -145,6 +146,7 @@ Public Class MenuServiceToolsRecordservice
 
     Dim g As Graphics = Me.CreateGraphics
     globals.menus.drawmenu(g)
+    g.Dispose()
 
     timerUpdateHeader.Enabled = True
   End Sub
@@ -236,12 +238,14 @@ Public Class MenuServiceToolsRecordservice
 
     Dim g As Graphics = Me.CreateGraphics
     globals.menus.drawmenu(g)
+    g.Dispose()
   End Sub
   Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
     globals.menus.Menu_Down()
 
     Dim g As Graphics = Me.CreateGraphics
     globals.menus.drawmenu(g)
+    g.Dispose()
   End Sub
   Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
     globals.menus.action = classmenu.menuaction.selected
@@ -362,8 +366,9 @@ Public Class MenuServiceToolsRecordservice
       Dim validatetext As String = ""
       Dim checksum As String = ""
       Dim calchash As String = ""
+      Dim fs2 As FileStream = Nothing
       Try
-        Dim fs2 As New FileStream(validatefilepath, FileMode.Open, FileAccess.Read)
+        fs2 = New FileStream(validatefilepath, FileMode.Open, FileAccess.Read)
         Dim des2 As New System.Security.Cryptography.DESCryptoServiceProvider()
         des2.Key = System.Text.ASCIIEncoding.ASCII.GetBytes("KEY_HERE") 'used to encrypt
         des2.IV = System.Text.ASCIIEncoding.ASCII.GetBytes("IV__HERE") 'used to encrypt
@@ -382,6 +387,8 @@ Public Class MenuServiceToolsRecordservice
         validatetext = System.Text.ASCIIEncoding.ASCII.GetString(buf, 0, buf.Length)
       Catch ex As Exception
         success = False
+      Finally
+        If fs2 IsNot Nothing Then fs2.Close()
       End Try
       If success Then If validatetext.Length < 80 Then success = False
       If success Then
