@@ -331,11 +331,11 @@ Public Class MenuSetup
                     End If
                 End If
 
-                ' While methods remain enabled, the list is shown again.
+                ' While methods remain enabled and no quit was set, the list is shown again.
                 ' Quit-to-measurement-display still ends the loop through the loop condition.
                 If methods.usemethods = 0 Then
                     alist.action = classalist.actionresult.quit
-                Else
+                ElseIf alist.action <> classalist.actionresult.quit Then
                     alist.action = classalist.actionresult.none
                 End If
             End If
@@ -882,7 +882,7 @@ Public Class MenuSetup
                         useridx = users.member.Count - 1
                         syslog.add(classsyslog.types.newuser, "User " + tempmember.name + " created.")
                         'Go directly to editing the user fields
-                        If okay And Not menus.quittomeasurementdisplay Then
+                        If okay And (menus.quittomeasurementdisplay = classmenu.enumquittomeasdisplay.no) Then
                             MenuSetupUsersUser.userindex = useridx
                             MenuSetupUsersUser.ShowDialog()
                         End If
@@ -930,6 +930,8 @@ Public Class MenuSetup
             End If
 
         Loop Until ((alist.action = classalist.actionresult.quit) Or (users.loggedin = 0)) Or (menus.quittomeasurementdisplay)
+
+        g.Dispose()
 
     End Sub
 
