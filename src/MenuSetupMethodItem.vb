@@ -254,6 +254,7 @@ Public Class MenuSetupMethodItem
                     msgpopup.showdialog(menus.title, lang.dialogsnext(573, 2), lang.keyrefsmuli({1, 0, 0, 0}), _
                     3, False, False, False, False, False, False, False)
                     found = False
+                    menus.action = classmenu.menuaction.none
                 End If
             End If
             If found Then
