@@ -631,6 +631,8 @@ Public Class MenuSetupMethodItemAdvanced
             trimstring(tmpg, labTitle.Font, labTitle.Text, "...", labTitle.Width - 2)
         End If
 
+        tmpg.Dispose()
+
     End Sub
 
     Private Sub MenuSetupMethodItemAdvanced_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
