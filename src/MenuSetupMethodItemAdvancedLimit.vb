@@ -8,7 +8,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
     Dim headerbitmap As New Bitmap(480, globals.headerheight)
     Private stats As New stats.classStatsForm(Me.ToString)
     ''' <summary>
-    ''' The graphics object is created once and reused for redraws outside Paint, after edits and
+    ''' The graphics object is created for each showing of the form and reused for redraws outside Paint, after edits and
     ''' Up/Down moves.
     ''' </summary>
     Dim g As Graphics = Me.CreateGraphics
@@ -19,6 +19,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
         ' The delete flag is cleared every time the form is activated, so it only reports a delete
         ' chosen during the current activation.
         limittoeditdelete = False
+        If g Is Nothing Then g = Me.CreateGraphics
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -205,6 +206,10 @@ Public Class MenuSetupMethodItemAdvancedLimit
 
     Private Sub menu_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         stats.save()
+        If g IsNot Nothing Then
+            g.Dispose()
+            g = Nothing
+        End If
     End Sub
 
 #Region "Buttons"
