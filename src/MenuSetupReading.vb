@@ -34,6 +34,7 @@ Public Class MenuSetupReading
     Private WithEvents timerIdleExit As Timer
 
     Private Sub frmOBDAREX_MenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -187,6 +188,7 @@ Public Class MenuSetupReading
             Next
 
             Dim listgraphics As Graphics = CreateGraphics()
+            listgraphics.Dispose()
 
             frmOBDAREX_ListDialog.ShowDialog()
 
@@ -514,9 +516,11 @@ Public Class MenuSetupReading
                                     If validatefilename(alphain.text) Then
                                         Dim strfoldername As String = ""
                                         Dim strfilename As String = ""
-                                        usbdisk.singleusbdiskname(strfoldername)
+                                        If Not usbdisk.singleusbdiskname(strfoldername) Then
+                                            bool = False
+                                        End If
                                         strfoldername += "\Scales"
-                                        If Not Directory.Exists(strfoldername) Then
+                                        If bool AndAlso Not Directory.Exists(strfoldername) Then
                                             Try
                                                 Directory.CreateDirectory(strfoldername)
                                             Catch ex As Exception
@@ -818,7 +822,9 @@ Public Class MenuSetupReading
         End While
 
         ' Removes the trailing tab.
-        scales = scales.Substring(0, scales.Length - 1)
+        If i > 0 Then
+            scales = scales.Substring(0, scales.Length - 1)
+        End If
 
         Return True
 
@@ -843,7 +849,7 @@ Public Class MenuSetupReading
                 alist.items.Add(strNewTc)
             Else
                 ' At 100 or more TCs the first row is replaced, so no "new" entry is offered.
-                alist.items.Add(Chr(127) & lang.values(35))
+                alist.items.Add(strNewTc2)
             End If
 
             ' The first three TCs, or four on an ADS instrument, are hidden from the list and so
@@ -858,6 +864,7 @@ Public Class MenuSetupReading
             Next
 
             Dim listgraphics As Graphics = CreateGraphics()
+            listgraphics.Dispose()
 
             frmOBDAREX_ListDialog.ShowDialog()
 
@@ -1100,9 +1107,11 @@ Public Class MenuSetupReading
                                 If validatefilename(alphain.text) Then
                                     Dim strfoldername As String = ""
                                     Dim strfilename As String = ""
-                                    usbdisk.singleusbdiskname(strfoldername)
+                                    If Not usbdisk.singleusbdiskname(strfoldername) Then
+                                        biosok = False
+                                    End If
                                     strfoldername += "\TCs"
-                                    If Not Directory.Exists(strfoldername) Then
+                                    If biosok AndAlso Not Directory.Exists(strfoldername) Then
                                         Try
                                             Directory.CreateDirectory(strfoldername)
                                         Catch ex As Exception
@@ -1383,6 +1392,12 @@ Public Class MenuSetupReading
 
         ' Key statistics gathered on this screen are written when it closes.
         stats.save()
+
+    End Sub
+
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+
+        g.Dispose()
 
     End Sub
 
