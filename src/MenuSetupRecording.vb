@@ -362,8 +362,10 @@ Public Class MenuSetupRecording
                 And config.record.printer = 0 _
                 And config.record.limsformat = 0 Then
                     msgpopup.showdialog(lang.titles(57), lang.dialogs(381), lang.keyrefsmuli(0, 0, 0, 16), 2, False, False, False, False, False, False, False)
+                    .action = classmenu.menuaction.none
                 ElseIf config.record.mode = 4 And config.record.printer = 0 Then
                     msgpopup.showdialog(lang.titles(57), lang.dialogs(381), lang.keyrefsmuli(0, 0, 0, 16), 2, False, False, False, False, False, False, False)
+                    .action = classmenu.menuaction.none
                 Else
                     ' Settings are saved and logged only when they differ from the copy taken at
                     ' load.
@@ -460,6 +462,7 @@ Public Class MenuSetupRecording
 
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
+        g.Dispose()
     End Sub
 
     ''' <summary>
