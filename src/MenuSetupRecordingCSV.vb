@@ -30,6 +30,7 @@ Public Class MenuSetupRecordingCSV
 
 #Region "Form_Load"
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -109,7 +110,7 @@ Public Class MenuSetupRecordingCSV
             menuvaluesset(0, 30)
             menuvaluesset(1, 96)
             menuvaluesset(2, 7552)
-            menuvaluesset(3, 499712)
+            menuvaluesset(3, 516096)
 
         ElseIf page = PAGE_INSTR Then
             menuvalues(0, 2)
@@ -281,6 +282,7 @@ Public Class MenuSetupRecordingCSV
                     menus.curpos = cl
                     menus.action = classmenu.menuaction.none
                 Else
+                    menus.action = classmenu.menuaction.quit
                     Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
                 End If
@@ -372,6 +374,10 @@ Public Class MenuSetupRecordingCSV
     ''' </summary>
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
+    End Sub
+
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        g.Dispose()
     End Sub
 
 #Region "PicBox Events - Button presses"
