@@ -27,6 +27,7 @@ Public Class MenuSetupSystem
 #Region "Sub/Functions"
 
     Private Sub frmOBDAREX_MenuSetupSystem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
@@ -459,6 +460,11 @@ Public Class MenuSetupSystem
     Private Sub MenuSetupSystem_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         ' Save usage stats:
         stats.save()
+    End Sub
+
+    Private Sub MenuSetupSystem_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        ' Release the form Graphics used for menu redraws:
+        g.Dispose()
     End Sub
 
 End Class
