@@ -114,19 +114,21 @@ Public Class MenuSetupSystemDisp
                         alist.autolist(config.disp.remotedisp, globals.menus.item(globals.menus.curpos).name, 0, 2)
 
                         ' Turning the viewer off waits for the process to exit before dropping the
-                        ' reference. It logs only if a viewer was actually running.
+                        ' reference. It logs only if a viewer was being tracked.
                         If config.disp.remotedisp = 0 Then
                             If process_remotedisp IsNot Nothing Then
-                                process_remotedisp.Kill()
-                                process_remotedisp.WaitForExit()
+                                If Not process_remotedisp.HasExited Then
+                                    process_remotedisp.Kill()
+                                    process_remotedisp.WaitForExit()
+                                End If
                                 process_remotedisp = Nothing
                                 globals.syslog.add(sysLOG_CONFIG, "Remote Display set OFF.")
                             End If
 
                         Else
-                            ' Starts the viewer only if none is tracked, so selecting ON again
+                            ' Starts the viewer only if none is still running, so selecting ON again
                             ' does not launch a second copy.
-                            If process_remotedisp Is Nothing Then
+                            If process_remotedisp Is Nothing OrElse process_remotedisp.HasExited Then
                                 process_remotedisp = New Process
                                 process_remotedisp = Process.Start("\Windows\cerdisp.exe", "-c")
                                 globals.syslog.add(sysLOG_CONFIG, "Remote Display set ON.")
