@@ -217,6 +217,7 @@ Public Class MenuSetupSystemDispConfig
    
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Me.stats.save()
+        g.Dispose()
     End Sub
 
 
