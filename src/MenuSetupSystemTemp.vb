@@ -19,6 +19,7 @@ Public Class MenuSetupSystemTemp
 	'form load
 	'=========
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
@@ -193,6 +194,9 @@ Public Class MenuSetupSystemTemp
 	End Sub
 	Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
 		stats.save()
+	End Sub
+	Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+		g.Dispose()
 	End Sub
 	Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 		menus.action = classmenu.menuaction.quit
