@@ -281,6 +281,7 @@ Public Class MenuSetupSystemTime
 
         ' The key statistics gathered on this screen are saved when it closes.
         stats.save()
+        g.Dispose()
 
     End Sub
 #End Region
