@@ -107,6 +107,7 @@ Public Class MenuSetupUsersRights
             Dim gr As Graphics
             gr = CreateGraphics()
             menus.drawmenu(gr)
+            gr.Dispose()
             Me.timerUpdateHeader.Enabled = True
         End If
 
@@ -202,6 +203,7 @@ Public Class MenuSetupUsersRights
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         ' Stats are saved once, after the form has fully closed.
         stats.save()
+        g.Dispose()
     End Sub
     Private Sub picboxSoftA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         menus.action = classmenu.menuaction.quit
