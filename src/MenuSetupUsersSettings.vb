@@ -438,13 +438,15 @@ Public Class MenuSetupUsersSettings
                         End If
                         GLOBALS.users.usertype(i).save(False)
                     End If
-                Else
+                ElseIf GLOBALS.alist.curpos > 0 Then
                     ' The list holds the add entry at position 0, followed by usertype(2) onward,
                     ' so list position n is usertype(n + 1). For example, position 1 is
                     ' usertype(2), the first listed type.
                     i = GLOBALS.alist.curpos + 1
                     MenuSetupUsersSettingsUsertypes.usertypeindex = i
                     MenuSetupUsersSettingsUsertypes.ShowDialog()
+                Else
+                    retry = False
                 End If
 
                 If retry = True Then
