@@ -19,6 +19,7 @@ Public Class MenuSetupUsersSettingsUsertypes
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
@@ -275,6 +276,10 @@ Public Class MenuSetupUsersSettingsUsertypes
 
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
+    End Sub
+
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
