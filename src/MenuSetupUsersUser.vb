@@ -25,6 +25,7 @@ Public Class MenuSetupUsersUser
   '------------
 
   Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    g.Dispose()
     g = Me.CreateGraphics   'a shown-again form has a new window
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
@@ -46,9 +47,10 @@ Public Class MenuSetupUsersUser
 
       'Clear the failed logins if the user clicked on reset.
       If result = 4 Then
-        ' This change is not saved here. The backup below is copied after it, so the quit-time
+        ' This change is saved here. The backup below is copied after it, so the quit-time
         ' comparison does not count this reset as an edit.
         users.member(userindex).failedlogin = 0
+        users.member(userindex).save(False)
       End If
 
 
@@ -460,6 +462,10 @@ Public Class MenuSetupUsersUser
 
   Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
     stats.save()
+  End Sub
+
+  Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+    g.Dispose()
   End Sub
 
   Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
