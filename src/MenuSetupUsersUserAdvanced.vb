@@ -33,6 +33,7 @@ Public Class MenuSetupUsersUserAdvanced
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection( _
@@ -393,6 +394,10 @@ menuactionsexit:
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         ' Keypress stats collected on this screen are written out when it closes.
         stats.save()
+    End Sub
+
+    Private Sub menu_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
