@@ -110,7 +110,9 @@ Public Class MenuSetupUsersUserInfo
         page = page + 1
         If page > 1 Then page = 0
         ' Redraw at once rather than waiting for a Paint event.
-        drawpage(Me.CreateGraphics)
+        Dim g As Graphics = Me.CreateGraphics
+        drawpage(g)
+        g.Dispose()
     End Sub
 
     '   button starts to get pressed
@@ -187,7 +189,7 @@ Public Class MenuSetupUsersUserInfo
 
     '   draw button
     Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        drawbutton(globals.lang.keyrefs(52), e.Graphics, picboxSoftA, globals.stdfont, globals.stdpen, globals.stdbrush, enumButtonTypes.middleLeft)
+        drawbutton(globals.lang.keyrefs(52), e.Graphics, picboxSoftD, globals.stdfont, globals.stdpen, globals.stdbrush, enumButtonTypes.middleLeft)
     End Sub
 
     '   header information
