@@ -257,7 +257,9 @@ Public Class MenuSetupUsersUserPairRFID
         dstrect = New Rectangle(31, 7, 36, 26)
         tempgraphic.DrawImage(My.Resources.bm_RFIDsymbols, dstrect, srcrect, GraphicsUnit.Pixel)
 
+        Dim oldimage As Image = picRFIDSymbol.Image
         picRFIDSymbol.Image = tempbitmap
+        If oldimage IsNot Nothing Then oldimage.Dispose()
         tempgraphic.Dispose()
     End Sub
     Private Sub timerIdleExit_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerIdleExit.Tick
