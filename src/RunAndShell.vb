@@ -1,7 +1,7 @@
 Module RunAndShell
     Private Processinf As ProcessInfo
 
-    <System.Runtime.InteropServices.DllImport("coredll.dll", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> Public Function CreateProcess(<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef imageName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef cmdLine As String, ByVal lpProcessAttributes As IntPtr, ByVal lpThreadAttributes As IntPtr, ByVal boolInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As IntPtr, ByVal lpszCurrentDir As IntPtr, ByVal si As Byte(), ByVal pi As ProcessInfo) As Integer
+    <System.Runtime.InteropServices.DllImport("coredll.dll", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> Public Function CreateProcess(<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef imageName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef cmdLine As String, ByVal lpProcessAttributes As IntPtr, ByVal lpThreadAttributes As IntPtr, ByVal boolInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As IntPtr, ByVal lpszCurrentDir As IntPtr, ByVal si As Byte(), ByRef pi As ProcessInfo) As Integer
 
     End Function
 
