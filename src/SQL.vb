@@ -86,13 +86,14 @@ Public Class SQL
         End Try
 
         If SqlSucceeded = True Then
-            SQL_DataReader.Read()
+            Dim HasRow As Boolean = SQL_DataReader.Read()
             fieldcount = SQL_DataReader.FieldCount
-            If Val(SQL_DataReader(0)) = Number Then
+            If HasRow AndAlso Val(SQL_DataReader(0)) = Number Then
                 tempstring = SQL_DataReader(1).ToString
             Else
                 tempstring = "N/F"
             End If
+            SQL_DataReader.Close()
         End If
         Return RTrim(tempstring)
     End Function
@@ -132,6 +133,7 @@ Public Class SQL
             End If
             array_index += 1
         Loop
+        SQL_DataReader.Close()
 
         If array_index < array.Length Then Return True
         Return False
@@ -189,6 +191,7 @@ Public Class SQL
 
         Dim columncount As Integer = 1
         Dim rowsfound As Integer
+        Dim rowcount As Integer = 0
         Dim Timer As New Stopwatch
         Timer.Reset()
         Timer.Start()
@@ -219,11 +222,13 @@ Public Class SQL
                 Next
                 result = result.Substring(0, result.Length - 1)
                 result &= Chr(&H4)
+                rowcount += 1
             End If
         Loop While rowsfound
+        Data_Reader.Close()
 
         Timer.Stop()
-        Return rowsfound
+        Return rowcount
 
     End Function
 
@@ -260,7 +265,7 @@ Public Class SQL
         Dim SQL_DataReader = SQL_Command.ExecuteReader()
 
         Do While SQL_DataReader.Read = True And array_index < array.Length
-            array(SQL_DataReader(0)) = SQL_DataReader(1).ToString
+            array(array_index) = SQL_DataReader(0).ToString
             array_index += 1
         Loop
 
@@ -306,6 +311,7 @@ Public Class SQL
             Loop
             rows = row
             cols = i
+            SQL_DataReader.Close()
         End If
 
         Return result
@@ -475,6 +481,8 @@ Public Class SQL
                 result = SQL_DataReader(0)
             Catch ex2 As Exception
                 Return (-1)
+            Finally
+                SQL_DataReader.Close()
             End Try
         End If
         Return (result)
@@ -507,6 +515,8 @@ Public Class SQL
             result = SQL_DataReader(0)
         Catch ex2 As Exception
             Return (-1)
+        Finally
+            SQL_DataReader.Close()
         End Try
 
         Return (result)
@@ -553,6 +563,8 @@ Public Class SQL
             result = SQL_DataReader(0)
         Catch ex2 As Exception
             Return (-1)
+        Finally
+            SQL_DataReader.Close()
         End Try
 
         Return (result)
@@ -699,7 +711,9 @@ Public Class SQL
 
             'Table structure and contents
             For tabcount = 0 To TableCount - 1
-                Dim table_contents(200, 2000) As String
+                Dim ColumnTotal As Long = Count("INFORMATION_SCHEMA.COLUMNS", "*", "TABLE_NAME='" & tablelist(0, tabcount) & "'")
+                Dim RowTotal As Long = Count(tablelist(0, tabcount), "*")
+                Dim table_contents(Math.Max(200, ColumnTotal), Math.Max(2000, RowTotal)) As String
                 Call Get_Table("INFORMATION_SCHEMA.COLUMNS", table_contents, ColCount, RowCount, "", "ORDINAL_POSITION,COLUMN_NAME,DATA_TYPE,CHARACTER_MAXIMUM_LENGTH", "TABLE_NAME='" & tablelist(0, tabcount) & "'")
                 output &= "TABLE_NAME: " & tablelist(0, tabcount) & vbCrLf
                 output &= "  TABLE STRUCTURE" & vbCrLf
@@ -723,6 +737,7 @@ Public Class SQL
                     output &= vbCrLf
                 Next
             Next
+            Success = True
             Call DB_Open(0)
 
         End If
