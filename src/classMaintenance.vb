@@ -44,6 +44,7 @@ Public Class classMaintenance
             ev.engineercontact = fields(5)
             ev.reportno = fields(6)
         End If
+        status = found
         ' Assigned through maintenance.serviceinspection, not Me.serviceinspection.
         maintenance.serviceinspection.lastservice = ev
         ' With keepopen True the closing DB_Open call is skipped.
@@ -277,6 +278,7 @@ Public Class classMaintenance
                 ' date and the no-schedule text. Non-numeric text throws.
                 recommendedfrequency = CInt(value)
             End If
+            status = (count <> 0)
 
             DB_Open(False, "", "")
             Return status
