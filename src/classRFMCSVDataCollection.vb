@@ -106,6 +106,7 @@ Public Class classRFMCSVDataCollection
                     ' partial line continues on the next pass.
                     If rxb(0) = &HA Then
                         done = True
+                        Exit While
                     End If
                 End While
             End If
