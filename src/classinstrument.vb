@@ -322,6 +322,7 @@ Public Class classinstrument
         If ok Then ok = modlist_save()
         If ok Then ok = SQL.Set_Text_Generic("value", "information", "lookup='wavecorrspantemp'", q & wavecorrspantemp.ToString)
         If ok Then ok = SQL.Set_Text_Generic("value", "information", "lookup='wavecorrconsttemp'", q & wavecorrconsttemp.ToString)
+        If ok Then ok = SQL.Set_Text_Generic("value", "information", "lookup='wavecorrmethod850'", q & wavecorrmethod850.ToString)
         If ok Then ok = SQL.Set_Text_Generic("value", "information", "lookup='rfidmod'", q & rfidmod.ToString)
 
         UpdateRegistryEntries()
