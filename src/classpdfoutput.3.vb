@@ -103,7 +103,7 @@ Partial Module colourandconnect
                     Do Until i >= count Or cancelClicked
                         drawprogress(picprogress, picboxIcon, lang.names(120), lang.names(303) & lang.names(196), (i + 1).ToString & lang.names(88) & count.ToString)
                         If filteroptions.order = classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst Then
-                            scrollText = syslog.wheretext(filteroptions) & " and i >= " & fetchdirection.ToString
+                            scrollText = "(" & syslog.wheretext(filteroptions) & ") and i >= " & fetchdirection.ToString
                             Get_Text_Generic("min(i)", "syslog", scrollText, lastI)
                         Else
                             scrollText = "(" & syslog.wheretext(filteroptions) & ") and i <= " & fetchdirection.ToString
@@ -124,13 +124,6 @@ Partial Module colourandconnect
                         ' A non-empty comment adds one extra row for the change info, so the fit
                         ' checks reserve one more 4.5 mm line for it.
                         If temp(5) <> "" Then flagOverflow = 1 Else flagOverflow = 0
-                        ' The row is cleared or marked as exported before it is drawn, so this
-                        ' happens even if drawing it then fails.
-                        If autoclear Then
-                            syslog.clearindividual(CInt(fetchdirection), True)
-                        Else
-                            Set_Text_Generic("exported", "syslog", "i=" & fetchdirection.ToString, 1)
-                        End If
 
                         'split the text text bit to fit the pages - assumes a page fits the first part of the text without havinng to be broken
                         Dim brokentext = SplitStringMaxWidth(ta(4), 1200, stdfont)
@@ -212,6 +205,15 @@ Partial Module colourandconnect
                             cancelClicked = True
                         End Try
 
+                        ' The row is cleared or marked as exported only after it has been drawn.
+                        If Not cancelClicked Then
+                            If autoclear Then
+                                syslog.clearindividual(CInt(fetchdirection), True)
+                            Else
+                                Set_Text_Generic("exported", "syslog", "i=" & fetchdirection.ToString, 1)
+                            End If
+                        End If
+
                         i += 1
                         If filteroptions.order = classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst Then
                             fetchdirection += 1
@@ -238,8 +240,8 @@ Partial Module colourandconnect
 
                     DB_Open(False, "", "")
                     result = True
-                    ' The return value is whatever outputfinished reports.
-                    result = outputfinished()
+                    ' The return value is what outputfinished reports, and False if a row could not be drawn.
+                    result = outputfinished() AndAlso Not cancelClicked
                 End If
             End If
             Return result
@@ -305,7 +307,7 @@ Partial Module colourandconnect
                 pdfoutput.outputanalysis(lastResults.Count, col, mean, min, max, spread, stddev, globals.methods.selectedmethod().scaleequation, True, lastpageflag, False)
 
                 outputfooters(Date.Now)
-                outputfinished()
+                result = outputfinished()
             End If
 
             Return result
