@@ -132,12 +132,16 @@ Partial Module colourandconnect
                             SQL.Get_Text_Generic("max(i)", "results", dbiterminstr, lastid)
                         End If
 
-                        ' Convert.ToInt16 limits the key to the Int16 range. This line is outside
-                        ' the Try below, so a conversion exception leaves the loop and the method
-                        ' entirely.
-                        lastiterator = Convert.ToInt16(lastid)
-                        elements.loadfromdatabase(lastiterator, True, True)
-                        elements.tostringarray(resulttostring) 'Die Resultate eines Messorganges in Strings umwandeln.
+                        ' A conversion or load exception ends the loop. The footers, progress
+                        ' reset and database close below still run.
+                        Try
+                            lastiterator = Convert.ToInt64(lastid)
+                            elements.loadfromdatabase(lastiterator, True, True)
+                            elements.tostringarray(resulttostring) 'Die Resultate eines Messorganges in Strings umwandeln.
+                        Catch ex As Exception
+                            abortdatabaseloop = True
+                            Exit Do
+                        End Try
 
 
                         ' Only the piece count is used here. More than one piece means that field
