@@ -103,10 +103,11 @@ Partial Module colourandconnect
 
             pdfPage.Canvas.DrawText("Network", fntNormalBold, Nothing, brushBlack, pageLeftMargin, currY)
             currY += pageLineSpacing
-            regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(config.network.tcpipregkey, True)
+            regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(config.network.tcpipregkey, False)
             pdfPage.Canvas.DrawText("DHCP:", fntNormal, Nothing, brushBlack, pageLeftMargin, currY)
             ' EnableDHCP is used as an index into yesno, so it must hold 0 or 1.
             pdfPage.Canvas.DrawText(yesno(CInt(regkey.GetValue("EnableDHCP", ""))), fntNormal, Nothing, brushBlack, pageTabAPos, currY)
+            regkey.Close()
 
             currY += pageLineSpacing
             ''summary of testing;
