@@ -89,6 +89,8 @@ Partial Module colourandconnect
             pageTabAPos = pageLeftMargin + (pageWidth / 2 - pageLeftMargin) / 2
             pageTabBPos = pageWidth / 2
             pageTabCPos = pageTabBPos + (pageWidth / 2 - pageLeftMargin) / 2
+            pageTabDPos = pageTabAPos + (pageWidth - pageTabAPos - pageLeftMargin) / 5 * 3
+            pageTabEPos = pageTabAPos + (pageWidth - pageTabAPos - pageLeftMargin) / 5 * 4
 
             If Not customlang = globals.lang.loaded.ToLower Then
                 'configure fonts for chinese/japanese etc
@@ -148,6 +150,7 @@ Partial Module colourandconnect
                 If Not IO.Directory.Exists(path) Then
                     msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(345, 1), lang.keyrefsmuli(1, 0, 0, 0), 3, False, False, False, False, False, False, False)
                     createnewpdf = False
+                    Exit Function
                 End If
             End If
 
@@ -226,7 +229,8 @@ Partial Module colourandconnect
         '+++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
         Function multiheader(ByRef result As optics.classresult) As Boolean
             Dim npath As String = "\SDMemory\ADP400\User\PDFs\" & result.datenum.Year.ToString("0000") & "\" & result.datenum.Month.ToString("00") & "\"
-            If createnewpdf(npath) Then
+            multiheader = createnewpdf(npath)
+            If multiheader Then
                 outputheader(result)
                 outputreadinfo(result, False)
             End If
