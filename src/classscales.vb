@@ -395,6 +395,7 @@ Public Class classscales
         'actions here are calld based on the equation calculated from scale.items(i).equation
 
         i = globals.scales.findindex(globals.methods.items(globals.methods.selected).scale)
+        If i < 0 Then Exit Sub
 
         ' equation is stored as a Single and compared as a whole number. Codes not listed here,
         ' such as 100 and 101, copy nothing from the method.
@@ -497,7 +498,7 @@ Public Class classscales
                         ' The text is split on CR only, so with CRLF endings each key after the
                         ' first starts with the LF. VB Trim removes spaces but not LF, so it is
                         ' stripped here.
-                        If tempstr1.Substring(0, 1) = Chr(10) Then tempstr1 = tempstr1.Substring(1)
+                        If tempstr1.Length > 0 AndAlso tempstr1.Substring(0, 1) = Chr(10) Then tempstr1 = tempstr1.Substring(1)
                         tempstr2 = Trim(parts(1)).ToLower
 
                         Select Case tempstr1
