@@ -529,6 +529,7 @@ Public Class classsyslog
         Dim action As Boolean
         Dim temp As String
         Dim temparrp As String()
+        Dim lo, mid As Long
 
         temp = ""
         ' The database is opened only when no file name is set on the shared connection.
@@ -537,13 +538,24 @@ Public Class classsyslog
         End If
         count = SQL.Count("syslog", "i", "")
 
-        ' index is a zero-based position, read as min(i)+index. Returns False without loading when
+        ' index is a zero-based position in key order. Returns False without loading when
         ' index is not below the row count.
         If index < count Then
             SQL.Get_Text_Generic("min(i)", "syslog", "i >= 0", temp)
+            lo = Convert.ToInt32(temp)
+            SQL.Get_Text_Generic("max(i)", "syslog", "i >= 0", temp)
             count = Convert.ToInt32(temp)
 
-            count += index
+            ' Keys may have gaps, so find the smallest key with more than index keys at or below it.
+            While lo < count
+                mid = (lo + count) \ 2
+                If SQL.Count("syslog", "i", "i <= " & mid.ToString) > index Then
+                    count = mid
+                Else
+                    lo = mid + 1
+                End If
+            End While
+            count = lo
 
             SQL.Get_Text_Generic("type,datetime,username,text,exported,comment", _
                                  "syslog", "i=" & count.ToString, temp)
@@ -722,10 +734,12 @@ Public Class classsyslog
 
                 ' autoclear deletes each exported row. Otherwise the row is flagged exported=1,
                 ' which the exported filter in wheretext reads.
-                If autoclear Then
-                    clearindividual(CInt(remaining))
-                Else
-                    SQL.Set_Text_Generic("exported", "syslog", "i=" & remaining.ToString, 1)
+                If indexexists = False Then
+                    If autoclear Then
+                        clearindividual(CInt(remaining))
+                    Else
+                        SQL.Set_Text_Generic("exported", "syslog", "i=" & remaining.ToString, 1)
+                    End If
                 End If
 
                 eventcount += 1
@@ -777,7 +791,7 @@ Public Class classsyslog
             ' characters right after the first comma are reformatted by datestrformat. Example:
             ' "note,xxxxxxxx rest" has characters 5 to 12 replaced, and everything from index 13
             ' is kept.
-            If comment.Contains(",") = True And comment.Length >= 17 Then
+            If comment.Contains(",") = True And comment.Length >= 17 And comment.IndexOf(",") + 9 <= comment.Length Then
                 oldate = comment.Substring(comment.IndexOf(",") + 1, 8)
                 newdate = globals.config.datetime.datestrformat(oldate)
                 newcomment = comment.Substring(0, comment.IndexOf(",") + 1) & newdate & comment.Substring(comment.IndexOf(",") + 9)
