@@ -15,7 +15,12 @@ Public Class classtcs
             Dim flags As Integer
             If File.Exists(filename) Then
                 Dim textfilereader As New System.IO.StreamReader(filename)
-                Dim filecontents As String = textfilereader.ReadToEnd
+                Dim filecontents As String
+                Try
+                    filecontents = textfilereader.ReadToEnd
+                Finally
+                    textfilereader.Close()
+                End Try
                 Dim lines() As String = filecontents.Split(vbCr)
                 Dim attr_name As String
                 Dim value As String
@@ -28,7 +33,7 @@ Public Class classtcs
                     If lines(i).Contains("=") Then
                         lineparam = lines(i).Split("=")
                         attr_name = Trim(lineparam(0)).ToLower
-                        If attr_name.Substring(0, 1) = vbLf Then attr_name = attr_name.Substring(1)
+                        If attr_name.StartsWith(vbLf) Then attr_name = attr_name.Substring(1)
                         ' Only the text between the first and second "=" is kept. Everything is
                         ' lowercased, so stored titles are lowercase and later name matches in
                         ' findindex are case-sensitive against that.
@@ -393,7 +398,7 @@ Public Class classtcs
             ' Any i set by the caller is overwritten with one more than the largest stored i. For
             ' example, stored 0, 1 and 4 give 5.
             .i = SQL.Max("tcs", "i", "") + 1
-            SQL.Add_To_Table(("tcs"), "name,codeno,id,const_A,const_B,const_C,const_D,const_E,const_F,equation,i", "'" + SQL.FormatString(.name) + "','" + SQL.FormatString(.codeno) + "','" + SQL.FormatString(.id) + "'," + .consts(0).ToString + "," + .consts(1).ToString + "," + .consts(2).ToString + "," + .consts(3).ToString + "," + .consts(4).ToString + "," + .consts(5).ToString + "," + .equation.ToString + "," + .i.ToString)
+            SQL.Add_To_Table(("tcs"), "name,codeno,id,const_A,const_B,const_C,const_D,const_E,const_F,equation,i", "'" + SQL.FormatString(.name) + "','" + SQL.FormatString(.codeno) + "','" + SQL.FormatString(.id) + "'," + .consts(0).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .consts(1).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .consts(2).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .consts(3).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .consts(4).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .consts(5).ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .equation.ToString(System.Globalization.CultureInfo.InvariantCulture) + "," + .i.ToString)
         End With
         SQL.DB_Open(False, "", "")
         ' The list holds the caller's object itself, not a copy.
