@@ -385,6 +385,7 @@ Partial Module colourandconnect
 				If File.Exists(_path + "\Update\_compatibility.dat") Then
 					Dim _streamreader As New StreamReader(_path + "\Update\_compatibility.dat")
 					Dim _filestring As String = _streamreader.ReadToEnd
+					_streamreader.Close()
 					Dim _version As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName.Version
 					Dim _application As String = System.Reflection.Assembly.GetExecutingAssembly().GetName.Name
 					Dim _compatibility As String = _application + "-" + _version.Major.ToString("00") + Chr(_version.Minor + Asc("A"))
@@ -401,6 +402,7 @@ Partial Module colourandconnect
 			Dim files As FileInfo()
 			Dim _file As FileInfo
 			Dim _path As String = ""
+			Dim _successful As Boolean = True
 
 			singleusbdiskname(_path)
 			Try
@@ -414,7 +416,7 @@ Partial Module colourandconnect
 
 				'go through subdirectories recursively
 				For Each diSourceSubDir In subdirectories
-					usbdisk.updatesoftwarecopyfolder(diSourceSubDir)
+					If Not usbdisk.updatesoftwarecopyfolder(diSourceSubDir) Then _successful = False
 				Next
 
 				'Copy the files and overwrite destination files if they already exist.
@@ -423,8 +425,9 @@ Partial Module colourandconnect
 					File.Copy(_file.FullName, _file.FullName.Replace(_path, "\SDMemory\ADP400\User"), True)
 				Next
 			Catch ex As Exception
+				_successful = False
 			End Try
-
+			Return _successful
 		End Function
 	End Class
 	Partial Class classUserAuthenticator
@@ -449,7 +452,7 @@ Partial Module colourandconnect
 		Public Sub waittotestconnection()
 			'wait for reply			
 			userauthenticator.result = enumUserAuthenticateResult.unknown
-			While userauthenticator.status < enumuserauthprogress.authenticated
+			While userauthenticator.status < enumuserauthprogress.connected
 				System.Threading.Thread.Sleep(100)
 			End While
 		End Sub
@@ -466,7 +469,6 @@ Partial Module colourandconnect
 
 		Public Sub waittoauthenticate()
 			'wait for reply			
-			userauthenticator.result = enumUserAuthenticateResult.unknown
 			While userauthenticator.result = enumUserAuthenticateResult.unknown
 				System.Threading.Thread.Sleep(100)
 			End While
@@ -500,6 +502,7 @@ Partial Module colourandconnect
 			End Try
 
 			If status = enumuserauthprogress.handshake Then
+				Try
 				'Send handshake
 				_sendbytearray = System.Text.Encoding.ASCII.GetBytes(Chr(5))
 				_stream.Write(_sendbytearray, 0, _sendbytearray.Length)
@@ -524,8 +527,13 @@ Partial Module colourandconnect
 				Else
 					status = enumuserauthprogress.failedtoconnect
 				End If
+				Catch ex As Exception
+					status = enumuserauthprogress.failedtoconnect
+				End Try
 
 			End If
+			If Not _stream Is Nothing Then _stream.Close()
+			client.Close()
 			busy = False
 		End Sub
 
@@ -615,6 +623,8 @@ Partial Module colourandconnect
 			End If
 			'update result
 			If status <> enumuserauthprogress.authenticated Then _result = enumUserAuthenticateResult.failed
+			If Not _stream Is Nothing Then _stream.Close()
+			client.Close()
 			result = _result
 			busy = False
 		End Sub
