@@ -49,9 +49,9 @@ Partial Module colourandconnect
                     currY += pageLineSpacing
 
                     'POL
-                    If (rfmcollectdata.csvequation(scales.items(scales.findindex(methods.items(methods.selected).scale, True)).consts(3))) = 0 Then
+                    If (rfmcollectdata.csvequation(scales.items(scales.findindex(result.method.scale, True)).consts(3))) = 0 Then
                         ' The POL row is printed only when csvequation returns 0 for consts(3) of
-                        ' the scale found for the selected method. It shows eqconsts(6).
+                        ' the scale found for the result's own method. It shows eqconsts(6).
                         scale = formatreading(result.eqconsts(6), result.numformat)
                         pdfPage.Canvas.DrawText("POL:", fntNormal, Nothing, brushBlack, pageLeftMargin, currY) : pdfPage.Canvas.DrawText(scale, fntNormal, Nothing, brushBlack, pageTabAPos, currY)
                         currY += pageLineSpacing
