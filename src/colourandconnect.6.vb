@@ -29,6 +29,12 @@ Partial Module colourandconnect
                 pdfPage.Canvas.DrawText(formatted, fntNormal, Nothing, brushBlack, pageTabBPos, currY)
                 formatted = formatreading(mean(2), dforms(2))
                 pdfPage.Canvas.DrawText(formatted, fntNormal, Nothing, brushBlack, pageTabCPos, currY)
+                If scaleequation = 104 Then
+                    formatted = formatreading(mean(3), dforms(3))
+                    pdfPage.Canvas.DrawText(formatted, fntNormal, Nothing, brushBlack, pageTabDPos, currY)
+                    formatted = formatreading(mean(4), dforms(4))
+                    pdfPage.Canvas.DrawText(formatted, fntNormal, Nothing, brushBlack, pageTabEPos, currY)
+                End If
                 currY += pageLineSpacing
             End If
 
@@ -118,6 +124,7 @@ Partial Module colourandconnect
 
             If showlimit Then outputlimitfailnote(optics.result)
 
+            ok = True
             Return ok
 
         End Function
@@ -262,7 +269,7 @@ Partial Module colourandconnect
                     Next
                     ' The list fits on one page, so the footer is printed without a page number.
                     outputfooter()
-                    outputfinished()
+                    ok = outputfinished()
                 End If
             Else
                 msgpopup.showdialog(lang.dialogs(9), lang.dialogsnext(246, 3), lang.keyrefsmuli({1, 0, 0, 0}), 2, False, False, False, False, False, False, False)
