@@ -31,7 +31,7 @@ Partial Module colourandconnect
             i = users.member.Count - 2 - 1
             outputuserlist = True
 
-            If i > 0 Then
+            If i >= 0 Then
                 Dim tmstart As DateTime = Now
 
                 path = "\SDMemory\ADP400\User\\PDFs\" & tmstart.Year.ToString("0000") & "\" & tmstart.Month.ToString("00") & "\"
@@ -168,7 +168,7 @@ Partial Module colourandconnect
                             pdfPage.Canvas.DrawText(users.member(xx).lastpinchange.ToString(config.datetime.currentdateformat() + " HH:mm:ss"), fntMid, Nothing, brushBlack, xpos(7), currY, 0, PDFTextAlign.AlignLeft Or PDFTextAlign.AlignVCenter)
 
                             If users.userlockout > 0 And users.member(xx).failedlogin >= users.userlockout Then
-                                pdfPage.Canvas.DrawText(CStr(CDbl(lang.values(2)) + 1), fntMid, Nothing, brushBlack, xpos(8), currY, 0, PDFTextAlign.AlignLeft Or PDFTextAlign.AlignVCenter)
+                                pdfPage.Canvas.DrawText(lang.values(3), fntMid, Nothing, brushBlack, xpos(8), currY, 0, PDFTextAlign.AlignLeft Or PDFTextAlign.AlignVCenter)
 
                             Else
                                 pdfPage.Canvas.DrawText(lang.values(2), fntMid, Nothing, brushBlack, xpos(8), currY, 0, PDFTextAlign.AlignLeft Or PDFTextAlign.AlignVCenter)
