@@ -89,6 +89,7 @@ Partial Module colourandconnect
             Dim softwareversion As String
 
             softwareversion = reader.ReadToEnd()
+            reader.Close()
             msgstring = lang.dialogsnext(239, 1) & vbCr & vbCr & softwareversion.Split(vbCr)(0)
 
             Select Case msgpopup.showdialog(lang.names(220), msgstring, lang.keyrefsmuli(1, 0, 18, 19), 3, False, False, False, False, False, False, False)
@@ -151,7 +152,9 @@ Partial Module colourandconnect
             Thread.Sleep(50)
         End While
 
-        g.FillRectangle(New Drawing.SolidBrush(globalheadercolour), 0, 0, 480 - headerinfowidth, headerheight)
+        Dim headerbrush As New Drawing.SolidBrush(globalheadercolour)
+        g.FillRectangle(headerbrush, 0, 0, 480 - headerinfowidth, headerheight)
+        headerbrush.Dispose()
 
         Dim titletextstring As String = titletext
 
@@ -174,7 +177,7 @@ Partial Module colourandconnect
         End If
 
         trimstring(g, stdfont, titletextstring, "...", 480 - headerinfowidth - 4 - titletextoffset)
-        g.DrawString(titletextstring, stdfont, New Drawing.SolidBrush(Color.White), titletextoffset, 8 + stdfontlangyoffset)
+        g.DrawString(titletextstring, stdfont, stdbrushwhite, titletextoffset, 8 + stdfontlangyoffset)
 
         g.DrawImage(headerinfobitmap, 480 - headerinfowidth, 0)
         g.Dispose()
@@ -386,8 +389,8 @@ Partial Module colourandconnect
 
         Select Case printer
             Case 4  'network
-                If NetworkPrinterPort.Client.Connected Then
-                    NetworkPrintedStream.Close()
+                If NetworkPrinterPort IsNot Nothing Then
+                    If NetworkPrintedStream IsNot Nothing Then NetworkPrintedStream.Close()
                     NetworkPrinterPort.Close()
                 End If
         End Select
@@ -494,9 +497,11 @@ Partial Module colourandconnect
         Dim p As Process
 
         If startservice Then
-            p = Process.Start("services", "start TEL0:")
+            p = New Process()
+            p.StartInfo = New ProcessStartInfo("services", "start TEL0:")
         Else
-            p = Process.Start("services", "stop TEL0:")
+            p = New Process()
+            p.StartInfo = New ProcessStartInfo("services", "stop TEL0:")
         End If
 
         p.Start()
@@ -527,6 +532,7 @@ Partial Module colourandconnect
         'now need to restart the service so that settings take effect
         users.refreshftpservice()
         registry_ftpd.Close()
+        setftproot = True
 
     End Function
 
@@ -559,6 +565,7 @@ Partial Module colourandconnect
                 If (layoutstext(loopcount) = "") Then layoutstext(loopcount) = "-"
                 layoutstext(loopcount) = layoutstext(loopcount).ToLower
                 _available.Add(New classkeyboardlayout(layoutstext(loopcount), layoutcodes(loopcount)))
+                k.Close()
 
             Next
 
@@ -586,6 +593,7 @@ Partial Module colourandconnect
 
             Dim k As RegistryKey = Registry.CurrentUser.OpenSubKey("keyboard layout\Preload", True)
             k.SetValue("", _available(selectedindex).code)
+            k.Close()
         End Sub
 
         Public Function available() As String()
