@@ -272,9 +272,13 @@ Partial Public Class frmMeasurementDisplay
 		If (config.disp.reading = 2) Then
 			' Mode 2 marks the key with a 15-pixel corner triangle, and mode 3 with a 6-pixel
 			' strip along the top.
-			e.Graphics.FillPolygon(New SolidBrush(softKeyColours(0)), New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			Using keybrush As New SolidBrush(softKeyColours(0))
+				e.Graphics.FillPolygon(keybrush, New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			End Using
 		ElseIf (config.disp.reading = 3) Then
-			e.Graphics.FillRectangle(New SolidBrush(softKeyColours(0)), 0, 0, picboxSoftA.Width, 6)
+			Using keybrush As New SolidBrush(softKeyColours(0))
+				e.Graphics.FillRectangle(keybrush, 0, 0, picboxSoftA.Width, 6)
+			End Using
 		End If
 		drawbutton(softKeys(0), e.Graphics, picboxSoftA, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
 	End Sub
@@ -389,7 +393,7 @@ Partial Public Class frmMeasurementDisplay
 		ElseIf (config.disp.reading = 3) Then
 			e.Graphics.FillRectangle(New SolidBrush(softKeyColours(3)), 0, 0, picboxSoftA.Width, 6)
 		End If
-		drawbutton(softKeys(3), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+		drawbutton(softKeys(3), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
 	End Sub
 
 #End Region
@@ -533,7 +537,7 @@ Partial Public Class frmMeasurementDisplay
 		labTitle.Font = stdfont
 		labTitle.Text = lang.dialogs(10)
 		e.Graphics.DrawRectangle(stdpeninv, 0, 0, screenwidth, headerheight)
-		e.Graphics.DrawRectangle(stdpeninv, 0, screenheight - footerheight, screenwidth, headerheight)
+		e.Graphics.DrawRectangle(stdpeninv, 0, screenheight - footerheight, screenwidth, footerheight)
 		drawmenuframe(e.Graphics, config.disp.header)
 		' 0 marks the screen as not shown, so drawMeasDisp draws everything again, not only what
 		' changed.
