@@ -196,6 +196,7 @@ Partial Public Class frmMeasurementDisplay
         If TypeOf (port) Is System.IO.Ports.SerialPort Then
             Dim portComport As SerialPort = port
             portComport.WriteLine(outstring)
+            serialinterface_writeline = True
         Else
             str = CType(port, String)
             If str = "TCP" Then
