@@ -160,7 +160,7 @@ Partial Public Class frmMeasurementDisplay
 
                         Call DB_Open(False, "", "")
 
-                        If c = rec Then
+                        If c > rec Then
                             syslog.add(classsyslog.types.resultsave, "Saved results downloaded.")
                         End If
 
@@ -366,7 +366,7 @@ Partial Public Class frmMeasurementDisplay
                     bufbyte = serialinterface_readbyte(port)
                     If (bufbyte = 67) Then
                         serialinterface_inputshort(port, x)
-                        If (x <= methods.items.Count) Then
+                        If (x >= 1 And x <= methods.items.Count) Then
                             methods.selected = x - 1
                             serialinterface_writeline(port, "profile=" & methods.items(methods.selected).name & " (" & scales.items(scales.findindex(methods.items(methods.selected).scale, True)).id & "," & tcs.items(tcs.findindex(methods.items(methods.selected).tc, True)).id & ")")
                             result.saved = enumsaved.noreading
