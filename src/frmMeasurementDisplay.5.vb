@@ -184,6 +184,7 @@ Partial Public Class frmMeasurementDisplay
         Else '"W"
             g.FillRectangle(whiteBrush, 0, 0, 270, 112)
         End If
+        whiteBrush.Dispose()
 
 
         Dim unitstring As String
@@ -198,7 +199,7 @@ Partial Public Class frmMeasurementDisplay
             g.DrawString(methods.items(methods.selected).scale, stdsmallfont, stdbrush, 13, 3)
             g.DrawString(methods.items(methods.selected).scale, stdsmallfont, stdbrush, 14, 4)
             g.DrawString(methods.items(methods.selected).scale, stdsmallfont, stdbrush, 13, 5)
-            g.DrawString(methods.items(methods.selected).scale, stdsmallfont, New SolidBrush(Color.Black), 13, 4)
+            g.DrawString(methods.items(methods.selected).scale, stdsmallfont, stdbrushblack, 13, 4)
         Else
             unitstring = methods.items(methods.selected).scale
             g.DrawString(unitstring, stdsmallfont, stdinvbrush, 13, 4)
@@ -234,6 +235,7 @@ Partial Public Class frmMeasurementDisplay
             If result.limlo + result.limhi > 0 Then
                 Dim redpen As New Pen(Color.Black, 3)
                 g.DrawLine(redpen, 25, 30, 245, 103)
+                redpen.Dispose()
             End If
         End If
     End Sub
@@ -593,8 +595,8 @@ Partial Public Class frmMeasurementDisplay
                 physical = sb.ToString
             End If
         End If
-        gmeasbuff.DrawString(title, stdfontbold, New SolidBrush(Color.Black), 60 + 52, 28 + 4)
-        gmeasbuff.DrawString(physical, stdfont, New SolidBrush(Color.Black), 60 + 52, 28 + 28)
+        gmeasbuff.DrawString(title, stdfontbold, stdbrushblack, 60 + 52, 28 + 4)
+        gmeasbuff.DrawString(physical, stdfont, stdbrushblack, 60 + 52, 28 + 28)
 
         drawMeasDispCommonItems(gmeasbuff)
         g.DrawImage(bmmeasbuff, 0, headerheight + 4)
@@ -768,7 +770,7 @@ Partial Public Class frmMeasurementDisplay
 #End Region
 
     Private Sub backgroundtasksenabled(ByVal value As Boolean)
-        TimerHalfSecond.Enabled = True
+        TimerHalfSecond.Enabled = value
     End Sub
 
 #End Region
