@@ -104,10 +104,13 @@ Partial Public Class frmMeasurementDisplay
         Dim mymethod As New classmethods.classmethod
 
         If ReturnSOMType() = SOMTypes.tx53 Then
+            fntwest.Dispose()
             fntwest = CreateFont(stdwestfontface, 15, LogFontWeight.Normal, LogFontQuality.ClearType)
         End If
         ' Write name of method
-        gb.FillRectangle(New SolidBrush(COLOUR_PALETTE_GOOSEGREY), 0, 112, screenwidth, screenheight - 112 - headerheight - footerheight - 8)  'over wright section between buttons and softkeys
+        Using greyBrush As New SolidBrush(COLOUR_PALETTE_GOOSEGREY)
+            gb.FillRectangle(greyBrush, 0, 112, screenwidth, screenheight - 112 - headerheight - footerheight - 8)  'over wright section between buttons and softkeys
+        End Using
 
         If writehdr Then
             ' The tube length row is drawn only when methods are off and the tube length does not
@@ -127,9 +130,12 @@ Partial Public Class frmMeasurementDisplay
             End If
 
             If methods.usemethods Or tx53drawing Then 'draw method name and number
+                fntwest.Dispose()
                 fnt = New Font(stdnarrowfontface, 15, FontStyle.Bold)
                 fntwest = New Font(stdwestnarrowfontface, 15, FontStyle.Bold)
                 If ReturnSOMType() = SOMTypes.tx53 Then
+                    fnt.Dispose()
+                    fntwest.Dispose()
                     fnt = CreateFont(stdnarrowfontface, 15, LogFontWeight.Bold, LogFontQuality.ClearType)
                     fntwest = CreateFont(stdwestnarrowfontface, 15, LogFontWeight.Bold, LogFontQuality.ClearType)
                 End If
@@ -174,7 +180,7 @@ Partial Public Class frmMeasurementDisplay
             Else
                 azbasis = scales.returnid(methods.selectedmethod.scale)
             End If
-            Select Case methods.selectedmethod.scaleequation
+            Select Case mymethod.scaleequation
                 Case pol.enumscaleequation.scaleequation109, pol.enumscaleequation.scaleequation110, pol.enumscaleequation.scaleequation2
                     If mymethod.multi <> 1.0 Then
                         If mymethod.range <> 3 And mymethod.scaleequation = pol.enumscaleequation.scaleequation109 Then
@@ -233,10 +239,13 @@ Partial Public Class frmMeasurementDisplay
         End If
         '*****************************************************************************End of right column
 
+        fntwest.Dispose()
         fntwest = New Font(stdwestfontface, 15, FontStyle.Bold)
         PosnResults.X = 30
 
         If showCFRData And users.protectionlevel = classusers.protectionlevels.cfr And result.saved >= enumsaved.readingtaken Then
+            If fnt IsNot stdfont Then fnt.Dispose()
+            fntwest.Dispose()
             fnt = New Font(stdnarrowfontface, 15, FontStyle.Bold)
             fntwest = New Font(stdwestnarrowfontface, 15, FontStyle.Bold)
 
@@ -323,6 +332,9 @@ Partial Public Class frmMeasurementDisplay
             End If
         End If
         BsVertProgressBar1.Visible = DoEnableDisable
+        If fnt IsNot stdfont Then fnt.Dispose()
+        fntwest.Dispose()
+        myBrush.Dispose()
 
     End Sub
 
@@ -549,12 +561,19 @@ Partial Public Class frmMeasurementDisplay
             End If
         ElseIf config.record.limsdest = enumexportdest.tcpip Then
             Dim udpClient As New System.Net.Sockets.UdpClient()
-            ' Sent by UDP to port 11000. There is no delivery confirmation, so status stays True.
+            ' Sent by UDP to port 11000. There is no delivery confirmation, so status stays True
+            ' unless the connect or send fails.
             ' ASCII encoding turns non-ASCII characters into "?".
-            udpClient.Connect(config.record.limsipaddress, 11000)
-            ' Sends a message to the host to which you have connected.
-            b = System.Text.Encoding.ASCII.GetBytes(s) 'convert string data to bytes
-            udpClient.Send(b, b.Length)
+            Try
+                udpClient.Connect(config.record.limsipaddress, 11000)
+                ' Sends a message to the host to which you have connected.
+                b = System.Text.Encoding.ASCII.GetBytes(s) 'convert string data to bytes
+                udpClient.Send(b, b.Length)
+            Catch ex As Exception
+                status = False
+            Finally
+                udpClient.Close()
+            End Try
         ElseIf (config.record.limsdest >= enumexportdest.usbdisk) And status Then
             Dim comport As String
             comport = ""
@@ -819,6 +838,7 @@ Partial Public Class frmMeasurementDisplay
         lastkeypressdate = Now()
         ondisplay = 0 'the current 'screen' being display on this form
         globalheadercolour = COLOUR_HEADER_SUCCESS
+        If menus.quittomeasurementdisplay <> classmenu.enumquittomeasdisplay.no Then users.logoutuser()
         menus.quittomeasurementdisplay = classmenu.enumquittomeasdisplay.no
         ' Tags read while the form was away are discarded so they cannot toggle the login on
         ' return.
@@ -832,7 +852,6 @@ Partial Public Class frmMeasurementDisplay
         If clearreading And users.protectionlevel = classusers.protectionlevels.cfr Then
             If Not result.saved = enumsaved.readingspanned Then result.saved = enumsaved.noreading
         End If
-        If menus.quittomeasurementdisplay <> classmenu.enumquittomeasdisplay.no Then users.logoutuser()
         swSinceReturned.Reset()
         swSinceReturned.Start()
         Me.Focus()   'Mono without a window manager gives the keys back to no form when a dialog or menu closes
