@@ -251,9 +251,8 @@ Partial Public Class frmMeasurementDisplay
     Public Function TCPWriteLine(ByVal outstring As String) As Boolean
         Dim b As Boolean = True
         Try
-            ' TCPWrite catches its own errors, so this result stays True even when the write
-            ' failed.
-            TCPWrite(outstring & vbCrLf)
+            ' TCPWrite catches its own errors and reports them through its result.
+            b = TCPWrite(outstring & vbCrLf)
         Catch ex As Exception
             b = False
         End Try
@@ -796,7 +795,7 @@ Partial Public Class frmMeasurementDisplay
                 ok = result.markasexported(picExporting, PictureBoxWait, config.savedresultsopts.filter)
 
                 'Clear the exported records
-                If config.savedresultsopts.autoclear <> classconfig.classlogoptions.autoclearoptions.none Then
+                If ok AndAlso config.savedresultsopts.autoclear <> classconfig.classlogoptions.autoclearoptions.none Then
                     ok = result.clearfiltered(picExporting, PictureBoxWait, config.savedresultsopts.filter)
                 End If
             End If
