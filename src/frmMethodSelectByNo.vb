@@ -16,6 +16,7 @@ Public Class frmMethodSelectByNo
     Private Sub frmMethodSelectByNo_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
+        g.Dispose()
     End Sub
     ''' <summary>
     ''' The number shown on focus is the currently selected method's user index. The black panel
