@@ -182,6 +182,7 @@ Public Class frmMulti
             'draw menu
             g = Me.CreateGraphics
             globals.menus.drawmenu(g)
+            g.Dispose()
 
             timerUpdateHeader.Enabled = True
         End If
@@ -325,12 +326,14 @@ Public Class frmMulti
         globals.menus.Menu_Up()
         Dim g As Graphics = Me.CreateGraphics()
         globals.menus.drawmenu(g)
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         globals.menus.Menu_Down()
         Dim g As Graphics = Me.CreateGraphics()
         globals.menus.drawmenu(g)
+        g.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As Object, ByVal e As System.EventArgs)
