@@ -43,7 +43,7 @@ Public Class frmMultiResults
         lastResults.Clear()
         noofresults = 0
         For x As Integer = 0 To 2
-            sumx(x) = 0 : sumx2(x) = 0
+            sumx(x) = 0 : sumx2(x) = 0 : stddev(x) = 0
         Next
 
         timerRecord.Interval = (config.record.multiinterval * 1000)
