@@ -119,6 +119,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
             g.FillRectangle(tempBrush, Posit.Left + 1, Posit.Top, keywidthtouse, Posit.Height - 4)
             g.FillRectangle(tempBrush, Posit.Left + 4, Posit.Top + Posit.Height - 4 - 1, keywidthtouse, 5)
         End If
+        tempBrush.Dispose()
 
         For i = 0 To Numkeyoptions - 1
             If i = keylocation Then
@@ -127,7 +128,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
             Else
                 tempBrush = stdbrushblack
             End If
-            strSizeA = g.MeasureString(ChrSet(i), stdfont)
+            strSizeA = g.MeasureString(ChrSet(i), stdsmallfont)
             g.DrawString(ChrSet(i), stdsmallfont, tempBrush, _
                 posx - ((Numkeyoptions - i) * keywidthtouse) + (keywidthtouse / 2) - strSizeA.Width / 2 + 2, _
                 posy + 3)
@@ -229,6 +230,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
             Else
                 g.DrawString(alphain.note, tempFont, stdbrushblack, myrectangle)
             End If
+            tempFont.Dispose()
         End If
 
         If alphain.allowcase Then
@@ -318,9 +320,10 @@ Partial Public Class frmOBDAREX_AlphaEntry
             ' This suppresses menu_KeyPress for this key. Otherwise the digit's KeyChar would be
             ' appended a second time.
             nokeypress = True
-            lastkeydata = e.KeyData - Keys.NumPad0
+            lastkeydata = e.KeyCode - Keys.NumPad0
         Else
             nokeypress = False
+            If startneeded Then timerKeyTimeout_Tick(Nothing, Nothing)
         End If
 
     End Sub
@@ -403,7 +406,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
 
         ' Masking keeps one character per character, so the displayed length equals the length of
         ' Tag.
-        If txtValue.Text.Length >= alphain.maxtextlen Then stra = ""
+        If txtValue.Text.Length >= alphain.maxtextlen And Not defaulttext Then stra = ""
 
         If stra <> "" Then
             If defaulttext Then
@@ -416,9 +419,9 @@ Partial Public Class frmOBDAREX_AlphaEntry
                 Me.txtValue.Tag = CStr(Me.txtValue.Tag) & stra
             End If
 
-            ' SelectionStart still sits at the end of the old text, which is the index of the
-            ' character just added. For example, "ab" becomes "abc" with curpos 2.
-            Me.txtValue.Text = formatentry(Me.txtValue.Tag, txtValue.SelectionStart, True)
+            ' The character just added is the last one, so its index is the new length minus
+            ' one. For example, "ab" becomes "abc" with curpos 2.
+            Me.txtValue.Text = formatentry(Me.txtValue.Tag, CStr(Me.txtValue.Tag).Length - 1, True)
             Me.txtValue.SelectionStart = txtValue.Text.Length
         End If
 
@@ -572,7 +575,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
             End If
         Else
             blankuppercase = New String(" "c, txtValue.Text.Length)
-            If txtValue.Text = blankuppercase Then
+            If CStr(txtValue.Tag) = blankuppercase Then
                 action = False
             End If
             If txtValue.Text <> "" Then
