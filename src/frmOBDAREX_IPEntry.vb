@@ -10,6 +10,7 @@ Public Class frmOBDAREX_IPEntry
     Friend softKeyDown As Char
 
     Private Sub frmOBDAREX_NumericalEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         Dim smallfont As New Font(stdfontface, 12, Drawing.FontStyle.Regular)
@@ -321,6 +322,8 @@ Public Class frmOBDAREX_IPEntry
                         ' treat as an enter since we have now full address field
                         If updateipaddress() Then
                             ipaddressin.action = classipaddressin.ipaddressinaction.enter
+                            timerUpdateHeader.Enabled = False
+                            timerIdleExit.Enabled = False
                             Me.DialogResult = Windows.Forms.DialogResult.OK
                         Else
                             ' If the address did not parse, the last field stays active.
@@ -608,6 +611,13 @@ Public Class frmOBDAREX_IPEntry
             trimstring(titlegraphics, labTitle.Font, labTitle.Text, "...", labTitle.Width - 2)
 
         End If
+        titlegraphics.Dispose()
+
+    End Sub
+
+    Private Sub frmOBDAREX_IPEntry_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+
+        g.Dispose()
 
     End Sub
 
