@@ -22,6 +22,9 @@ Public Class frmOBDAREX_ListDialog
     timerIdleExit.Enabled = False
     timerUpdateHeader.Enabled = False
   End Sub
+  Private Sub frmOBDAREX_ListDialog_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    g.Dispose()
+  End Sub
   ''' <summary>
   ''' While timerKeydown runs, a hold is being timed and every other key down is ignored. Both
   ''' markers are cleared first so timerKeydown_Tick acts only on the key pressed last.
@@ -182,7 +185,7 @@ Public Class frmOBDAREX_ListDialog
         alist.topitem = ((alist.items.Count - 1) \ 5) * 5 - 5 ' end at the last item
       End If
     End If
-    If alist.curpos < alist.topitem Then
+    If alist.curpos >= 0 And alist.curpos < alist.topitem Then
       alist.topitem = alist.topitem - 5
     End If
     alist.drawlist(g) 'just draw after each move to keep gui commands out of core key call
@@ -210,13 +213,13 @@ Public Class frmOBDAREX_ListDialog
   End Sub
   Private Sub picboxSoftD_Click(ByVal sender As Object, ByVal e As System.EventArgs)
     ' Action Select
-    If alist.curpos < alist.items.Count Then
+    If alist.curpos >= 0 And alist.curpos < alist.items.Count Then
       alist.action = classalist.actionresult.selected
       listactions()
     End If
   End Sub
   Private Sub picboxSoftD_LongClick(ByVal sender As Object, ByVal e As System.EventArgs)
-    If alist.curpos < alist.items.Count Then
+    If alist.curpos >= 0 And alist.curpos < alist.items.Count Then
       alist.action = classalist.actionresult.held
       listactions()
     End If
@@ -346,6 +349,7 @@ Public Class frmOBDAREX_ListDialog
     alist.drawlist(e.Graphics)
   End Sub
   Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    g.Dispose()
     g = Me.CreateGraphics()   'a shown-again form has a new window
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
     Me.BackColor = backgroundcolour
@@ -424,5 +428,6 @@ Public Class frmOBDAREX_ListDialog
     If g.MeasureString(labTitle.Text, labTitle.Font).Width > labTitle.Width Then
       trimstring(g, labTitle.Font, labTitle.Text, "...", labTitle.Width - 2)
     End If
+    g.Dispose()
   End Sub
 End Class
