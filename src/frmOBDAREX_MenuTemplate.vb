@@ -67,6 +67,7 @@ Public Class frmOBDAREX_MenuTemplate
             Dim graph As Graphics = Me.CreateGraphics()
 
             globals.menus.drawmenu(graph)
+            graph.Dispose()
             timerUpdateHeader.Enabled = True
         End If
     End Sub
@@ -149,6 +150,7 @@ Public Class frmOBDAREX_MenuTemplate
         Dim graph As Graphics = Me.CreateGraphics()
 
         globals.menus.drawmenu(graph)
+        graph.Dispose()
 
     End Sub
 
@@ -157,6 +159,7 @@ Public Class frmOBDAREX_MenuTemplate
         Dim graph As Graphics = Me.CreateGraphics()
 
         globals.menus.drawmenu(graph)
+        graph.Dispose()
 
     End Sub
 
@@ -210,7 +213,7 @@ Public Class frmOBDAREX_MenuTemplate
     End Sub
 
     Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        globals.drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, globals.enumButtonTypes.middleleft)
+        globals.drawbutton(lang.keyrefs(8), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, globals.enumButtonTypes.middleleft)
     End Sub
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
         colourandconnect.drawHeader(headerbitmap, labTitle.Text, False, False)
