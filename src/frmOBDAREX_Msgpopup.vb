@@ -29,7 +29,11 @@ Public Class frmOBDAREX_Msgpopup
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
+    Private Sub frmOBDAREX_Msgpopup_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        g.Dispose()
+    End Sub
     Private Sub frmOBDAREX_Msgpopup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         keydownvalue = 0
 
@@ -244,11 +248,12 @@ Public Class frmOBDAREX_Msgpopup
         e.Graphics.Clear(backgroundcolour)
         drawmenuframe(e.Graphics, True)
         'icon
-        Dim w As Integer = CInt(My.Resources.bm_msgboxicons.Height / 73)
+        Using icons As Bitmap = My.Resources.bm_msgboxicons
+        Dim w As Integer = CInt(icons.Height / 73)
         If msgpopup.icon < w Then
-            Dim a As New Imaging.ImageAttributes
+            Using a As New Imaging.ImageAttributes
             ' The top-left pixel's colour is drawn as transparent.
-            a.SetColorKey(My.Resources.bm_msgboxicons.GetPixel(0, 0), My.Resources.bm_msgboxicons.GetPixel(0, 0))
+            a.SetColorKey(icons.GetPixel(0, 0), icons.GetPixel(0, 0))
             Dim sqr As Integer = 73
             ' Icons 0 and 1 use a 63 px square taken from the same strip offset and drawn at the
             ' same screen position.
@@ -257,19 +262,22 @@ Public Class frmOBDAREX_Msgpopup
                 sqr = 63
             End If
             Dim r As Rectangle = New Rectangle(17, 64, sqr, sqr)
-            e.Graphics.DrawImage(My.Resources.bm_msgboxicons, r, 0, 73 * msgpopup.icon, sqr, sqr, GraphicsUnit.Pixel, a)
+            e.Graphics.DrawImage(icons, r, 0, 73 * msgpopup.icon, sqr, sqr, GraphicsUnit.Pixel, a)
+            End Using
         End If
+        End Using
         ' The message box spans x 115 to 468 and y 72 to 216, right of the icon and above the soft
         ' keys at y 219.
         DrawStringLeftAlign(e.Graphics, msgpopup.message, stdfontbold, stdbrushblack, New RectangleF(115, 72, 353, 144))
 
     End Sub
     Private Sub labTitle_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles labTitle.TextChanged
-        Dim g As Graphics = Me.CreateGraphics
+        Using g As Graphics = Me.CreateGraphics
         ' Only a title wider than the label is passed to trimstring, which is given a 2 px margin.
         If g.MeasureString(labTitle.Text, labTitle.Font).Width > labTitle.Width Then
             trimstring(g, labTitle.Font, labTitle.Text, "...", labTitle.Width - 2)
         End If
+        End Using
     End Sub
 
 
