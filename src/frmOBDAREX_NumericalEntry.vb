@@ -86,6 +86,7 @@ Public Class frmOBDAREX_NumericalEntry
         timerIdleExit.Enabled = False
         timerKeydown.Enabled = False
         timerUpdateHeader.Enabled = False
+        g.Dispose()
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
@@ -396,6 +397,7 @@ Public Class frmOBDAREX_NumericalEntry
             Dim size As SizeF = e.Graphics.MeasureString(lang.names(126), f)
             e.Graphics.DrawLine(stdpen, CInt(32 + size.Width), 188, 460, 188)
             e.Graphics.DrawString(globals.numin.note, f, stdbrushblack, New Rectangle(46, 199, 426, 22))
+            f.Dispose()
         End If
 
     End Sub
@@ -427,6 +429,7 @@ Public Class frmOBDAREX_NumericalEntry
         If tempgraph.MeasureString(labTitle.Text, labTitle.Font).Width > labTitle.Width Then
             globals.trimstring(tempgraph, labTitle.Font, labTitle.Text, "...", labTitle.Width - 2)
         End If
+        tempgraph.Dispose()
     End Sub
 
     ''' <summary>
