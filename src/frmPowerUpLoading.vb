@@ -1,4 +1,5 @@
 Imports System.IO.Ports
+Imports System.Linq
 
 Public Class frmPowerUpLoading
 
@@ -348,6 +349,7 @@ Public Class frmPowerUpLoading
 
         Dim selectedfoldername As String
 
+        Do
         needtoreenterpin = False
         selectedfoldername = ""
 
@@ -413,6 +415,7 @@ Public Class frmPowerUpLoading
                 End If
             End If
         End If
+        Loop While needtoreenterpin
 
 
     End Sub
@@ -443,20 +446,20 @@ Public Class frmPowerUpLoading
         regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD", True)
         'force using activesync authenication
         regvalue = regkey.GetValue("UseAuthentication", "")
-        If CInt(regvalue) <> 1 Then
+        If regvalue = "" OrElse CInt(regvalue) <> 1 Then
             regkey.SetValue("UseAuthentication", 1, Microsoft.Win32.RegistryValueKind.DWord)
             saveneeded = True
         End If
 
         'force activesync password request no anonymous only
         regvalue = regkey.GetValue("AllowAnonymous", "")
-        If CInt(regvalue) <> 0 Then
+        If regvalue = "" OrElse CInt(regvalue) <> 0 Then
             regkey.SetValue("AllowAnonymous", 0, Microsoft.Win32.RegistryValueKind.DWord)
             saveneeded = True
         End If
         'force no upload
         regvalue = regkey.GetValue("AllowAnonymousUpload", "")
-        If CInt(regvalue) <> 0 Then
+        If regvalue = "" OrElse CInt(regvalue) <> 0 Then
             regkey.SetValue("AllowAnonymousUpload", 0, Microsoft.Win32.RegistryValueKind.DWord)
             saveneeded = True
         End If
@@ -516,7 +519,7 @@ Public Class frmPowerUpLoading
             ' written.
             Dim curtzi As Byte() = {}
             curtzi = regkey.GetValue("TimeZoneInformation", curtzi)
-            If curtzi.Length <> timezoneinfo.Length Or ((curtzi.Equals(timezoneinfo))) Then
+            If curtzi.Length <> timezoneinfo.Length OrElse Not curtzi.SequenceEqual(timezoneinfo) Then
                 regkey.SetValue("TimeZoneInformation", timezoneinfo, Microsoft.Win32.RegistryValueKind.Binary)
             End If
             regkey.Close()
