@@ -58,11 +58,13 @@ Public Class frmSplashScreen
         attr.SetColorKey(bmtodraw.GetPixel(0, 0), bmtodraw.GetPixel(0, 0))
         Dim destrect As New Rectangle(13, 79, bmtodraw.Width, bmtodraw.Height)
         Dim smallerfont As Font = New Font("Arial", 47, FontStyle.Bold)
-        If Declare_RFM340_DLL.ReturnSOMType() = Declare_RFM340_DLL.SOMTypes.tx53 Then smallerfont = CreateFont("Arial", 47, Microsoft.WindowsCE.Forms.LogFontWeight.Bold, _
+        If Declare_RFM340_DLL.ReturnSOMType() = Declare_RFM340_DLL.SOMTypes.tx53 Then smallerfont.Dispose() : smallerfont = CreateFont("Arial", 47, Microsoft.WindowsCE.Forms.LogFontWeight.Bold, _
                                                                    Microsoft.WindowsCE.Forms.LogFontQuality.ClearType, False)
         e.Graphics.DrawImage(bmtodraw, destrect, 0, 0, bmtodraw.Width, bmtodraw.Height, GraphicsUnit.Pixel, attr)
         ' Drops the first three characters, e.g. "ADP430" is drawn as "430".
         e.Graphics.DrawString(instrument.model.Substring(3), smallerfont, stdbrushblack, 186.0F, 91.0F)
+        smallerfont.Dispose()
+        attr.Dispose()
 
     End Sub
 
@@ -273,7 +275,7 @@ Public Class frmSplashScreen
 
                 ' Keeps the "PA" prefix and takes the sensor's five serial characters, so the
                 ' check above matches on the next start.
-                instrument.serialno = "PA" & pol.serial.Substring(2, 5)
+                If pol.serial.Length >= 7 Then instrument.serialno = "PA" & pol.serial.Substring(2, 5)
 
                 calib.current.spanconst = pol.spancu
                 calib.current.vledsp = pol.vledsp
