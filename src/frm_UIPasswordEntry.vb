@@ -15,7 +15,7 @@ Public Class frm_UIPasswordEntry
     Public headercolour As Color
 
     Private WithEvents timerRFIDSymbolFlash As New Timer
-    Dim g As Graphics = Me.CreateGraphics
+    Dim g As Graphics
     Private WithEvents timerIdleExit As New Timer
     Dim keydownvalue As Integer
 
@@ -32,7 +32,6 @@ Public Class frm_UIPasswordEntry
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        g = Me.CreateGraphics   'a shown-again form has a new window
         Me.DialogResult = Windows.Forms.DialogResult.None   'and keeps its last result under Mono
 
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -119,7 +118,7 @@ Public Class frm_UIPasswordEntry
             Select Case e.KeyCode
                 Case Keys.F1, Keys.Escape
                     picboxSoftA_MouseDown(sender, mouseargs)
-                Case Keys.F2, Keys.Up
+                Case Keys.F2, Keys.Up, Keys.Back
                     picboxSoftB_MouseDown(sender, mouseargs)
                 Case Keys.F3, Keys.Down
                     picboxSoftC_MouseDown(sender, mouseargs)
@@ -322,6 +321,8 @@ Public Class frm_UIPasswordEntry
             ' be centred.
             g.DrawString("*", fnt, colourandconnect.stdbrushblack, (i * 59) + stringoffset, 0)
         Next
+
+        fnt.Dispose()
 
         If allowrfid Then drawRFIDSymbol(g)
 
