@@ -350,8 +350,7 @@ Public Class MenuSetupUsersSettingsCustom
                     Case lang.names(429) 'SOFT_SETUPACC_NETWORKNAME
                         alphain.title = menus.selecteditem.name
                         alphain.caption = lang.names(101)
-                        ' Domain entry allows up to 20 characters, and mixed case is allowed only
-                        ' for this entry.
+                        ' Domain entry allows up to 20 characters, and mixed case is allowed.
                         alphain.maxtextlen = 20
                         alphain.allowcase = True
                         alphain.text = users.netauthserverdomain
@@ -375,6 +374,7 @@ Public Class MenuSetupUsersSettingsCustom
                         alphain.allowcase = True
                         alphain.showdialog()
                         If alphain.action = classalphain.alphainaction.enter Then users.netauthsharedpass = alphain.text
+                        alphain.allowcase = False
 
 
                 End Select
@@ -797,6 +797,7 @@ Public Class MenuSetupUsersSettingsCustom
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         'Save Name-Value Pair to file on exit
         stats.save()
+        g.Dispose()
     End Sub
 
 #End Region
