@@ -6,7 +6,7 @@ Public Class Menu_
     Private headerbitmap As New Bitmap(480, headerheight)
     Private stats As New stats.classStatsForm(Me.ToString)
     ''' <summary>
-    ''' Graphics held for the form's life so the menu can be redrawn straight after navigation,
+    ''' Graphics held while the form is shown so the menu can be redrawn straight after navigation,
     ''' outside Paint.
     ''' </summary>
     Private g As Graphics = Me.CreateGraphics()
@@ -20,6 +20,7 @@ Public Class Menu_
         picboxSoftB.BackColor = COLOUR_PALETTE_FLINTGREY
         picboxSoftC.BackColor = COLOUR_PALETTE_FLINTGREY
         picboxSoftD.BackColor = COLOUR_PALETTE_FLINTGREY
+        If g Is Nothing Then g = Me.CreateGraphics()
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -224,6 +225,8 @@ Public Class Menu_
 
     Private Sub menu_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         stats.save()
+        g.Dispose()
+        g = Nothing
     End Sub
 
     Private Sub picboxSoftA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
