@@ -190,14 +190,14 @@ Public Class MenuDataSaved
                         wheretext = loadeditem.wheretext(config.savedresultsopts.filter)
                         If wheretext <> "" Then wheretext = "(" & wheretext & ") and "
                         If config.savedresultsopts.filter.order = classconfig.classlogoptions.classfilteroptions.sortorder.oldestfirst Then
-                            wheretext &= "i >= " & currentid.ToString
-                            SQL.Get_Text_Generic("min(i)", "results", wheretext, returnvalue)
-                        Else
                             wheretext &= "i <= " & currentid.ToString
                             SQL.Get_Text_Generic("max(i)", "results", wheretext, returnvalue)
+                        Else
+                            wheretext &= "i >= " & currentid.ToString
+                            SQL.Get_Text_Generic("min(i)", "results", wheretext, returnvalue)
                         End If
 
-                        currentid = Convert.ToInt16(returnvalue)
+                        currentid = Convert.ToInt64(returnvalue)
 
                         loadeditem.loadfromdatabase(currentid, False, False)
                         AddResultToListView(listviewItems, loadeditem, currentid, False)
@@ -269,7 +269,7 @@ Public Class MenuDataSaved
                             SQL.Get_Text_Generic("max(i)", "results", wheretext, returnvalue)
                         End If
 
-                        currentid = Convert.ToInt16(returnvalue)
+                        currentid = Convert.ToInt64(returnvalue)
 
                         loadeditem.loadfromdatabase(currentid, False, False)
                         AddResultToListView(listviewItems, loadeditem, currentid, True)
@@ -331,7 +331,7 @@ Public Class MenuDataSaved
                 SQL.Get_Text_Generic("max(i)", "results", wheretext, returnvalue)
             End If
 
-            listid = Convert.ToInt16(returnvalue)
+            listid = Convert.ToInt64(returnvalue)
 
             loadeditem.loadfromdatabase(listid, False, True)
             AddResultToListView(listviewItems, loadeditem, listid, True)
@@ -526,8 +526,10 @@ Public Class MenuDataSaved
 
                 populatelist()
 
-                config.savedresultsopts.lastexported = Now
-                config.savedresultsopts.save(True)
+                If exportedok Then
+                    config.savedresultsopts.lastexported = Now
+                    config.savedresultsopts.save(True)
+                End If
             ElseIf MenuDataSavedOptions.cleardata Then
                 Dim title As String
 
@@ -606,7 +608,7 @@ Public Class MenuDataSaved
     End Sub
 
     Private Sub picboxSoftD_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        drawbutton(lang.keyrefs(34), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+        drawbutton(lang.keyrefs(34), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
     End Sub
 
     Private Sub timerUpdateHeader_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
@@ -687,6 +689,7 @@ Public Class MenuDataSaved
             index = selecteditem()
             If index = -1 Then
                 'no entry found
+                menus.kickIdleExit(timerIdleExit)
                 Exit Sub
             End If
             itemid = listviewItems.Items(index).Tag
