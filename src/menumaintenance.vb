@@ -50,7 +50,7 @@ Public Class MenuMaintenance
     End Sub
     Sub menuupdate()
         ' Greys out the update entry when no update package is on the USB disk.
-        If usbdisk.updateavailable = False Then menus.item(2).flags = menus.item(2).flags Or 4
+        If usbdisk.updateavailable = False Then menus.item(2).flags = menus.item(2).flags Or 4 Else menus.item(2).flags = menus.item(2).flags And Not 4
 
     End Sub
 
