@@ -181,7 +181,7 @@ Partial Public Module optics
                     resultstr &= "'" & SQL.FormatString(Me.method.name) & "',"
                     resultstr &= "'" & SQL.FormatString(Me.method.scale) & "',"
                     resultstr &= "'" & SQL.FormatString(Me.method.tc) & "',"
-                    resultstr &= "'" & SQL.FormatString(CStr(Me.method.tubelength)) & "',"
+                    resultstr &= "'" & SQL.FormatString(CStr(Me.method.tubelength)) & "'"
                 End If
             End If
             Return resultstr
@@ -247,6 +247,7 @@ Partial Public Module optics
             If success Then result.saved = enumsaved.readingsaved
             ' The database is closed whether or not the save succeeded.
             SQL.DB_Open(False, "", "")
+            Return success
         End Function
 
 
@@ -305,9 +306,9 @@ Partial Public Module optics
                         wherestr &= "(i <= " & selecteddate.ToString & ")"
                         SQL.Get_Text_Generic("max(i)", "results", wherestr, selectedtext)
                     End If
-                    ' Convert.ToInt16 throws OverflowException for indexes above 32767 or below
-                    ' -32768.
-                    outputindex = Convert.ToInt16(selectedtext)
+                    ' Convert.ToInt32 throws OverflowException for indexes outside the Integer
+                    ' range.
+                    outputindex = Convert.ToInt32(selectedtext)
                     ' After the first failed delete, success stays False and later passes skip the
                     ' delete but keep counting.
                     If success Then success = optics.result.clearindividual(outputindex, True)
