@@ -275,9 +275,11 @@ Partial Public Module optics
                     i += 1
                 Loop
             End If
+            load = tempgood
             tempgood = SQL.Get_Text_Generic("value", "config", "lookup='calib_wavconst'", wavconststr) <> 0
             ' If the lookup row is absent, wavconst keeps its previous value.
             If tempgood = True Then calib.wavconst = Convert.ToDouble(wavconststr)
+            load = load And tempgood
             SQL.DB_Open(False, "", "")
         End Function
         Public Function save() As Boolean
@@ -299,7 +301,7 @@ Partial Public Module optics
                 If save = True Then save = SQL.Edit_Table("items", calib.factory.output(classcalibitem.outputmodes.columndata), "type=2")
                 If save = True Then save = SQL.Edit_Table("config", "value=" & calib.wavconst.ToString, "lookup='calib_wavconst'")
             End If
-            save = SQL.DB_Open(False, "", "")
+            SQL.DB_Open(False, "", "")
             If instrument.wavelength = 850 Then
                 instrument.save()
             End If
