@@ -97,6 +97,7 @@ Module polsensor
                 End If
             ElseIf resp = "status=on" Then
                 responded = True
+                pol.running = True
             End If
         Loop Until responded
         If resp = "waking up..." Then
@@ -122,7 +123,7 @@ Module polsensor
                 End If
             Loop Until responded = True Or waitwatch.Elapsed.TotalSeconds >= 10
         End If
-        ' When the board was already on, pol.running is not changed here.
+        ' When the board was already on, pol.running is set in the loop above.
         Return pol.running
 
     End Function
@@ -215,6 +216,7 @@ Module polsensor
                 ' Only these two status replies identify the sensor board. Any other reply, or
                 ' silence on COM2, reports that the board was not found.
                 If resp = "status=off" Or resp = "status=on" Then
+                    polSuccess = True
                 Else
                     failPol = True
                 End If
@@ -275,9 +277,9 @@ Module polsensor
         success = inputstringcompol(resp, 10)
         For i = 0 To 4
             ' The reply is checked for the five characters that follow the first two of
-            ' new_serial, at positions 11 to 15. A reply shorter than 16 characters throws
-            ' ArgumentOutOfRangeException.
-            If resp.Substring(i + 11, 1) <> new_serial.Substring(2 + i, 1) Then success = False
+            ' new_serial, at positions 11 to 15. A reply shorter than 16 characters counts as a
+            ' mismatch.
+            If resp.Length < 16 OrElse resp.Substring(i + 11, 1) <> new_serial.Substring(2 + i, 1) Then success = False
         Next
         Return success
 
@@ -674,6 +676,7 @@ Module polsensor
             Loop Until finish
 
             ' Clearing the reference lets start create a new thread after this one finishes.
+            status = statuses.finished
             trdPolarimeter = Nothing
         End Sub
 
@@ -708,7 +711,7 @@ Module polsensor
             If collect And Not CBool(config.service.emulatedpol) Then
                 ' Leading control characters (below ASCII 32) left in the input are dropped before
                 ' splitting, or field 0 would not convert.
-                Do While Asc(resp.Substring(0, 1)) < 32
+                Do While resp.Length > 0 AndAlso Asc(resp.Substring(0, 1)) < 32
                     resp = resp.Substring(1, resp.Length - 1)
                 Loop
 
@@ -819,6 +822,7 @@ Module polsensor
             responded = inputstringcompol(resp, 10)
             DozeMS(50)
             flushcompol()
+            Return responded
         End Function
 
         Public Function getinfo() As Boolean
@@ -893,6 +897,7 @@ Module polsensor
             responded = inputstringcompol(resp, 10)
             fields = resp.Split(",")
             wavconst = fields(1)
+            Return responded
 
         End Function
         Public Function savenv() As Boolean
