@@ -14,6 +14,7 @@ Public NotInheritable Class sqlcommon
 
             Try : engine.CreateDatabase()
             Catch ex As Exception : ret = False
+            Finally : engine.Dispose()
             End Try
         End If
         Return (ret)
@@ -70,7 +71,7 @@ Public NotInheritable Class sqlcommon
 
         ret = reader.Read
         If ret Then
-            For i = 0 To column_count - 1
+            For i = 0 To reader.FieldCount - 1
                 result = result + RTrim(reader(i).ToString) + vbTab
             Next
             result = result.Substring(0, result.Length - 1)
@@ -177,6 +178,7 @@ Public NotInheritable Class sqlcommon
                 End While
                 row = row + 1
             End While
+            Reader.Close()
             rows = row
             cols = col
         End If
