@@ -503,10 +503,16 @@ Public Module tec
                     RXbuff(Count) = RXByte(0)
                     Count += 1
                     If (RXByte(0) <> 0) Then
+                        watchdog.Reset()
+                        watchdog.Start()
                         Do
                             'check response again
                             ftStatus = D2XX_mod.FT_GetStatus(ftHandle_ComPortTEC, RXBytes, TXBytes, EventStatus)
-                        Loop Until (RXBytes > 0)
+                        Loop Until (RXBytes > 0 Or watchdog.ElapsedMilliseconds > 1000)
+                        If RXBytes = 0 Then
+                            RXByte(0) = 0
+                            ftStatus = D2XX_mod.FT_STATUS.FT_OTHER_ERROR
+                        End If
                     Else
                         ' Success is set only when the first byte read is zero, meaning an empty
                         ' reply. The outer loop then repeats the whole send. A reply with content,
@@ -629,7 +635,7 @@ Public Module tec
             msg += teccontrol.tempdegc(i).ToString & ","
         Next
         For i = 0 To 6
-            msg += teccontrol.tempdegc(i).ToString & ","
+            msg += teccontrol.temprt(i).ToString & ","
         Next
 
         msg += tecdatablocktx.fanpower.ToString & ","
@@ -1037,28 +1043,28 @@ Public Module tec
 
             Dim dataasstring As String = ""
             ' Each term is 8 bytes, at 224, 232 and 240. It comes back as 16 hex digits and is
-            ' decoded to text such as "075.0000" before CSng parses it.
+            ' decoded to text such as "075.0000" before it is parsed.
             retval = ReadTECNVMemory(224, 8, dataasstring)
             dataasstring = convertHexStringToString(dataasstring)
             'discount the data string as it may not be contiguos as loaded 64 bit integer probably will not be with 32 bit runtime
             If (retval <> "Y" Or dataasstring = "00000000" Or dataasstring = "") Then
                 setdefaultPID = True
             Else
-                tecP = CSng(dataasstring)
+                If Not Single.TryParse(dataasstring, tecP) Then setdefaultPID = True
             End If
             retval = ReadTECNVMemory(232, 8, dataasstring)
             dataasstring = convertHexStringToString(dataasstring)
             If (retval <> "Y" Or dataasstring = "00000000" Or dataasstring = "") Then
                 setdefaultPID = True
             Else
-                tecI = CSng(dataasstring)
+                If Not Single.TryParse(dataasstring, tecI) Then setdefaultPID = True
             End If
             retval = ReadTECNVMemory(240, 8, dataasstring)
             dataasstring = convertHexStringToString(dataasstring)
             If (retval <> "Y" Or dataasstring = "00000000" Or dataasstring = "") Then
                 setdefaultPID = True
             Else
-                tecD = CSng(dataasstring)
+                If Not Single.TryParse(dataasstring, tecD) Then setdefaultPID = True
             End If
             ' Each term is compared at one decimal place with the defaults P 75, I 0.1 and D 0.5,
             ' so any other stored value is overwritten at every start. The "000.0000" format
@@ -1773,6 +1779,7 @@ Public Module tec
                             If Math.Abs(amendedtAIM - setpoint) <= temp_change_per_min_limit Then
                                 TEC.peltier.taim = amendedtAIM
                                 cooltheninit = FROMTHOTLIMITCOOL
+                            Else
                                 If camptakeoffcorrection < 0 Then
                                     TEC.peltier.taim = setpoint + temp_change_per_min_limit
                                 Else
