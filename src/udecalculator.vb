@@ -248,8 +248,8 @@ Module udecalculator
                     End If
                 End If
 
-                If charcount < equation.Length - 1 And charcount > 0 Then
-                    Dim beforechar As String = equation.Substring(charcount - 1, 1)
+                If charcount < equation.Length - 1 Then
+                    Dim beforechar As String = If(charcount > 0, equation.Substring(charcount - 1, 1), "")
                     If equation.Substring(charcount + 1, 1) <> " " And Not ((equation.Substring(charcount, 1) = "+" And beforechar = "E") Or (equation.Substring(charcount, 1) = "-" And beforechar = "E")) Then
                         equation = equation.Insert(charcount + 1, " ")
                         charcount += 1
@@ -358,7 +358,7 @@ Module udecalculator
                     ' The "e" format keeps seven significant digits, so every intermediate result
                     ' is rounded before the next step. For example, 1 / 3 is carried on as
                     ' "3.333333e-001".
-                    workingstringequ = LTrim(workingstringval.ToString("e"))
+                    workingstringequ = LTrim(workingstringval.ToString("e", System.Globalization.CultureInfo.InvariantCulture))
 
                     ' Worked example: in "2 * 3 P 4 " the span is characters 1 to 5, "2 * 3". It
                     ' becomes "6.000000e+000 P 4 ".
