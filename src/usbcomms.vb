@@ -143,6 +143,10 @@ Module usbcomms
             Return False
         End If
         tstat = WUSB_Init(deviceData)
+        If tstat = False Then
+            WUSB_ClosePort(deviceData)
+            Return False
+        End If
         ' Both read and write timeouts are set to 1 after Init.
         timeoutD.ReadIntervalTimeout = 1
         timeoutD.WriteIntervalTimeout = 1
