@@ -117,4 +117,21 @@ Public Class DatabaseTests
         maintenance.load(0)
     End Sub
 
+    ' The serial log dump reads events by position; an event cleared singly leaves a gap in the keys.
+    <Fact>
+    Public Sub EventReadByPositionAfterOneWasCleared()
+        LayDatabases("syslog.sdf")
+        Dim log As New classsyslog
+        For Each text As String In {"first", "second", "third"}
+            log.add(classsyslog.types.LOGENTRY_INFO, "tester", text)
+        Next
+        Dim key As String = ""
+        SQL.DB_Open(True, "\SDMemory\ADP400\Databases\syslog.sdf", "<syslog-db-password>")
+        SQL.Get_Text_Generic("i", "syslog", "text='second'", key)
+        log.clearindividual(CInt(key), False)
+        Assert.Equal(2L, log.count(""))
+        Assert.True(log.load(1))
+        Assert.Equal("third", log.text)
+    End Sub
+
 End Class

@@ -151,4 +151,29 @@ Public Class FormTests
         End Try
     End Sub
 
+    ' Saved results whose record ids have passed 32767 (ids grow as max+1): the screen still lists them.
+    <Fact>
+    Public Sub SavedResultsListedPastId32767()
+        LoadUsers()
+        instrument.model = "ADP450"
+        Dim reading As New optics.classresult With {.batch = "B1", .datenum = Now}
+        reading.savetodatabase()
+        SQL.DB_Open(True, "\SDMemory\ADP400\Databases\results.sdf", "<database-password>")
+        SQL.SQL_Execute("UPDATE results SET i = 40000")
+        SQL.DB_Open(False)
+        Dim filter As classconfig.classlogoptions.classfilteroptions = config.savedresultsopts.filter
+        config.savedresultsopts.filter = New classconfig.classlogoptions.classfilteroptions
+        Try
+            Using saved As New MenuDataSaved
+                Run(saved, "frmOBDAREX_MainMenuDisplay_Load", saved, EventArgs.Empty)
+                Dim items As ListView.ListViewItemCollection = CType(Run(saved, "get_listviewItems"), ListView).Items
+                Run(saved, "MenuDataSyslog_Closing", saved, New ComponentModel.CancelEventArgs())
+                Assert.Equal(40000L, Assert.Single(items.Cast(Of ListViewItem)()).Tag)
+            End Using
+        Finally
+            config.savedresultsopts.filter = filter
+            LayDatabases("results.sdf")
+        End Try
+    End Sub
+
 End Class

@@ -119,4 +119,56 @@ Public Class LoginTests
                End Sub)
     End Sub
 
+    ' Setup → Users → a locked-out user: the administrator's reset is kept when the users are loaded again.
+    <Fact>
+    Public Sub LockoutResetIsKeptAfterReload()
+        users.userlockout = 3
+        users.member(operatorindex).failedlogin = 15
+        users.member(operatorindex).save()
+        Dim messages As New List(Of String)
+        Dim driver As Timer = CalibrationTests.Drive(messages, "Msgpopup:C")
+        Using screen As New MenuSetupUsersUser With {.userindex = operatorindex}
+            AddHandler screen.Shown, Sub()
+                                         menus.action = classmenu.menuaction.quit
+                                         screen.menuactions()
+                                     End Sub
+            screen.ShowDialog()
+        End Using
+        driver.Stop()
+        Assert.Single(messages)
+        users.loadfromdatabase()
+        Assert.Equal(0, CInt(users.member(operatorindex).failedlogin))
+    End Sub
+
+    ' Network sign-in: the log-in's test of the auth server ends once the server answers OK.
+    <Fact>
+    Public Sub AuthServerAnsweringOkEndsTheConnectionTest()
+        ' A stand-in auth server on the port the program uses: it takes the handshake and answers OK.
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 23)
+        server.Start()
+        Task.Run(Sub()
+                     Using client As Net.Sockets.TcpClient = server.AcceptTcpClient()
+                         Dim stream As Net.Sockets.NetworkStream = client.GetStream()
+                         stream.ReadByte()
+                         Dim reply() As Byte = Text.Encoding.ASCII.GetBytes(New modEncryptTripleDES.classSimple3Des("secret").EncryptData("OK"))
+                         stream.Write(reply, 0, reply.Length)
+                     End Using
+                 End Sub)
+        users.netauthserverip = Net.IPAddress.Loopback
+        users.netauthsharedpass = "secret"
+        Try
+            Dim test As Task = Task.Run(Sub()
+                                            userauthenticator.testconnection()
+                                            userauthenticator.waittotestconnection()
+                                        End Sub)
+            Dim ended As Boolean = test.Wait(15000)
+            Dim status As classUserAuthenticator.enumuserauthprogress = userauthenticator.status
+            If Not ended Then userauthenticator.status = classUserAuthenticator.enumuserauthprogress.stopped   'lets the wait end
+            Assert.True(ended, "waittotestconnection did not return within 15 s; status " & status.ToString)
+            Assert.Equal(classUserAuthenticator.enumuserauthprogress.connected, status)
+        Finally
+            server.Stop()
+        End Try
+    End Sub
+
 End Class

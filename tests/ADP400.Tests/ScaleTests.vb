@@ -108,4 +108,12 @@ Public Class ScaleTests
         Assert.Equal(lang.dialogs(76) & lang.dialogs(77) & lang.dialogs(78), popups(1))
     End Sub
 
+    ' A purity user equation that starts with a bracket, worked out as the reading does (optics.calcpol).
+    <Fact>
+    Public Sub UserEquationStartingWithABracket()
+        Dim equation As String = udecalculator.prepareforcalc("(2 + 3) * 4")
+        equation = udecalculator.EnumArgument(equation, Nothing)
+        Assert.Equal(20.0, udecalculator.calcBracketEqu(equation, Nothing))
+    End Sub
+
 End Class
