@@ -176,4 +176,25 @@ Public Class FormTests
         End Try
     End Sub
 
+    ' An empty list (Restore from FTP with no backups): Up then Enter selects nothing, A quits the list.
+    <Fact>
+    Public Sub EmptyListTakesUpAndEnterAndQuits()
+        LoadUsers()
+        Dim dialog As frmOBDAREX_ListDialog = HomeTests.Screens.frmOBDAREX_ListDialog
+        Dim thrown As Exception = Nothing
+        HomeTests.WhenShown(dialog, Sub()
+                                        Try
+                                            HomeTests.Press(dialog, Keys.Up)
+                                            HomeTests.Press(dialog, Keys.Enter)
+                                        Catch ex As Exception
+                                            thrown = ex.GetBaseException()
+                                        End Try
+                                        HomeTests.Press(dialog, Keys.Escape)
+                                    End Sub)
+        Dim picked As Integer = 0
+        alist.autolistfromarray(picked, "Backups", New String() {})
+        Assert.Null(thrown)
+        Assert.Equal(classalist.actionresult.quit, alist.action)
+    End Sub
+
 End Class

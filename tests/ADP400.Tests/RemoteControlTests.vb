@@ -38,4 +38,23 @@ Public Class RemoteControlTests
         Assert.Equal("Closing.", answers(4))
     End Sub
 
+    ' A profile pick (P, C) with no number is refused and home keeps its method and goes on answering.
+    <Fact>
+    Public Sub ProfilePickWithoutANumberIsRefused()
+        Dim answers As New List(Of String)
+        Dim selected As Integer
+        HomeTests.OnHome(Sub(home, sim)
+                             selected = methods.selected
+                             Assert.True(home.TCPServerStart())
+                             Try
+                                 Dim client = Task.Run(Sub() Converse({"P", "C" & vbCr, Chr(4)}, answers))
+                                 HomeTests.WaitFor(Function() client.IsCompleted)
+                             Finally
+                                 home.TCPServerStop()
+                             End Try
+                         End Sub)
+        Assert.Equal(selected, methods.selected)
+        Assert.Equal({"P", "Incorrect", "Closing."}, answers)
+    End Sub
+
 End Class

@@ -9,4 +9,34 @@ Public Class StartUpTests
         Assert.True(globals.methods.items.Count >= 2)
         Assert.True(globals.users.member.Count >= 2)
     End Sub
+
+    ' Power-up's registry set-up with an FTP server value missing writes the value instead of stopping.
+    <Fact> Public Sub PowerUpWritesAMissingFtpServerValue()
+        LayDatabases()
+        config.loadfromdatabase()
+        users.loadfromdatabase()
+        Dim usb As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Drivers\USB\FunctionDrivers")
+        Dim driver As Object = usb.GetValue("DefaultClientDriver")
+        usb.Close()
+        Using ftpd As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD", True)
+            ftpd.DeleteValue("UseAuthentication")
+        End Using
+        Try
+            Using powerup As New frmPowerUpLoading
+                powerup.timerSpinner.Enabled = False
+                GetType(frmPowerUpLoading).GetMethod("setupregistry", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(powerup, Nothing)
+            End Using
+            Using ftpd As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD")
+                Assert.Equal(1, ftpd.GetValue("UseAuthentication"))
+            End Using
+        Finally
+            Using ftpd As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD", True)
+                ftpd.SetValue("UseAuthentication", 1, Microsoft.Win32.RegistryValueKind.DWord)
+            End Using
+            usb = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Drivers\USB\FunctionDrivers")
+            If driver Is Nothing Then usb.DeleteValue("DefaultClientDriver", False) Else usb.SetValue("DefaultClientDriver", driver)
+            usb.Close()
+            config.loadfromdatabase()
+        End Try
+    End Sub
 End Class
