@@ -212,6 +212,7 @@ Public Class MenuDataSaved
                         icursor = 0
                         listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
+                        listviewItems_SelectedIndexChanged(listviewItems, EventArgs.Empty)
                     End If
                 End If
                 updatelabStatus()
@@ -284,6 +285,7 @@ Public Class MenuDataSaved
                         icursor = listviewItems.Items.Count - 1
                         listviewItems.Items(CInt(icursor)).Selected = True
                         ignoreindexchange = False
+                        listviewItems_SelectedIndexChanged(listviewItems, EventArgs.Empty)
                     End If
                 End If
                 updatelabStatus()
