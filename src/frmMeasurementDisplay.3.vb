@@ -147,7 +147,7 @@ Partial Public Class frmMeasurementDisplay
                 syslog.add(classsyslog.types.events, "Method " + methodtoedit.name + " altered. (" + methodtoedit.summary(True) + ")")
             End If
             ' Setting held makes methodSelection show the list again.
-            If Not menus.quittomeasurementdisplay Then
+            If menus.quittomeasurementdisplay = classmenu.enumquittomeasdisplay.no Then
                 alist.action = classalist.actionresult.held
             End If
             sendingmessages = False
