@@ -282,7 +282,7 @@ Public Class MenuCalibrationReport
         picboxSoftD_Click(sender, e)
     End Sub
     Private Sub picboxSoftD_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        drawbutton(softkeycaption(3), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
+        drawbutton(softkeycaption(3), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
     End Sub
 
 

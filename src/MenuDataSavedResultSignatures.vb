@@ -252,7 +252,7 @@ Public Class MenuDataSavedResultSignatures
         picboxSoftC_Click(sender, e)
     End Sub
     Private Sub picboxSoftC_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftC.Paint
-        If signenabled = True Then globals.drawbutton(globals.lang.names(386), e.Graphics, picboxSoftD, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
+        If signenabled = True Then globals.drawbutton(globals.lang.names(386), e.Graphics, picboxSoftC, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
     End Sub
     Private Sub picboxSoftD_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picboxSoftD.MouseDown
         globals.menus.kickIdleExit(timerIdleExit)
@@ -263,7 +263,7 @@ Public Class MenuDataSavedResultSignatures
         picboxSoftD_Click(sender, e)
     End Sub
     Private Sub picboxSoftD_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
-        globals.drawbutton(globals.lang.keyrefs(52), e.Graphics, picboxSoftC, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
+        globals.drawbutton(globals.lang.keyrefs(52), e.Graphics, picboxSoftD, globals.stdfont, globals.stdpen, globals.stdbrush, globals.enumButtonTypes.middleleft)
     End Sub
     Private Sub timerUpdateHeader_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerUpdateHeader.Tick
         colourandconnect.drawHeader(headerbitmap, globals.lang.names(380), False, False)
