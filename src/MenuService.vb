@@ -105,8 +105,7 @@ Public Class MenuService
         If menus.action <> classmenu.menuaction.quit Then
             'restore new menu
             menus.restorefrom(tmpbackup)
-            ' setuptext puts the cursor back on the first item and clears the action, so the
-            ' position just restored from the backup does not survive.
+            ' setuptext clears the action and keeps the position just restored from the backup.
             setuptext(False)
             menuupdate()
 
@@ -134,8 +133,10 @@ Public Class MenuService
         'don't want action set for startup case
         menus.action = classmenu.menuaction.none
 
-        menus.toppos = 0
-        menus.curpos = 0
+        If init Then
+            menus.toppos = 0
+            menus.curpos = 0
+        End If
 
         'Set title
         labTitle.Font = stdfont

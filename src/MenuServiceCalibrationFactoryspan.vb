@@ -101,8 +101,7 @@ Partial Public Class MenuServiceCalibrationFactoryspan
         End If
         menus.restorefrom(savestate)
 
-        ' setuptext sets curpos and toppos back to 0, so after every action the cursor returns to
-        ' the first row.
+        ' setuptext keeps curpos and toppos, so after every action the cursor stays on its row.
         setuptext()
         menuupdate()
 
@@ -127,8 +126,10 @@ Partial Public Class MenuServiceCalibrationFactoryspan
         menus.item(4).setup("Re-Span...", 0)
 
 
-        menus.toppos = 0
-        menus.curpos = 0
+        If init Then
+            menus.toppos = 0
+            menus.curpos = 0
+        End If
 
         ' Must equal the number of items set up above (indices 0 to 4).
         menus.count = 5

@@ -201,8 +201,8 @@ Public Class MenuServiceTools
 
     ''' <summary>
     ''' The item order here fixes the Select Case indices in menuactions, and count must match it.
-    ''' This also runs after every handled action, so curpos and toppos go back to 0 even after
-    ''' restorefrom.
+    ''' This also runs after every handled action; only init sets curpos and toppos back to 0, so
+    ''' the position restorefrom put back stays.
     ''' </summary>
     Sub setuptext(Optional ByVal init As Boolean = False)
 
@@ -219,8 +219,10 @@ Public Class MenuServiceTools
         menus.item(6).setup("Hardware Tests", 0, "")
         menus.item(7).setup("Internal Backup/Restore Settings", 0, "")
 
-        menus.toppos = 0
-        menus.curpos = 0
+        If init Then
+            menus.toppos = 0
+            menus.curpos = 0
+        End If
         menus.count = 8
 
         'default font
