@@ -137,6 +137,7 @@ Public Class MenuMaintenanceDiagnostics
 
             timerUpdateHeader.Enabled = True
         End If
+        graphicshandle.Dispose()
 
     End Sub
 
@@ -228,12 +229,14 @@ Public Class MenuMaintenanceDiagnostics
         menus.Menu_Up()
         Dim drawhandle = Me.CreateGraphics
         menus.drawmenu(drawhandle)
+        drawhandle.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         menus.Menu_Down()
         Dim drawhandle = Me.CreateGraphics
         menus.drawmenu(drawhandle)
+        drawhandle.Dispose()
 
     End Sub
 

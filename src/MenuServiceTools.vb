@@ -190,6 +190,7 @@ Public Class MenuServiceTools
             Call menuupdate()
             Dim grafx As Graphics = Me.CreateGraphics()
             menus.drawmenu(grafx)
+            grafx.Dispose()
             timerUpdateHeader.Enabled = True
         End If
 
@@ -334,6 +335,7 @@ Public Class MenuServiceTools
         Dim grafx As Graphics
         grafx = Me.CreateGraphics()
         menus.drawmenu(grafx)
+        grafx.Dispose()
     End Sub
 
     Private Sub picboxSoftC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -345,6 +347,7 @@ Public Class MenuServiceTools
         Dim grafx As Graphics
         grafx = Me.CreateGraphics()
         menus.drawmenu(grafx)
+        grafx.Dispose()
     End Sub
 
     Private Sub picboxSoftD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
