@@ -413,7 +413,7 @@ Public Class classtcs
         With newtc
             ' The WHERE clause uses the i of the item still in the list, so newtc may carry a
             ' different i.
-            SQL.Edit_Table(("tcs"), "name='" + SQL.FormatString(.name) + "',codeno='" + SQL.FormatString(.codeno) + "',id='" + SQL.FormatString(.id) + "',const_A=" + .consts(0).ToString + ",const_B=" + .consts(1).ToString + ",const_C=" + .consts(2).ToString + ",const_D=" + .consts(3).ToString + ",const_E=" + .consts(4).ToString + ",const_F=" + .consts(5).ToString + ",equation=" + .equation.ToString + ",i=" + .i.ToString, "i=" + tcs.items.Item(tcindex).i.ToString)
+            SQL.Edit_Table(("tcs"), "name='" + SQL.FormatString(.name) + "',codeno='" + SQL.FormatString(.codeno) + "',id='" + SQL.FormatString(.id) + "',const_A=" + .consts(0).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",const_B=" + .consts(1).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",const_C=" + .consts(2).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",const_D=" + .consts(3).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",const_E=" + .consts(4).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",const_F=" + .consts(5).ToString(System.Globalization.CultureInfo.InvariantCulture) + ",equation=" + .equation.ToString(System.Globalization.CultureInfo.InvariantCulture) + ",i=" + .i.ToString, "i=" + tcs.items.Item(tcindex).i.ToString)
         End With
         Dim i As Integer
         ' Methods are matched against the old name, so this loop must run before copycontents

@@ -44,7 +44,7 @@ Module udecalculator
                 ' An unknown name ends the loop, leaving it and every later "!" variable
                 ' unreplaced.
                 If variables.variablenameexists(varname) Then
-                    Dim newvalue As String = variables.returnvariable(varname).value.ToString
+                    Dim newvalue As String = variables.returnvariable(varname).value.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Argument = temp1 & newvalue & temp2
                 Else
                     bool = False
