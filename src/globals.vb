@@ -1438,7 +1438,7 @@ Module globals
                 sb.AppendFormat("Brix:      {0:0.00}\r\n", result.eqconsts(3))
                 sendstringtoprinter(sb.ToString, printer)
                 sb.Length = 0
-                If CDbl(rfmcollectdata.csvequation(scales.items(scales.findindex(methods.items(methods.selected).scale, True)).consts(3))) = 0 Then
+                If CDbl(rfmcollectdata.csvequation(result.method.returnscale.consts(3))) = 0 Then
                     ' Only print pol if well defined in scale equation
                     sb.AppendFormat("POL:            {0,6:0.000}\r\n", result.eqconsts(6))
                     sendstringtoprinter(sb.ToString, printer)
