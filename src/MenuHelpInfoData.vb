@@ -51,7 +51,7 @@ Public Class MenuHelpInfoData
         page = 0
 
         'Fetch Network Data...
-        networksubkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(config.network.tcpipregkey, True)
+        networksubkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(config.network.tcpipregkey, False)
         ' The registry value picks the label: EnableDHCP 0 shows lang.values(2) and 1 shows
         ' lang.values(3). It is read once here, so later changes are not shown until the form is
         ' loaded again.
