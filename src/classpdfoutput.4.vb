@@ -266,9 +266,8 @@ Partial Module colourandconnect
 
                     picprogress.Visible = False
                     SQL.DB_Open(False, "", "") 'close the db
-                    ' ok is True from here on, whatever happened in the loop.
-                    ok = True
-                    outputfinished()
+                    ' ok is the save's result, whatever happened in the loop.
+                    ok = outputfinished()
                 End If
             End If
             Return ok
