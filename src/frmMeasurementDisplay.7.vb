@@ -692,6 +692,8 @@ Partial Public Class frmMeasurementDisplay
         Dim logopts As classconfig.classlogoptions
         Dim syslogopts As classconfig.classlogoptions
         Dim success As Boolean = True
+        Dim syslogok As Boolean = False
+        Dim savedresultsok As Boolean = False
 
         'Save the scheduled export configuration
         logopts = New classconfig.classlogoptions("savedresults")
@@ -731,12 +733,12 @@ Partial Public Class frmMeasurementDisplay
 
                 'Export syslog
                 If exportsyslog Then
-                    perform_exportsyslog(config.syslogopts.lastscheduled)
+                    syslogok = perform_exportsyslog(config.syslogopts.lastscheduled)
                 End If
 
                 'Export saved results
                 If exportsavedresults Then
-                    perform_exportsavedresults(config.savedresultsopts.lastscheduled)
+                    savedresultsok = perform_exportsavedresults(config.savedresultsopts.lastscheduled)
                 End If
 
                 picExporting.Visible = False
@@ -749,15 +751,16 @@ Partial Public Class frmMeasurementDisplay
         syslogopts.copycontents(config.syslogopts)
         logopts.copycontents(config.savedresultsopts)
         If exportsyslog Then
-            ' The times are stamped and saved only for the logs that were scheduled.
+            ' The times are stamped and saved only for the logs that were scheduled, lastexported
+            ' only when the export worked.
             config.syslogopts.lastscheduled = Now
-            config.syslogopts.lastexported = Now
+            If syslogok Then config.syslogopts.lastexported = Now
             config.syslogopts.save(True)
         End If
 
         If exportsavedresults Then
             config.savedresultsopts.lastscheduled = Now
-            config.savedresultsopts.lastexported = Now
+            If savedresultsok Then config.savedresultsopts.lastexported = Now
             config.savedresultsopts.save(True)
         End If
 
