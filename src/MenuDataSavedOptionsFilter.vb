@@ -127,6 +127,7 @@ Public Class MenuDataSavedOptionsFilter
                             alphain.note = ""
                             alphain.showdialog()
                             alphain.allownull = False
+                            alphain.allowcase = False
                             ' An empty entry clears the filter.
                             If alphain.action = classalphain.alphainaction.enter Then
                                 If menus.curpos = 3 Then .batch = alphain.text Else .method = alphain.text

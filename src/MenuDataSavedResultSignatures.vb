@@ -147,6 +147,7 @@ Public Class MenuDataSavedResultSignatures
                         globals.alphain.allowcase = True
                         globals.alphain.lcase = True
                         globals.alphain.showdialog()
+                        globals.alphain.allowcase = False
                         ' Nothing is saved unless the comment entry ends with enter, even when
                         ' pass or fail was already chosen.
                         If globals.alphain.action = classalphain.alphainaction.enter Then

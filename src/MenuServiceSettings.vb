@@ -73,6 +73,7 @@ Public Class MenuServiceSettings
                             alphain.note = ""
                             alphain.showdialog()
                             alphain.allownull = False
+                            alphain.allowcase = False
                             If alphain.action = classalphain.alphainaction.enter Then .startupgreeting = alphain.text
                         Case 3
                             onoff = If(.networkcomms, 1, 0)

@@ -60,6 +60,7 @@ Public Class MenuSetupRecordingTrace
                             alphain.maxtextlen = 20
                             alphain.note = ""
                             alphain.showdialog()
+                            alphain.allowcase = False
                             If alphain.action = classalphain.alphainaction.enter Then
                                 config.glp.sampleidcaption = alphain.text & ":"
                             End If
@@ -74,6 +75,7 @@ Public Class MenuSetupRecordingTrace
                         alphain.maxtextlen = 24
                         alphain.note = ""
                         alphain.showdialog()
+                        alphain.allowcase = False
                         If alphain.action = classalphain.alphainaction.enter Then
                             config.glp.instrlocation = alphain.text
                         End If
