@@ -255,7 +255,9 @@ Public Class MenuSetupUsersUserPairRFID
 
         srcrect = New Rectangle((1 + rfidflashingframe) * 36, 78, 36, 26)
         dstrect = New Rectangle(31, 7, 36, 26)
-        tempgraphic.DrawImage(My.Resources.bm_RFIDsymbols, dstrect, srcrect, GraphicsUnit.Pixel)
+        Using sym As Bitmap = My.Resources.bm_RFIDsymbols
+            tempgraphic.DrawImage(sym, dstrect, srcrect, GraphicsUnit.Pixel)
+        End Using
 
         Dim oldimage As Image = picRFIDSymbol.Image
         picRFIDSymbol.Image = tempbitmap

@@ -313,9 +313,13 @@ Partial Public Class frmMeasurementDisplay
 	Private Sub picboxSoftB_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftB.Paint
 		picboxSoftB_Tag = softKeys(1)
 		If (config.disp.reading = 2) Then
-			e.Graphics.FillPolygon(New SolidBrush(softKeyColours(1)), New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			Using keybrush As New SolidBrush(softKeyColours(1))
+				e.Graphics.FillPolygon(keybrush, New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			End Using
 		ElseIf (config.disp.reading = 3) Then
-			e.Graphics.FillRectangle(New SolidBrush(softKeyColours(1)), 0, 0, picboxSoftA.Width, 6)
+			Using keybrush As New SolidBrush(softKeyColours(1))
+				e.Graphics.FillRectangle(keybrush, 0, 0, picboxSoftA.Width, 6)
+			End Using
 		End If
 		drawbutton(softKeys(1), e.Graphics, picboxSoftB, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
 	End Sub
@@ -352,9 +356,13 @@ Partial Public Class frmMeasurementDisplay
 	Private Sub picboxSoftC_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftC.Paint
 		picboxSoftC_Tag = softKeys(2)
 		If (config.disp.reading = 2) Then
-			e.Graphics.FillPolygon(New SolidBrush(softKeyColours(2)), New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			Using keybrush As New SolidBrush(softKeyColours(2))
+				e.Graphics.FillPolygon(keybrush, New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			End Using
 		ElseIf (config.disp.reading = 3) Then
-			e.Graphics.FillRectangle(New SolidBrush(softKeyColours(2)), 0, 0, picboxSoftA.Width, 6)
+			Using keybrush As New SolidBrush(softKeyColours(2))
+				e.Graphics.FillRectangle(keybrush, 0, 0, picboxSoftA.Width, 6)
+			End Using
 		End If
 		drawbutton(softKeys(2), e.Graphics, picboxSoftC, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
 	End Sub
@@ -389,9 +397,13 @@ Partial Public Class frmMeasurementDisplay
 	Private Sub picboxSoftD_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles picboxSoftD.Paint
 		picboxSoftD_Tag = softKeys(3)
 		If (config.disp.reading = 2) Then
-			e.Graphics.FillPolygon(New SolidBrush(softKeyColours(3)), New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			Using keybrush As New SolidBrush(softKeyColours(3))
+				e.Graphics.FillPolygon(keybrush, New Point() {New Point(0, 0), New Point(15, 0), New Point(0, 15)})
+			End Using
 		ElseIf (config.disp.reading = 3) Then
-			e.Graphics.FillRectangle(New SolidBrush(softKeyColours(3)), 0, 0, picboxSoftA.Width, 6)
+			Using keybrush As New SolidBrush(softKeyColours(3))
+				e.Graphics.FillRectangle(keybrush, 0, 0, picboxSoftA.Width, 6)
+			End Using
 		End If
 		drawbutton(softKeys(3), e.Graphics, picboxSoftD, stdfont, stdpen, stdbrush, enumButtonTypes.middleleft)
 	End Sub

@@ -630,6 +630,7 @@ Partial Public Class frmMeasurementDisplay
         Else '"W"
             gmeasbuff.FillRectangle(whiteBrush, 0, 0, 480, 112)
         End If
+        whiteBrush.Dispose()
 
         'remove Mode
         text = text.Substring(1)
@@ -658,6 +659,7 @@ Partial Public Class frmMeasurementDisplay
         If limit = "T" Then ' limited = true
             Dim redpen As New Pen(Color.Black, 5)
             gmeasbuff.DrawLine(redpen, 40, 7, 439, 106)
+            redpen.Dispose()
         End If
 
         drawMeasDispCommonItems(gmeasbuff)

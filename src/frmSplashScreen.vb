@@ -65,6 +65,7 @@ Public Class frmSplashScreen
         e.Graphics.DrawString(instrument.model.Substring(3), smallerfont, stdbrushblack, 186.0F, 91.0F)
         smallerfont.Dispose()
         attr.Dispose()
+        bmtodraw.Dispose()
 
     End Sub
 

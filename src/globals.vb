@@ -636,8 +636,10 @@ Module globals
     Friend Sub drawmenuframe(ByVal g As Graphics, Optional ByVal drawheader As Boolean = True)
         ' The top and bottom bands are both footerheight + 4 = 41 px tall. The bottom band starts
         ' at y = 272 - 37 - 4 = 231.
-        g.FillRectangle(New SolidBrush(COLOUR_HEADER_BACKGROUND), 0, 0, 480, headerheight + 4)  'Entire top box
-        g.FillRectangle(New SolidBrush(COLOUR_HEADER_BACKGROUND), 0, screenheight - footerheight - 4, 480, footerheight + 4)
+        Using framebrush As New SolidBrush(COLOUR_HEADER_BACKGROUND)
+            g.FillRectangle(framebrush, 0, 0, 480, headerheight + 4)  'Entire top box
+            g.FillRectangle(framebrush, 0, screenheight - footerheight - 4, 480, footerheight + 4)
+        End Using
     End Sub
 
     ''' <summary>
