@@ -143,6 +143,7 @@ Public Class BSProgressBar
 		drawProgressBar(e.Graphics)
 	End Sub
 	Private Sub BSProgressBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		If g IsNot Nothing Then g.Dispose()
 		g = Me.CreateGraphics	'a shown-again form has a new window
 	End Sub
 

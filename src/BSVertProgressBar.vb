@@ -144,6 +144,7 @@ Public Class BSVertProgressBar
 		End If
 	End Sub
 	Private Sub BSVertProgressBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+		If g IsNot Nothing Then g.Dispose()
 		g = Me.CreateGraphics	'a shown-again form has a new window
 	End Sub
 

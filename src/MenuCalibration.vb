@@ -20,6 +20,7 @@ Public Class MenuCalibration
         stats.save()
     End Sub
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         BackColor = backgroundcolour

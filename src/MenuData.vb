@@ -18,6 +18,7 @@ Public Class MenuData
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)

@@ -32,6 +32,7 @@ Public Class MenuDataSavedOptionsExport
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

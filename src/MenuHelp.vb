@@ -12,6 +12,7 @@ Public Class MenuHelp
 	Public buttonheld As Boolean
 
 	Private Sub MenuHelp_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+		g.Dispose()
 		g = CreateGraphics()   'a shown-again form has a new window
 		layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 

@@ -30,6 +30,7 @@ Public Class MenuSetup
     '****************************************************************************************************************************************************************************
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
 

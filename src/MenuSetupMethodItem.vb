@@ -31,6 +31,7 @@ Public Class MenuSetupMethodItem
 #End Region
 
     Private Sub frmOBDAREX_MenuMethodItem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 

@@ -23,6 +23,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)

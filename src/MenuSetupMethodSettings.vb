@@ -31,6 +31,7 @@ Public Class MenuSetupMethodSettings
 #Region "Form"
 
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    g.Dispose()
     g = Me.CreateGraphics   'a shown-again form has a new window
     globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
     Me.BackColor = globals.backgroundcolour

@@ -39,6 +39,7 @@ Public Class MenuSetupReadingScales
     End Sub
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)

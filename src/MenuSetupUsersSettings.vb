@@ -20,6 +20,7 @@ Public Class MenuSetupUsersSettings
     Dim WithEvents timerIdleExit As New System.Windows.Forms.Timer
 
     Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         GLOBALS.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = GLOBALS.backgroundcolour

@@ -31,6 +31,7 @@ Public Class frmMultiResults
     Public buttonheld As Boolean
 
     Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        gfrm.Dispose()
         gfrm = Me.CreateGraphics   'a shown-again form has a new window
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

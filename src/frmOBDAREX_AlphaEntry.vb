@@ -141,6 +141,7 @@ Partial Public Class frmOBDAREX_AlphaEntry
 #Region " Form control "
 
     Private Sub frmOBDAREX_AlphaEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         Me.DialogResult = Windows.Forms.DialogResult.None   'and keeps its last result under Mono
         Dim mysizeA, mysizeB As SizeF

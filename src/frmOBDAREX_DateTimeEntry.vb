@@ -12,6 +12,7 @@ Public Class frmOBDAREX_DateTimeEntry
     Private entrypos As Integer
 
     Private Sub frmOBDAREX_DateTimeEntry_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         'set layout

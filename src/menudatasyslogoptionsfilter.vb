@@ -25,6 +25,7 @@ Public Class MenuDataSyslogOptionsFilter
 
 #Region "Menu Housekeeping"
     Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         ' Layout comes before setuptext, and setuptext comes before the first header draw, so the
         ' title text exists when the header is drawn.
