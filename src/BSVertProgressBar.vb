@@ -129,7 +129,7 @@ Public Class BSVertProgressBar
 	''' <summary>
 	''' Full repaint: clear, draw the border, then draw all blocks.
 	''' </summary>
-	Private Sub BSProgressVertBar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+	Private Sub BSVertProgressBar_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 		' Call to draw the outline of the progressbar
 		' has been replaced by the Value property procedure - only redraw if something has changed
 
@@ -179,7 +179,7 @@ Public Class BSVertProgressBar
 		backPen.Dispose()
 	End Sub
 
-	Private Sub BSProgressVertBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+	Private Sub BSVertProgressBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 		segmentwidth = Me.Width - 6
 		' Blocks are the width less 3 pixels on each side, and their height is 0.75 of that. A
 		' width of 74 gives blocks 68 wide and 51 high.

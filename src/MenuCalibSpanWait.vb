@@ -13,7 +13,7 @@ Public Class MenuCalibSpanWait
 
     Dim softkeycaption() As String = {"Quit", "", "", ""}
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuCalibSpanWait_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
@@ -190,7 +190,7 @@ Public Class MenuCalibSpanWait
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuCalibSpanWait_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(backgroundcolour)
 
         drawmenuframe(e.Graphics, True)

@@ -19,7 +19,7 @@ Public Class MenuCalibration
     Private Sub MenuCalibration_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuCalibration_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -223,7 +223,7 @@ Public Class MenuCalibration
 #Region "Screen Painting definitions"
 
 #Region "Forms.Paint just repaints entire screen"
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuCalibration_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

@@ -17,7 +17,7 @@ Public Class MenuCalibrationReport
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub MenuCalibrationInfo_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus
+    Private Sub MenuCalibrationReport_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus
         Dim g As Graphics
         g = CreateGraphics()
 
@@ -34,7 +34,7 @@ Public Class MenuCalibrationReport
         g.Dispose()
 
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuCalibrationReport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
         screenchanged(picboxHeaderInfo, headerbitmap, labTitle, True, False)
@@ -292,7 +292,7 @@ Public Class MenuCalibrationReport
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuCalibrationReport_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim g As Graphics
 
         Dim tempstr As String = ""

@@ -17,7 +17,7 @@ Public Class MenuData
 
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -355,7 +355,7 @@ Public Class MenuData
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuData_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         With e
             .Graphics.Clear(Me.BackColor)
             drawmenuframe(.Graphics, True)

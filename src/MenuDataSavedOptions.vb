@@ -27,7 +27,7 @@ Public Class MenuDataSavedOptions
 
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSavedOptions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -319,7 +319,7 @@ Public Class MenuDataSavedOptions
 
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, _
+    Private Sub MenuDataSavedOptions_Paint(ByVal sender As Object, _
        ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)

@@ -31,7 +31,7 @@ Public Class MenuDataSavedOptionsExport
     Public exportoptions As classconfig.classlogoptions
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSavedOptionsExport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -221,7 +221,7 @@ Public Class MenuDataSavedOptionsExport
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuDataSavedOptionsExport_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

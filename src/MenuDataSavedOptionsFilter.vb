@@ -18,7 +18,7 @@ Public Class MenuDataSavedOptionsFilter
     Public buttonheld As Boolean
 
 #Region "Menu Housekeeping"
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSavedOptionsFilter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -246,7 +246,7 @@ Public Class MenuDataSavedOptionsFilter
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuDataSavedOptionsFilter_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' A full repaint clears the form and then draws both the frame and the menu, because the
         ' menu is also drawn directly through g.
         e.Graphics.Clear(Me.BackColor)

@@ -20,7 +20,7 @@ Public Class MenuDataSavedResultSignatures
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSavedResultSignatures_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim g As Graphics = Me.CreateGraphics
         g.Dispose()
@@ -270,7 +270,7 @@ Public Class MenuDataSavedResultSignatures
         colourandconnect.drawHeader(headerbitmap, globals.lang.names(380), False, False)
         picboxHeaderInfo.Image = headerbitmap
     End Sub
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuDataSavedResultSignatures_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)
         drawpage(e.Graphics)

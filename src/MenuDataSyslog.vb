@@ -42,7 +42,7 @@ Public Class MenuDataSyslog
 
     Private Const DBLQUOTE As String = """"
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSyslog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim textheight As SizeF
         Dim newfont As Font
         Dim ipic As Long = 0
@@ -641,7 +641,7 @@ Public Class MenuDataSyslog
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuDataSyslog_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         'clear the area around the frame and the frame again in case the controls have interfered with it.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

@@ -54,7 +54,7 @@ Public Class MenuDataSyslogEvent
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSyslogEvent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim g As Graphics = Me.CreateGraphics
         g.Dispose()
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
@@ -287,7 +287,7 @@ Public Class MenuDataSyslogEvent
         Me.picboxHeaderInfo.Image = Me.headerbitmap 'put the info into the updated box
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuDataSyslogEvent_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         Call globals.drawmenuframe(e.Graphics, True)
         Me.drawpage(e.Graphics)

@@ -17,7 +17,7 @@ Public Class MenuDataSyslogOptionsFilterType
     Public filterpass As Long
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSyslogOptionsFilterType_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
@@ -167,7 +167,7 @@ Public Class MenuDataSyslogOptionsFilterType
 
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuDataSyslogOptionsFilterType_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

@@ -224,7 +224,7 @@ Public Class MenuHelp
 		End If
 	End Sub
 
-	Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+	Private Sub MenuHelp_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 		e.Graphics.Clear(BackColor)
 
 		drawmenuframe(e.Graphics, True)

@@ -43,7 +43,7 @@ Public Class MenuHelpContact
         End If
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuHelpContact_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim w As Integer
         Dim h As Integer
         Dim okcombined As Boolean = True
@@ -295,7 +295,7 @@ Public Class MenuHelpContact
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuHelpContact_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         globals.drawmenuframe(e.Graphics, True)
         drawContactDetails(e.Graphics)
     End Sub

@@ -29,7 +29,7 @@ Partial Public Class MenuHelpInfo
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuHelpInfo_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Call layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
         Me.BackColor = backgroundcolour
@@ -303,13 +303,13 @@ Partial Public Class MenuHelpInfo
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuHelpInfo_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)
     End Sub
 
-    Private Sub MenuInfo_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+    Private Sub MenuHelpInfo_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         stats.save()
     End Sub
 

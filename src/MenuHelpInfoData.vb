@@ -31,7 +31,7 @@ Public Class MenuHelpInfoData
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuHelpInfoData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim networksubkey As Microsoft.Win32.RegistryKey
 
         'Standard Main Menu Display Layout...
@@ -256,7 +256,7 @@ Public Class MenuHelpInfoData
             g.Dispose()
         End If
     End Sub
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuHelpInfoData_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim g As Graphics = e.Graphics
 
         drawmenuframe(e.Graphics, True)

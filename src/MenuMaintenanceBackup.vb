@@ -37,7 +37,7 @@ Public Class MenuMaintenanceBackup
         timerIdleExit.Enabled = False
     End Sub
 
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuMaintenanceBackup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -263,7 +263,7 @@ Public Class MenuMaintenanceBackup
 
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuMaintenanceBackup_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

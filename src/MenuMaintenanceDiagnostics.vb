@@ -321,14 +321,14 @@ Public Class MenuMaintenanceDiagnostics
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuMaintenanceDiagnostics_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' Draw order: clear to the background, then the frame, then the menu on top.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)
     End Sub
 
-    Private Sub MenuSetupReading_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+    Private Sub MenuMaintenanceDiagnostics_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
 
         stats.save()
 

@@ -26,7 +26,7 @@ Public Class MenuMaintenanceService
 
 
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuMaintenanceService_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
 
         Me.BackColor = globals.backgroundcolour
@@ -307,7 +307,7 @@ Public Class MenuMaintenanceService
         picboxHeaderInfo.Image = headerbitmap
     End Sub
  
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuMaintenanceService_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         'Paint background from Bitmap
         Me.DrawScreenToGraphics(e.Graphics)

@@ -10,7 +10,7 @@ Public Class MenuService
     ''' setuptext sets labTitle.Text, which the header drawing uses, so it runs before
     ''' screenchanged.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuService_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'set-up standard objection size
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
 
@@ -304,7 +304,7 @@ Public Class MenuService
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuService_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' Clear first, because the frame and menu are drawn over whatever is there.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

@@ -9,7 +9,7 @@ Public Class MenuServiceCalibration
     Dim headerbitmap As New Bitmap(480, globals.headerheight)
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuServiceCalibration_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         BackColor = globals.backgroundcolour
         setuptext(True)
@@ -237,7 +237,7 @@ Public Class MenuServiceCalibration
         colourandconnect.drawHeader(headerbitmap, labTitle.Text, False, False)
         picboxHeaderInfo.Image = headerbitmap
     End Sub
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuServiceCalibration_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' The whole surface is cleared before the frame and menu are drawn, so no stale highlight
         ' is left behind.
         e.Graphics.Clear(Me.BackColor)

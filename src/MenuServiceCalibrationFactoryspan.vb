@@ -11,7 +11,7 @@ Partial Public Class MenuServiceCalibrationFactoryspan
 #End Region
 
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceCalibrationFactoryspan_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
 
@@ -291,7 +291,7 @@ Partial Public Class MenuServiceCalibrationFactoryspan
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceCalibrationFactoryspan_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' The background is cleared first, so the frame and the menu draw over a blank surface.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

@@ -6,7 +6,7 @@ Public Class MenuServiceCalibrationWave
     Dim softkeycaption() As String = {"Quit", "Up", "Down", "Select"}
 
     Public buttonheld As Boolean
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceCalibrationWave_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
         Me.BackColor = backgroundcolour
         ' Draws the header at once instead of waiting for the first timer tick.
@@ -273,7 +273,7 @@ Public Class MenuServiceCalibrationWave
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceCalibrationWave_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' Clearing first wipes the whole form, so the frame and menu must be drawn after it.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

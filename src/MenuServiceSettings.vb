@@ -13,7 +13,7 @@ Public Class MenuServiceSettings
     Public buttonheld As Boolean
 
 #Region "Menu Housekeeping"
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -205,7 +205,7 @@ Public Class MenuServiceSettings
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceSettings_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' A full repaint clears the form and then draws both the frame and the menu, because the
         ' menu is also drawn directly through g.
         e.Graphics.Clear(Me.BackColor)

@@ -7,7 +7,7 @@ Public Class MenuServiceSettingsLEDAuto
     Public aimabsod As Single
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceSettingsLEDAuto_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
         Me.panelResults.BackColor = backgroundcolour
@@ -119,7 +119,7 @@ Public Class MenuServiceSettingsLEDAuto
         Me.picboxHeaderInfo.Image = Me.headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceSettingsLEDAuto_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         ' The wait graphic and message are painted only while the run is unfinished.

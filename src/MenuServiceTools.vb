@@ -18,7 +18,7 @@ Public Class MenuServiceTools
 
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceTools_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'layout screen
         Call LayoutStdObjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -437,7 +437,7 @@ Public Class MenuServiceTools
 
 #End Region
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceTools_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' The order matters: clear first, then the frame, then the menu drawn over it.
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)

@@ -33,7 +33,7 @@ Public Class MenuServiceToolsDefault
 
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceToolsDefault_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
@@ -450,7 +450,7 @@ Public Class MenuServiceToolsDefault
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceToolsDefault_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

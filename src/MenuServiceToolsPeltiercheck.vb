@@ -117,7 +117,7 @@ Public Class MenuServiceToolsPeltiercheck
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceToolsPeltiercheck_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'Set generic font for small menu
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -327,7 +327,7 @@ Public Class MenuServiceToolsPeltiercheck
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceToolsPeltiercheck_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         'Paint background displaying A B C D flags
         e.Graphics.Clear(Me.BackColor)

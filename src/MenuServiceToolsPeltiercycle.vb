@@ -19,7 +19,7 @@ Public Class MenuServiceToolsPeltiercycle
     ''' Draws the header at once by calling the tick handler directly, so it is not blank for the
     ''' first 1000 ms interval.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceToolsPeltiercycle_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -258,7 +258,7 @@ Public Class MenuServiceToolsPeltiercycle
     ''' <summary>
     ''' A full repaint clears to the background colour before drawing the frame and the menu.
     ''' </summary>
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceToolsPeltiercycle_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)
         globals.menus.drawmenu(e.Graphics)

@@ -113,7 +113,7 @@ Public Class MenuServiceToolsPeltiercycleTest
         Me.timerUpdateHeader.Enabled = True
     End Sub
 
-    Private Sub MenuServiceToolsPeltiercycle_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyClass.Closing
+    Private Sub MenuServiceToolsPeltiercycleTest_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyClass.Closing
         ' The timers are stopped first so that no progress tick can change the setpoint after it
         ' has been restored.
         Me.timerCheckProgress.Enabled = False
@@ -233,7 +233,7 @@ Public Class MenuServiceToolsPeltiercycleTest
         Me.picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuServiceToolsPeltiercycleTest_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
     End Sub

@@ -10,7 +10,7 @@ Public Class MenuServiceToolsRawdata
     ''' timerCollectPol is disabled in the designer, so polling starts only here. The header is
     ''' drawn at once so it does not stay blank for the first 1000 ms interval.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuServiceToolsRawdata_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
 
@@ -155,7 +155,7 @@ Public Class MenuServiceToolsRawdata
     ''' <summary>
     ''' Clears with the colour Load assigned before drawing the frame.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuServiceToolsRawdata_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
     End Sub

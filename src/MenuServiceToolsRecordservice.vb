@@ -13,7 +13,7 @@ Public Class MenuServiceToolsRecordservice
   Public newserviceevent As New classMaintenance.classServiceInspection.classEvent
 
 #Region "Initialisation"
-  Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub MenuServiceToolsRecordservice_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
     Me.BackColor = globals.backgroundcolour
@@ -311,7 +311,7 @@ Public Class MenuServiceToolsRecordservice
   End Sub
 
 
-  Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+  Private Sub MenuServiceToolsRecordservice_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
     e.Graphics.Clear(Me.BackColor)
     drawmenuframe(e.Graphics, True)
     globals.menus.drawmenu(e.Graphics)

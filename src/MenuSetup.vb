@@ -29,7 +29,7 @@ Public Class MenuSetup
     '****************************************************************************************************************************************************************************
     '****************************************************************************************************************************************************************************
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -545,7 +545,7 @@ Public Class MenuSetup
     '****************************************************************************************************************************************************************************
     '****************************************************************************************************************************************************************************
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetup_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         ' Clear first; the frame and the menu are drawn over the background.
         e.Graphics.Clear(Me.BackColor)

@@ -30,7 +30,7 @@ Public Class MenuSetupMethodItem
 
 #End Region
 
-    Private Sub frmOBDAREX_MenuMethodItem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupMethodItem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -430,7 +430,7 @@ Public Class MenuSetupMethodItem
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, _
+    Private Sub MenuSetupMethodItem_Paint(ByVal sender As Object, _
     ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         e.Graphics.Clear(Me.BackColor)

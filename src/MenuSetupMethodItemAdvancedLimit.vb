@@ -22,7 +22,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
         If g Is Nothing Then g = Me.CreateGraphics
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuSetupMethodItemAdvancedLimit_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -199,7 +199,7 @@ Public Class MenuSetupMethodItemAdvancedLimit
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupMethodItemAdvancedLimit_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

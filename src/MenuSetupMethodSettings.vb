@@ -30,7 +30,7 @@ Public Class MenuSetupMethodSettings
 
 #Region "Form"
 
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupMethodSettings_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
     g.Dispose()
     g = Me.CreateGraphics   'a shown-again form has a new window
     globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
@@ -275,7 +275,7 @@ Public Class MenuSetupMethodSettings
     End If
   End Sub
 
-  Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+  Private Sub MenuSetupMethodSettings_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
     ' The whole background is repainted before the frame and menu are drawn on top.
     e.Graphics.Clear(Me.BackColor)
 

@@ -33,7 +33,7 @@ Public Class MenuSetupReading
 
     Private WithEvents timerIdleExit As Timer
 
-    Private Sub frmOBDAREX_MenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
@@ -1380,7 +1380,7 @@ Public Class MenuSetupReading
 
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupReading_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

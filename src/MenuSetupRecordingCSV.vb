@@ -29,7 +29,7 @@ Public Class MenuSetupRecordingCSV
 #End Region
 
 #Region "Form_Load"
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuSetupRecordingCSV_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
@@ -363,7 +363,7 @@ Public Class MenuSetupRecordingCSV
     End Sub
 #End Region
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupRecordingCSV_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

@@ -21,7 +21,7 @@ Public Class MenuSetupRecordingTrace
     Public buttonheld As Boolean
 
 #Region "Menu Housekeeping"
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupRecordingTrace_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -178,7 +178,7 @@ Public Class MenuSetupRecordingTrace
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupRecordingTrace_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' A full repaint clears the form and then draws both the frame and the menu, because the
         ' menu is also drawn directly through g.
         e.Graphics.Clear(Me.BackColor)

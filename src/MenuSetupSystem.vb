@@ -26,7 +26,7 @@ Public Class MenuSetupSystem
 
 #Region "Sub/Functions"
 
-    Private Sub frmOBDAREX_MenuSetupSystem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuSetupSystem_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -224,7 +224,7 @@ Public Class MenuSetupSystem
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupSystem_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)
         menus.drawmenu(e.Graphics)

@@ -12,7 +12,7 @@ Public Class MenuSetupSystemDispConfig
     'true if current screen is meant to hold keys
 
 
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MenuSetupSystemDispConfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         Call globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -209,7 +209,7 @@ Public Class MenuSetupSystemDispConfig
 
 
     End Sub
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupSystemDispConfig_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
 
         drawmenuframe(e.Graphics, True)

@@ -18,7 +18,7 @@ Public Class MenuSetupSystemTemp
     Public buttonheld As Boolean
 	'form load
 	'=========
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupSystemTemp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -186,7 +186,7 @@ Public Class MenuSetupSystemTemp
 	End Sub
 	'draw transparents
 	'=================
-	Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+	Private Sub MenuSetupSystemTemp_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 		e.Graphics.Clear(Me.BackColor)
 		drawmenuframe(e.Graphics, True)
 

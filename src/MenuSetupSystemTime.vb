@@ -8,7 +8,7 @@ Public Class MenuSetupSystemTime
     Private g As Graphics = Me.CreateGraphics
 
 #Region "form events"
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, _
+    Private Sub MenuSetupSystemTime_Load(ByVal sender As System.Object, _
     ByVal e As System.EventArgs) Handles Me.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
@@ -266,7 +266,7 @@ Public Class MenuSetupSystemTime
     ' your form is first displayed, and also when it must be re-drawn,
     ' such as when it is un-minimized or when it is no longer
     ' obscured by another window.
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, _
+    Private Sub MenuSetupSystemTime_Paint(ByVal sender As Object, _
     ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         e.Graphics.Clear(Me.BackColor)

@@ -32,7 +32,7 @@ Partial Public Class MenuSetupUsersCFRReview
         Me.timerUpdateHeader.Enabled() = False
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupUsersCFRReview_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, _
             Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)
@@ -191,7 +191,7 @@ Partial Public Class MenuSetupUsersCFRReview
         Me.picboxHeaderInfo.Image = Me.headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupUsersCFRReview_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' The whole surface is cleared to the background colour before the menu frame is drawn.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

@@ -35,7 +35,7 @@ Public Class MenuSetupUsersRights
         Me.timerUpdateHeader.Enabled = False
         Me.timerIdleExit.Enabled = False
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupUsersRights_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -194,7 +194,7 @@ Public Class MenuSetupUsersRights
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupUsersRights_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' The order matters here, because each step draws over the one before it.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics)

@@ -19,7 +19,7 @@ Public Class MenuSetupUsersSettings
 
     Dim WithEvents timerIdleExit As New System.Windows.Forms.Timer
 
-    Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Sub MenuSetupUsersSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         GLOBALS.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -256,7 +256,7 @@ Public Class MenuSetupUsersSettings
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupUsersSettings_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         GLOBALS.drawmenuframe(e.Graphics, True)
         GLOBALS.menus.drawmenu(e.Graphics)

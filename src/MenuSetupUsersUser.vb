@@ -24,7 +24,7 @@ Public Class MenuSetupUsersUser
   'Form Display
   '------------
 
-  Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub MenuSetupUsersUser_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     g.Dispose()
     g = Me.CreateGraphics   'a shown-again form has a new window
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -454,7 +454,7 @@ Public Class MenuSetupUsersUser
 
   End Sub
 
-  Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+  Private Sub MenuSetupUsersUser_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
     e.Graphics.Clear(BackColor)
     drawmenuframe(e.Graphics, True)
     menus.drawmenu(e.Graphics)

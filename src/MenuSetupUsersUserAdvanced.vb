@@ -32,7 +32,7 @@ Public Class MenuSetupUsersUserAdvanced
     ''' </summary>
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupUsersUserAdvanced_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -384,7 +384,7 @@ menuactionsexit:
 
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupUsersUserAdvanced_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)
         globals.menus.drawmenu(e.Graphics)

@@ -21,7 +21,7 @@ Public Class MenuSetupUsersUserInfo
         timerUpdateHeader.Enabled = False
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupUsersUserInfo_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         '   corner / soft key layout
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -201,7 +201,7 @@ Public Class MenuSetupUsersUserInfo
     End Sub
 
     '   menu layout
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuSetupUsersUserInfo_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Me.drawpage(e.Graphics)
     End Sub
     Private Sub drawpage(ByRef g As Graphics)

@@ -36,7 +36,7 @@ Public Class MenuSetupUsersUserPairRFID
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuSetupUsersUserPairRFID_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sb As StringBuilder
         DialogResult = Windows.Forms.DialogResult.None   'a shown-again form keeps its last one under Mono
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -190,7 +190,7 @@ Public Class MenuSetupUsersUserPairRFID
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuSetupUsersUserPairRFID_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)
     End Sub

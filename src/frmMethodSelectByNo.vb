@@ -29,7 +29,7 @@ Public Class frmMethodSelectByNo
         txtMethodNumber.BackColor = Color.Black
         txtMethodNumber.ForeColor = Color.White
     End Sub
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMethodSelectByNo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -212,7 +212,7 @@ Public Class frmMethodSelectByNo
         picboxSoftA_Click(Nothing, Nothing) 'go back
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMethodSelectByNo_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)
         drawRoundedBox(e.Graphics, New Rectangle(paneltxtMethodNumber.Left - 3, paneltxtMethodNumber.Top - 3, paneltxtMethodNumber.Width + 5, paneltxtMethodNumber.Height + 5), stdpen, stdinvbrush)

@@ -23,7 +23,7 @@ Public Class frmMulti
     ''' <summary>
     ''' The header is drawn once straight away so it shows before the first one-second tick.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMulti_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'stuff that will be moved into form designer
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -400,7 +400,7 @@ Public Class frmMulti
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmMulti_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         'draw the background
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)
@@ -409,7 +409,7 @@ Public Class frmMulti
     End Sub
 
 
-    Private Sub MenuSetupSystemCommsSerial_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+    Private Sub frmMulti_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         ' The key statistics are saved when the form closes.
         Me.stats.save()
     End Sub

@@ -30,7 +30,7 @@ Public Class frmMultiResults
 
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMultiResults_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         gfrm.Dispose()
         gfrm = Me.CreateGraphics   'a shown-again form has a new window
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -343,7 +343,7 @@ Public Class frmMultiResults
         Call updateProgress()
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmMultiResults_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         drawmenuframe(e.Graphics, True)
 
         ' Load draws the first reading before the form is first painted, and that painting wipes

@@ -9,7 +9,7 @@ Public Class frmOBDAREX_IPEntry
     Dim addressarray() As String
     Friend softKeyDown As Char
 
-    Private Sub frmOBDAREX_NumericalEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmOBDAREX_IPEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -279,7 +279,7 @@ Public Class frmOBDAREX_IPEntry
 
 #Region "Key press handlers"
 
-    Private Sub frmOBDAREX_MainMenu_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub frmOBDAREX_IPEntry_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
 
 
         Dim legalchars As String = "0123456789"
@@ -395,7 +395,7 @@ Public Class frmOBDAREX_IPEntry
     ''' The key table maps hardware keys onto the soft keys, so keyboard and touch share one code
     ''' path: F1/Esc cancel, F2/Back reset, F3/Right next, F4/Enter accept.
     ''' </summary>
-    Private Sub frmMeasurementDisplay_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmOBDAREX_IPEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         menus.kickIdleExit(timerIdleExit)
 
@@ -425,7 +425,7 @@ Public Class frmOBDAREX_IPEntry
 
     End Sub
 
-    Private Sub frmMeasurementDisplay_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmOBDAREX_IPEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
 
         menus.kickIdleExit(timerIdleExit)
 
@@ -564,7 +564,7 @@ Public Class frmOBDAREX_IPEntry
 
 #Region "paint handlers"
 
-    Private Sub frmOBDAREX_NumericalEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmOBDAREX_IPEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         drawmenuframe(e.Graphics, True)
         Select Case entryindex
             Case 0
@@ -593,7 +593,7 @@ Public Class frmOBDAREX_IPEntry
 
     End Sub
 
-    Private Sub frmOBDAREX_NumericalEntry_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus
+    Private Sub frmOBDAREX_IPEntry_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.GotFocus
 
         ' Colours field 0 as untouched whenever the form gets focus, so the next digit replaces
         ' its value. The panel colour is not changed here.

@@ -29,7 +29,7 @@ Public Class frmOBDAREX_ListDialog
   ''' While timerKeydown runs, a hold is being timed and every other key down is ignored. Both
   ''' markers are cleared first so timerKeydown_Tick acts only on the key pressed last.
   ''' </summary>
-  Private Sub frmMeasurementDisplay_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+  Private Sub frmOBDAREX_ListDialog_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
     'Key down events for the menu
     Dim j As Byte
 
@@ -88,7 +88,7 @@ Public Class frmOBDAREX_ListDialog
       End Select
     End If
   End Sub
-  Private Sub frmMeasurementDisplay_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
+  Private Sub frmOBDAREX_ListDialog_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
     'Key up events for the list dialog
     Dim j As Byte
 
@@ -344,11 +344,11 @@ Public Class frmOBDAREX_ListDialog
       End If
     End If
   End Sub
-  Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+  Private Sub frmOBDAREX_ListDialog_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
     drawmenuframe(e.Graphics, True)
     alist.drawlist(e.Graphics)
   End Sub
-  Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+  Private Sub frmOBDAREX_ListDialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
     g.Dispose()
     g = Me.CreateGraphics()   'a shown-again form has a new window
     layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)

@@ -16,7 +16,7 @@ Public Class frmOBDAREX_MenuTemplate
     ''' 480 pixels wide and globals.headerheight high.
     ''' </summary>
     Private headerbitmap As New Bitmap(480, globals.headerheight)
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmOBDAREX_MenuTemplate_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour
         setuptext(True)
@@ -219,7 +219,7 @@ Public Class frmOBDAREX_MenuTemplate
         colourandconnect.drawHeader(headerbitmap, labTitle.Text, False, False)
         Me.picboxHeaderInfo.Image = headerbitmap
     End Sub
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmOBDAREX_MenuTemplate_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' Draw order matters: clear, then the frame, then the menu on top.
         e.Graphics.Clear(Me.BackColor)
         globals.drawmenuframe(e.Graphics, True)

@@ -227,7 +227,7 @@ Public Class frmOBDAREX_NumericalEntry
     ''' KeyPreview lets the form see keys before the text box. Only digits, + - e E . and backspace
     ''' reach the text box.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenu_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub frmOBDAREX_NumericalEntry_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
 
         Dim keysRemain As String = "0123456789"
         Dim keysAll As String = keysRemain & "+-eE." + ControlChars.Back
@@ -260,7 +260,7 @@ Public Class frmOBDAREX_NumericalEntry
     ''' timerKeydown runs, further presses are ignored so auto-repeat cannot press twice. Left/Right
     ''' are swallowed so the caret stays at the end.
     ''' </summary>
-    Private Sub frmMeasurementDisplay_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmOBDAREX_NumericalEntry_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         'add in softkeys (long click feature ignored)
         If timerKeydown.Enabled = True Then Exit Sub
@@ -281,7 +281,7 @@ Public Class frmOBDAREX_NumericalEntry
     ''' <summary>
     ''' The release completes the soft key press, as a mouse up would.
     ''' </summary>
-    Private Sub frmMeasurementDisplay_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmOBDAREX_NumericalEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
         Select Case e.KeyCode
             Case Windows.Forms.Keys.F1, Windows.Forms.Keys.Escape
                 picboxSoftA_MouseUp(sender, Nothing)

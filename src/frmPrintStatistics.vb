@@ -23,7 +23,7 @@ Public Class frmPrintStatistics
     ''' Each reading of a statistics run opens this screen once. The reading just taken joins the
     ''' set in statresults, which holds at most 11; a full set can only be ended.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmPrintStatistics_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour
         labTitle.Font = stdfont
@@ -240,7 +240,7 @@ Public Class frmPrintStatistics
     ''' The table has a caption row, then the number of readings and the statistics rows with the
     ''' same captions as the printout.
     ''' </summary>
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frmPrintStatistics_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Dim g As Graphics = e.Graphics
         Dim ypos As Integer = headerheight + 8
         Dim captions() As String = {"Mean:", "Std dev:", "Min:", "Max:", "Spread:"}

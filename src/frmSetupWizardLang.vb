@@ -20,7 +20,7 @@ Public Class frmSetupWizardLang
     ''' The first step of the setup wizard: each item is a language, and the loaded one is
     ''' selected to start with.
     ''' </summary>
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSetupWizardLang_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -132,7 +132,7 @@ Public Class frmSetupWizardLang
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub frmSetupWizardLang_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' A full repaint clears the form and then draws both the frame and the menu, because the
         ' menu is also drawn directly through g.
         e.Graphics.Clear(Me.BackColor)

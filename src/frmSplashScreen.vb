@@ -6,7 +6,7 @@ Public Class frmSplashScreen
 
     Private headerbitmap As New Bitmap(480, headerheight)
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSplashScreen_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Cursor.Hide()
 

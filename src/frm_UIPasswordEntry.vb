@@ -25,13 +25,13 @@ Public Class frm_UIPasswordEntry
     ''' <summary>
     ''' Each activation starts with an empty PIN and no override.
     ''' </summary>
-    Private Sub EntryPassword_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frm_UIPasswordEntry_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         enteredpin = ""
         override = 0
 
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frm_UIPasswordEntry_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.DialogResult = Windows.Forms.DialogResult.None   'and keeps its last result under Mono
 
         globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
@@ -284,7 +284,7 @@ Public Class frm_UIPasswordEntry
     End Sub
 
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub frm_UIPasswordEntry_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         'Clear the background by filling with the background colour
         e.Graphics.Clear(Me.BackColor)
@@ -410,7 +410,7 @@ Public Class frm_UIPasswordEntry
     ''' <summary>
     ''' The timers are stopped so no tick runs, or sets DialogResult, while the form closes.
     ''' </summary>
-    Private Sub EntryPassword_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub frm_UIPasswordEntry_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         'Close the timers down
         timerUpdateHeader.Enabled = False
         timerRFID.Enabled = False

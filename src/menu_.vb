@@ -23,7 +23,7 @@ Public Class Menu_
         If g Is Nothing Then g = Me.CreateGraphics()
     End Sub
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub Menu__Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo) 'default layout procedure
@@ -216,7 +216,7 @@ Public Class Menu_
         End If
     End Sub
 
-	Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+	Private Sub Menu__Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' Paint redraws the whole frame and menu, so nothing from earlier drawing remains.
         e.Graphics.Clear(Me.BackColor)
         drawmenuframe(e.Graphics, True)

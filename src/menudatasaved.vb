@@ -29,7 +29,7 @@ Public Class MenuDataSaved
 
     Const DBLQUOTE As String = Chr(34)
 
-    Private Sub frmOBDAREX_MainMenuDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSaved_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Long = 0
         Dim windowsavailablewidth As Integer
         Dim headertext As String
@@ -134,7 +134,7 @@ Public Class MenuDataSaved
 
     End Sub
 
-    Private Sub MenuDataSyslog_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub MenuDataSaved_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         timerUpdateHeader.Enabled = False
         timerIdleExit.Enabled = False
         ' Closes the results database in case a step left it open.
@@ -618,7 +618,7 @@ Public Class MenuDataSaved
         picboxHeaderInfo.Image = headerbitmap
     End Sub
 
-    Private Sub frmOBDAREX_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuDataSaved_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics, True)
     End Sub

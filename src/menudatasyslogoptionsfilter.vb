@@ -24,7 +24,7 @@ Public Class MenuDataSyslogOptionsFilter
     Public buttonheld As Boolean
 
 #Region "Menu Housekeeping"
-    Private Sub frmOBDAREX_MenuMethod_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuDataSyslogOptionsFilter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         ' Layout comes before setuptext, and setuptext comes before the first header draw, so the
@@ -297,7 +297,7 @@ Public Class MenuDataSyslogOptionsFilter
         End If
     End Sub
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub MenuDataSyslogOptionsFilter_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         ' A full repaint clears the form and then draws both the frame and the menu, because the
         ' menu is also drawn directly through g.
         e.Graphics.Clear(Me.BackColor)

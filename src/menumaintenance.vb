@@ -16,7 +16,7 @@ Public Class MenuMaintenance
     Private WithEvents timerIdleExit As New Timer
     Public buttonheld As Boolean
 
-    Private Sub frmOBDAREX_MenuSetupReading_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MenuMaintenance_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
@@ -172,7 +172,7 @@ Public Class MenuMaintenance
     End Sub
 
 
-    Private Sub menu_MainMenu_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub MenuMaintenance_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' The background is cleared first, then the frame, then the menu items drawn over it.
         e.Graphics.Clear(BackColor)
         drawmenuframe(e.Graphics)

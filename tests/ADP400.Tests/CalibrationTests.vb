@@ -126,7 +126,7 @@ Public Class CalibrationTests
         Dim driver As Timer = Drive(messages, "Msgpopup:A")
         IdleExitOff()   'a power-up reloads it
         Using screen As New MenuCalibrationReport
-            For Each handler As String In {"MenuCalibrationInfo_GotFocus", "picboxSoftD_Click"}
+            For Each handler As String In {"MenuCalibrationReport_GotFocus", "picboxSoftD_Click"}
                 screen.GetType.GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(screen, {Nothing, Nothing})
             Next
         End Using

@@ -98,7 +98,7 @@ Public Class FormTests
                 bm.Save(custom & "/headerlogo.bmp", Imaging.ImageFormat.Bmp)
             End Using
             Using contact As New MenuHelpContact
-                Run(contact, "frmOBDAREX_MainMenuDisplay_Load", contact, EventArgs.Empty)
+                Run(contact, "MenuHelpContact_Load", contact, EventArgs.Empty)
                 Dim shown As Boolean = contact.GetType().GetField("custombitmap", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(contact)
                 Run(contact, "MenuHelpContact_Closing", contact, New ComponentModel.CancelEventArgs())
                 Assert.True(shown)
@@ -165,9 +165,9 @@ Public Class FormTests
         config.savedresultsopts.filter = New classconfig.classlogoptions.classfilteroptions
         Try
             Using saved As New MenuDataSaved
-                Run(saved, "frmOBDAREX_MainMenuDisplay_Load", saved, EventArgs.Empty)
+                Run(saved, "MenuDataSaved_Load", saved, EventArgs.Empty)
                 Dim items As ListView.ListViewItemCollection = CType(Run(saved, "get_listviewItems"), ListView).Items
-                Run(saved, "MenuDataSyslog_Closing", saved, New ComponentModel.CancelEventArgs())
+                Run(saved, "MenuDataSaved_Closing", saved, New ComponentModel.CancelEventArgs())
                 Assert.Equal(40000L, Assert.Single(items.Cast(Of ListViewItem)()).Tag)
             End Using
         Finally
