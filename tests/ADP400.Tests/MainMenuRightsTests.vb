@@ -1,5 +1,4 @@
 ' The main menu opens Setup to users with SETUP or with EDITMETHOD (src/menu_.vb setuptext).
-Imports System.Reflection
 
 Public Class MainMenuRightsTests
 
@@ -43,7 +42,7 @@ Public Class MainMenuRightsTests
                                     If Not shown.Ready(settings) Then Return
                                     showings += 1
                                     If showings = 3 Then menus.quittomeasurementdisplay = classmenu.enumquittomeasdisplay.homepress
-                                    settings.GetType.GetMethod("picboxSoftA_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(settings, {Nothing, Nothing})
+                                    UsbDataTests.Run(settings, "picboxSoftA_Click", Nothing, Nothing)
                                 End Sub
         driver.Start()
         Try

@@ -24,7 +24,7 @@ Public Class StartUpTests
         Try
             Using powerup As New frmPowerUpLoading
                 powerup.timerSpinner.Enabled = False
-                GetType(frmPowerUpLoading).GetMethod("setupregistry", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(powerup, Nothing)
+                UsbDataTests.Run(powerup, "setupregistry")
             End Using
             Using ftpd As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Comm\FTPD")
                 Assert.Equal(1, ftpd.GetValue("UseAuthentication"))

@@ -111,14 +111,13 @@ Public Class TemperatureTests
         Using check As New MenuServiceToolsPeltiercheck
             check.timerCheckProgress.Enabled = False
             check.timerUpdateHeader.Enabled = False
-            Dim tick As MethodInfo = GetType(MenuServiceToolsPeltiercheck).GetMethod("timerCheckProgress_Tick", BindingFlags.NonPublic Or BindingFlags.Instance)
-            tick.Invoke(check, {Nothing, EventArgs.Empty})   'starts waiting for tick at 20 C
+            UsbDataTests.Run(check, "timerCheckProgress_Tick", Nothing, EventArgs.Empty)   'starts waiting for tick at 20 C
             ' 6 minutes spent waiting (the controller's block stays at the room's temperature).
             Dim waited As New Stopwatch
             GetType(Stopwatch).GetField("elapsed", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(waited, 6L * 60 * Stopwatch.Frequency)
             GetType(MenuServiceToolsPeltiercheck).GetField("sw", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(check, waited)
-            tick.Invoke(check, {Nothing, EventArgs.Empty})
-            tick.Invoke(check, {Nothing, EventArgs.Empty})
+            UsbDataTests.Run(check, "timerCheckProgress_Tick", Nothing, EventArgs.Empty)
+            UsbDataTests.Run(check, "timerCheckProgress_Tick", Nothing, EventArgs.Empty)
             Assert.Equal("Fail", check.labResult.Text)
             Assert.Equal("Failed to reach 20", check.labFaults.Text.Trim())
         End Using
