@@ -28,7 +28,6 @@ Public Class MenuDataSavedOptions
     Public buttonheld As Boolean
 
     Private Sub MenuDataSavedOptions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)

@@ -32,7 +32,6 @@ Public Class MenuDataSavedOptionsExport
     Public buttonheld As Boolean
 
     Private Sub MenuDataSavedOptionsExport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

@@ -18,7 +18,6 @@ Public Class MenuDataSyslogOptionsFilterType
     Public buttonheld As Boolean
 
     Private Sub MenuDataSyslogOptionsFilterType_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
 
         Call layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)

@@ -23,7 +23,6 @@ Public Class MenuSetupMethodItemAdvancedLimit
     End Sub
 
     Private Sub MenuSetupMethodItemAdvancedLimit_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         globals.layoutstdobjection(Me.picboxSoftA, Me.picboxSoftB, Me.picboxSoftC, Me.picboxSoftD, Me.labTitle, Me.picboxHeaderInfo)

@@ -38,7 +38,6 @@ Public Class MenuSetupRecording
 #Region " Code "
 #Region " Setup "
     Private Sub MenuSetupRecording_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

@@ -13,7 +13,6 @@ Public Class MenuSetupSystemDispConfig
 
 
     Private Sub MenuSetupSystemDispConfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
         Call globals.layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = globals.backgroundcolour

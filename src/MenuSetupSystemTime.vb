@@ -10,7 +10,6 @@ Public Class MenuSetupSystemTime
 #Region "form events"
     Private Sub MenuSetupSystemTime_Load(ByVal sender As System.Object, _
     ByVal e As System.EventArgs) Handles Me.Load
-        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)

@@ -36,7 +36,6 @@ Public Class MenuSetupUsersRights
         Me.timerIdleExit.Enabled = False
     End Sub
     Private Sub MenuSetupUsersRights_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

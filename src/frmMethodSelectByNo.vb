@@ -30,7 +30,6 @@ Public Class frmMethodSelectByNo
         txtMethodNumber.ForeColor = Color.White
     End Sub
     Private Sub frmMethodSelectByNo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         Me.BackColor = backgroundcolour

@@ -22,7 +22,6 @@ Public Class frmOBDAREX_NumericalEntry
     Friend softKeyDown As Char
 
     Private Sub frmOBDAREX_NumericalEntry_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = Me.CreateGraphics   'a shown-again form has a new window
 
         'set layout

@@ -58,7 +58,6 @@ Public Class MenuSetupUsersSettingsCustom
 
     'Form Loads
     Private Sub MenuSetupUsersSettingsCustom_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo)
         BackColor = backgroundcolour

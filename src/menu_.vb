@@ -24,7 +24,6 @@ Public Class Menu_
     End Sub
 
     Private Sub Menu__Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        If g IsNot Nothing Then g.Dispose()
         g = Me.CreateGraphics()   'a shown-again form has a new window
         layoutstdobjection(picboxSoftA, picboxSoftB, picboxSoftC, picboxSoftD, labTitle, picboxHeaderInfo) 'default layout procedure
         ' perform form specific setup etc
