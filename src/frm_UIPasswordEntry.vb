@@ -15,7 +15,6 @@ Public Class frm_UIPasswordEntry
     Public headercolour As Color
 
     Private WithEvents timerRFIDSymbolFlash As New Timer
-    Dim g As Graphics
     Private WithEvents timerIdleExit As New Timer
     Dim keydownvalue As Integer
 

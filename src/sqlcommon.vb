@@ -49,7 +49,6 @@ Public NotInheritable Class sqlcommon
     Public Shared Function Get_Text_Generic(ByRef sql_connection As SqlCeConnection, ByRef sql_command As SqlCeCommand, ByVal filename As String, ByVal password As String, ByVal columnlist As String, ByVal table As String, ByVal searchcondition As String, ByRef result As String) As Integer
         Dim reader As System.Data.Common.DbDataReader
         Dim ret As Integer
-        Dim column_count As Integer = 1
         Dim i As Integer
 
         result = ""
@@ -62,12 +61,6 @@ Public NotInheritable Class sqlcommon
         Catch ex As Exception
             Return (False)
         End Try
-
-        ' do we have several columns?
-        While columnlist.Contains(",")
-            columnlist = columnlist.Substring(columnlist.IndexOf(",") + 1)
-            column_count = column_count + 1
-        End While
 
         ret = reader.Read
         If ret Then
