@@ -454,8 +454,8 @@ Public Class classmethods
             rangetexts = New String() {"-359 to -181", "-269 to -91", "-179 to -1", "-89 to +89 (std)", "+1 to +179", "+91 to +269", "+181 to +359"}
             s = ""
             If includename Then s = name & ","
-            s = s & scales.items(scales.findindex(scale, True)).id & ","
-            s = s & tcs.items(tcs.findindex(tc, True)).id & ","
+            s = s & scaleid() & ","
+            s = s & tcid() & ","
             ' The set temperature appears only on instruments with a Peltier.
             If instrument.usepeltier Then s = s & settemp.ToString("0.0") & ","
             ' Indexed by stability.mode, so only modes 0 to 2 are valid here.
@@ -466,7 +466,7 @@ Public Class classmethods
                 s = s & "set,"
             End If
 
-            equation = scales.items(scales.findindex(scale, True)).equation
+            equation = scaleequation()
             If equation = 100 Or equation = 1 Then
                 s = s & multi.ToString & ","
             End If
@@ -687,7 +687,7 @@ Public Class classmethods
                 End If
 
                 eqconsts = atable(11, i).Split(",")
-                For j = 0 To 3
+                For j = 0 To 5
                     theitem.eqconsts(j) = (eqconsts(j))
                 Next j
                 theitem.secmode = CType(atable(12, i), classmethod.secomodes)
@@ -931,6 +931,9 @@ Public Class classmethods
         Delete_All("Methods")
 
         methods.items.Clear()
+        ' The presets are not hidden while they are added: add would move the selection to index 2,
+        ' which is not there yet.
+        methods.hidenom = 0
 
         themethod = New classmethod()
         themethod.i = 0
@@ -974,7 +977,6 @@ Public Class classmethods
         themethod.stability.noof = 0
         methods.add(themethod)
 
-        methods.hidenom = 0
         methods.selected = 0
         methods.selectmeth = 0
         methods.usemethods = 0
