@@ -475,7 +475,9 @@ Public Class MenuMaintenanceDiagnostics
                     ' The progress box shows each file's name before that file is copied.
                     drawprogress(picProgress, PictureBoxWait, filelist(fileno).Name, "")
                     ' File.Copy without overwrite throws if the target file already exists, and
-                    ' that ends the copy with False.
+                    ' that ends the copy with False. A folder holding files but no subfolders is
+                    ' made here.
+                    IO.Directory.CreateDirectory(usbpath)
                     IO.File.Copy(filelist(fileno).FullName, usbpath & "\" & filelist(fileno).Name)
                 Catch ex As Exception
                     copyexception = ex

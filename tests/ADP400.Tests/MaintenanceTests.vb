@@ -1,5 +1,6 @@
-' Tests of the maintenance and help jobs through their screens: diagnostics (logging temperature data), the
-' information report with the software versions the start collects, and the LED set-up from Service Settings.
+' Tests of the maintenance and help jobs through their screens: diagnostics (logging temperature data, moving the
+' logs to USB), the information report with the software versions the start collects, and the LED set-up from
+' Service Settings.
 Public Class MaintenanceTests
     Implements IDisposable
     Private ReadOnly keeploggedin As Integer = UsbDataTests.Prepare()
@@ -27,6 +28,29 @@ Public Class MaintenanceTests
             menu.menuactions()
             Assert.Equal(DialogResult.Cancel, menu.DialogResult)
         End Using
+    End Sub
+
+    ' Transfer Logs to USB with files but no subfolders in the log folder: they are copied into a new dated folder
+    ' on the stick, and kept on the instrument when its clearing is declined.
+    <Fact>
+    Public Sub LogFilesWithoutSubfoldersAreTransferredToTheStick()
+        Dim logs As String = AppFolder & "/User/Logs"
+        If IO.Directory.Exists(logs) Then IO.Directory.Delete(logs, True)
+        IO.Directory.CreateDirectory(logs)
+        IO.File.WriteAllText(logs & "/A1_PeltierCycleTest.csv", "log")
+        IO.Directory.CreateDirectory("/USBDisk1")
+        Try
+            Using answers As New UsbDataTests.Answers(8), menu As New MenuMaintenanceDiagnostics
+                UsbDataTests.Run(menu, "movelogfilestousb")
+                Assert.StartsWith("Files transferred to USB.", answers.Messages.Single())
+            End Using
+            Dim dated As String = IO.Directory.GetDirectories("/USBDisk1/PA12345/Logs").Single()
+            Assert.Equal("log", IO.File.ReadAllText(dated & "/A1_PeltierCycleTest.csv"))
+            Assert.True(IO.File.Exists(logs & "/A1_PeltierCycleTest.csv"))
+        Finally
+            IO.Directory.Delete("/USBDisk1", True)
+            IO.Directory.Delete(logs, True)
+        End Try
     End Sub
 
     ' Help > Information > Print: the report gives each part's version code once the start has collected them
