@@ -2278,7 +2278,7 @@ Module globals
     ''' <summary>
     ''' Reads "dd/mm/yy HH:mm" (14 characters) or "dd/mm/yy HH:mm:ss" (17) by fixed positions.
     ''' Separators are not checked and the year is 2000 + yy, so "25/12/23 14:30" becomes 2023-12-25
-    ''' 14:30. An out-of-range field throws inside the Try and returns False.
+    ''' 14:30. A field that is not all digits, or out of range, returns False.
     ''' </summary>
     Public Function convertdatestrtodate(ByVal datestr As String, ByRef datevalue As DateTime) As Boolean
         Try
@@ -2286,15 +2286,15 @@ Module globals
                 If isonlynumbers(datestr.Substring(6, 2)) And isonlynumbers(datestr.Substring(3, 2)) And isonlynumbers(datestr.Substring(0, 2)) And isonlynumbers(datestr.Substring(9, 2)) And isonlynumbers(datestr.Substring(12, 2)) Then
                     Dim newdate As New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), CInt(datestr.Substring(9, 2)), CInt(datestr.Substring(12, 2)), 0)
                     datevalue = newdate
+                    Return True
                 End If
-                Return True
             End If
             If datestr.Length = "dd/mm/yy HH:mm:ss".Length Then
                 If isonlynumbers(datestr.Substring(6, 2)) And isonlynumbers(datestr.Substring(3, 2)) And isonlynumbers(datestr.Substring(0, 2)) And isonlynumbers(datestr.Substring(9, 2)) And isonlynumbers(datestr.Substring(12, 2)) Then
                     Dim newdate As New DateTime(2000 + CInt(datestr.Substring(6, 2)), CInt(datestr.Substring(3, 2)), CInt(datestr.Substring(0, 2)), CInt(datestr.Substring(9, 2)), CInt(datestr.Substring(12, 2)), CInt(datestr.Substring(15, 2)))
                     datevalue = newdate
+                    Return True
                 End If
-                Return True
             End If
             Return False
         Catch ex As Exception

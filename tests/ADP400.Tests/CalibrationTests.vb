@@ -152,4 +152,15 @@ Public Class CalibrationTests
         Assert.True(config.calib.overdue(optics.calib.current.lastspanday))
     End Sub
 
+    ' An instrument never spanned (its span date "--/--/-- --:--", as shipped) counts the warning interval from the
+    ' load, so the span is not overdue at once.
+    <Fact>
+    Public Sub NeverSpannedIsNotOverdueAtOnce()
+        config.calib.warningfreq = 1
+        optics.calib.current.lastspanday = Date.MinValue
+        optics.calib.load()
+        Assert.Equal("--/--/-- --:--", optics.calib.current.lastspandate)
+        Assert.False(config.calib.overdue(optics.calib.current.lastspanday))
+    End Sub
+
 End Class
