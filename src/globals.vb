@@ -3046,7 +3046,7 @@ Module globals
             alist.autolist(printersetting, alisttitle, 115, 5)
             If alist.action = classalist.actionresult.selected Then
 
-                If config.record.printer = 1 Then   'FTDI Printer
+                If printersetting = 1 Then   'FTDI Printer
 
                     Dim configureserials As Boolean = False
                     If ftdi_print_handle <> 0 Then
@@ -3133,7 +3133,7 @@ Module globals
 
                         End If
                         ' When no printer was added, the printer setting is turned off.
-                        If Not addprinter Then config.record.printer = OFF
+                        If Not addprinter Then printersetting = OFF
                     End If
 
                     If configureserials Then
@@ -3153,10 +3153,12 @@ Module globals
                         Else
                             printersetting = backupprinter
                             selectedprinter = False
+                            Continue Do
                         End If
                     End If
                     ' The COM handle is kept open. The printer and RFM handles are closed and the
-                    ' printer serial is cleared, because the chosen type is not FTDI.
+                    ' printer serial is cleared, because the chosen type is not FTDI. A cancelled
+                    ' address leaves them as they were.
                     ftdi_closeserialports(False)
                     instrument.ftdiprintserialno = "-"
                     instrument.save()

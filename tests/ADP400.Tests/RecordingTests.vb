@@ -1,5 +1,5 @@
 ' Tests of the output settings (Setup > Recording): the screen and its Traceability and Ports screens,
-' driven as their keys drive them.
+' driven as their keys drive them, and the saved results' printer choice.
 Imports System.Reflection
 
 Public Class RecordingTests
@@ -58,6 +58,31 @@ Public Class RecordingTests
             RemoveHandler forms.MenuSetupRecordingTrace.Shown, trace
             RemoveHandler forms.MenuSetupRecordingPorts.Shown, ports
             LayDatabases("CONFIG.SDF")
+            config.loadfromdatabase()
+        End Try
+    End Sub
+
+    ' Saved Results > Options > printer (the log printer, beside a USB printer for readings): an FTDI printer that is
+    ' open stays open and assigned when a network printer is picked and its address cancelled, and FTDI picked again.
+    <Fact>
+    Public Sub FtdiLogPrinterIsKeptWhenANetworkAddressIsCancelled()
+        Dim keep As Integer = UsbDataTests.Prepare()
+        config.record.printer = 2
+        config.record.logprinter = 1
+        instrument.ftdiprintserialno = "FT1234"
+        ftdi_print_handle = 7
+        Try
+            Using New UsbDataTests.Answers(4, 1, 1)   'network, its address cancelled (A), FTDI
+                selectprinter(config.record.logprinter, config.record.logprinteripaddress, lang.names(273), False)
+            End Using
+            Assert.Equal(CByte(1), config.record.logprinter)
+            Assert.Equal(7L, ftdi_print_handle)
+            Assert.Equal("FT1234", instrument.ftdiprintserialno)
+        Finally
+            ftdi_print_handle = 0
+            users.keeploggedin = keep
+            LayDatabases("instrument.sdf")
+            instrument.load()
             config.loadfromdatabase()
         End Try
     End Sub

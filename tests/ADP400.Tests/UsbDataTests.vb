@@ -32,7 +32,7 @@ Public Class UsbDataTests
             ElseIf TypeOf f Is frmOBDAREX_ListDialog Then
                 alist.curpos = keys.Dequeue()
                 alist.action = classalist.actionresult.selected
-            ElseIf TypeOf f Is MenuServiceSettingsLEDAuto Then
+            ElseIf TypeOf f Is MenuServiceSettingsLEDAuto OrElse TypeOf f Is frmOBDAREX_IPEntry Then   'A: cancel
                 f.BeginInvoke(New MethodInvoker(Sub() Run(f, "picboxSoftA_Click", Nothing, Nothing)))
                 Return
             Else
