@@ -123,35 +123,35 @@ Partial Public Module optics
                         createXMLInnerTextNode(xmlresult, xmlsettings, "lower", method.limits.items(2).lower.ToString)
                         createXMLInnerTextNode(xmlresult, xmlsettings, "upper", method.limits.items(2).upper.ToString)
                     End If
-                    If method.scaleequation >= 102 Then
-                        Select Case method.scaleequation
-                            Case 102 'specific absorbency
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/100cm^3")
-                            Case 107 'Specific absorbency with water
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/100cm^3")
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "moisture")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(4).ToString("0.00"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "%")
-                            Case 103 'specific rotation
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "specrot")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(2).ToString("0.0000"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "degree")
-                            Case 104 'Brix
-                            Case 105 'Cylindrical sugars
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/l")
-                            Case 106 'ss content
-                                xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
-                                createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/l")
-                        End Select
-                    End If
                 End If 'method.limits.count > 0
+                If method.scaleequation >= 102 Then
+                    Select Case method.scaleequation
+                        Case 102 'specific absorbency
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/100cm^3")
+                        Case 107 'Specific absorbency with water
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/100cm^3")
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "moisture")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(4).ToString("0.00"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "%")
+                        Case 103 'specific rotation
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "specrot")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(2).ToString("0.0000"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "degree")
+                        Case 104 'Brix
+                        Case 105 'Cylindrical sugars
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/l")
+                        Case 106 'ss content
+                            xmlsettings = createXMLNewNode(xmlresult, xmlmethod, "conc")
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "value", eqconsts(3).ToString("0.0000"))
+                            createXMLInnerTextNode(xmlresult, xmlsettings, "scale", "g/l")
+                    End Select
+                End If
 
             End If 'method options output
 

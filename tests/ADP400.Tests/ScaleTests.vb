@@ -1,5 +1,6 @@
 ' The reading-settings job on scales: Setup > Reading > Scales (MenuSetupReading.scalelisting), driven through
-' its own list dialogs and message boxes, with the library database (Databases\libraryscales.sdf) and CONFIG.SDF.
+' its own list dialogs and message boxes, with the library database (Databases\libraryscales.sdf) and CONFIG.SDF;
+' and a reading's LIMS XML in a library scale.
 Imports System.Reflection
 
 Public Class ScaleTests
@@ -106,6 +107,24 @@ Public Class ScaleTests
                 Assert.True(scales.findindex("specific rotation", True) >= 0)
             End Sub)
         Assert.Equal(lang.dialogs(76) & lang.dialogs(77) & lang.dialogs(78), popups(1))
+    End Sub
+
+    ' The LIMS XML of a reading in specific rotation gives the concentration it is worked out with, though the method
+    ' has no limits.
+    <Fact>
+    Public Sub LimsXmlGivesTheConcentrationWithoutLimits()
+        Prepare()
+        scales.loadlibraryscale("specific rotation")
+        scales.loadfromdatabase()
+        config.record.limsoutputfields = classconfig.classrecordoptions.r_method
+        Try
+            Dim result As New optics.classresult
+            result.method.scale = "specific rotation"
+            result.eqconsts(3) = 12.5!
+            Assert.Contains("<conc><value>12.5000</value>", result.outputxml())
+        Finally
+            config.loadfromdatabase()
+        End Try
     End Sub
 
     ' A purity user equation that starts with a bracket, worked out as the reading does (optics.calcpol).
